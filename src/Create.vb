@@ -246,7 +246,7 @@ Module Create
                 Dim SPPart As SpecialPart = SpecialParts.CreateSpecialPart(ProfileName, DrillMatrix)
                 SpecWeldedParts.Add(SPPart)
 
-                FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(SPPart, arrCOI, "Nut", CreateIndex)
+                FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(SPPart, arrCOI, "Nut", CreateIndex)
             Next
             LoadedLength = LoadedLength + OffsetLength
             ' The index moves on once per item in the stack, not once per point, so every point

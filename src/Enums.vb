@@ -19,6 +19,10 @@ Public Module Enums
         Proj_USBP = 0
         Proj_TOBP = 2
         Proj_TON = 3
+        ''' <summary>
+        ''' Bars stop at the base plate and are welded to it, with no fixtures below the plate.
+        ''' </summary>
+        eNoBasePlateLowerNutFixing = 4
 
     End Enum
     Public Enum eHDCreateType
@@ -61,6 +65,34 @@ Public Module Enums
 
         Corners = 10
 
+    End Enum
+    Public Enum eWeldType
+        weldTypeFilletBevel = 9
+        weldTypeSlotSquare = 22
+    End Enum
+    Public Enum TieBarStyle
+        NoTieBar = 0
+        OutterStraight = 1
+        FullGird = 2
+        NoTieBar_Single = 3
+        ''' <summary>
+        ''' Circular cages only: one ring through the bolts.
+        ''' </summary>
+        StraightRod = 4
+    End Enum
+    Public Enum LowPlateType
+        LowerPlateNone = -1
+        SingleRect = 0
+        SplitByConst = 1
+        SingleRectForEach = 2
+        NoPlate = 3
+    End Enum
+    ''' <summary>
+    ''' The side of a plate that fixtures are stacked on.
+    ''' </summary>
+    Public Enum eHDCageSide
+        Above = 0
+        Below = 1
     End Enum
 
 End Module

@@ -393,7 +393,7 @@ Public Class HDBoltCageIJ
                     Dim NutsWasherSizeUp As Double = 0 'heigth of top plate fixtures
                     ' The top fixture height is computed only when it can be used at 404. For the
                     ' top plate origin it stays 0.
-                    If m_iProjectOrigin <> ProjectionOrigin.OriginTopPlate Then
+                    If m_iProjectOrigin <> eHDProjectionType.eNoBasePlateLowerNutFixing Then
                         NutsWasherSizeUp = GetNutsWasherHeight(m_iPlateFixtureAbove, dtPlFixtures, dtNuts, dtWashers)
                     End If
                     Dim lstSpTB As List(Of Double) = GetSpacings(m_sTieBarCenters)
@@ -464,7 +464,7 @@ Public Class HDBoltCageIJ
                         ' The thickness passed on includes the top fixture height only when the
                         ' origin is OriginBottomPlateAboveFix. A 25 plate with a 40 nut and washer
                         ' stack gives 65. For the other origins it stays 25.
-                        myBolts.ProjectionFromUBP = GetProjectionFromUBP(CType(m_iProjectOrigin, eHDProjectionType), m_dProjection1, objPlate.Thickness + If(m_iProjectOrigin = ProjectionOrigin.OriginBottomPlateAboveFix, NutsWasherSizeUp, 0), m_dGrout)
+                        myBolts.ProjectionFromUBP = GetProjectionFromUBP(CType(m_iProjectOrigin, eHDProjectionType), m_dProjection1, objPlate.Thickness + If(m_iProjectOrigin = eHDProjectionType.Proj_TON, NutsWasherSizeUp, 0), m_dGrout)
                         ' Embedment is measured from the underside of the base plate and includes
                         ' the grout. 300 + 30 gives 330.
                         myBolts.EmbedmentFromUBP = m_dEmbedment + m_dGrout
@@ -766,7 +766,7 @@ Public Class HDBoltCageIJ
                         ' weld all createad bar groups to Plate
                         '' Weld to plate should be toward inside
 
-                        If m_iProjectOrigin = ProjectionOrigin.OriginTopPlate Then
+                        If m_iProjectOrigin = eHDProjectionType.eNoBasePlateLowerNutFixing Then
                             lstGroupCageParts.Add(objPlate)
                             Create.CreateWeldAt(lstNewCreatedParts, eWeldType.weldTypeFilletBevel, 6.0, lstGroupCageParts.ToArray, myBolts.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iCurrentIndexRef)
                         Else

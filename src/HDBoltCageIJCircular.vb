@@ -1000,7 +1000,7 @@ Public Class HDBoltCageIJCircular
                             HDpartssolids.Add(baseplate)
                             ' With no base plate and lower nut fixing, the base plate joins the
                             ' parts and one weld ties them all at the cage origin.
-                            CreateWeldAt(CreatedObjectList, eWeldProfile.WELD_BOLT_GROUP, 6,
+                            CreateWeldAt(CreatedObjectList, eWeldType.weldTypeFilletBevel, 6,
                                 HDpartssolids.ToArray, HDAnchorbolt.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, HDbyconnectiontypecombinations)
 
                         ElseIf invalidcreatejag = True Then
@@ -1011,7 +1011,7 @@ Public Class HDBoltCageIJCircular
                                 ' at its weld point.
                                 For Each boltGroup In HDAnchorbolt.p_CreatedBolts
 
-                                    CreateWeldAt(CreatedObjectList, eWeldProfile.WELD_JAG_BOLT_SPACING, 3,
+                                    CreateWeldAt(CreatedObjectList, eWeldType.weldTypeSlotSquare, 3,
                                                  boltGroup.GetBoltGroupObjects.ToArray, boltGroup.WeldPoint, Vector3d.kXAxis, Vector3d.kYAxis, HDbyconnectiontypecombinations)
 
                                 Next
@@ -1019,7 +1019,7 @@ Public Class HDBoltCageIJCircular
                         Else
                             ' When tie bars were made, one weld joins every created part at the
                             ' cage origin.
-                            CreateWeldAt(CreatedObjectList, eWeldProfile.WELD_JAG_BOLT_SPACING, 3,
+                            CreateWeldAt(CreatedObjectList, eWeldType.weldTypeSlotSquare, 3,
                                         HDpartssolids.ToArray, HDAnchorbolt.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, HDbyconnectiontypecombinations)
                         End If
 

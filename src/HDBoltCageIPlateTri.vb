@@ -383,9 +383,9 @@ Public Class HDBoltCageIPlateTri
                         MyBolts.LegExtension = m_dProjection2
                         ' Other RadiusType values leave Radius at whatever HDCreator holds.
                         Select Case Convert.ToInt32(BoltPropertiesRow.Item("RadiusType"))
-                            Case DatabaseTables.DataTablesFieldValues.RadiusType.Diameter
+                            Case HDCreator.eRadiusType.Constant
                                 MyBolts.Radius = Convert.ToDouble(BoltPropertiesRow.Item("Radius"))
-                            Case DatabaseTables.DataTablesFieldValues.RadiusType.Formula
+                            Case HDCreator.eRadiusType.FromFormula
                                 MyBolts.Radius = Strings.GetDiameterFromFormula(BoltPropertiesRow.Item("Radius").ToString, m_sBoltProfile)
                         End Select
 
@@ -531,14 +531,14 @@ Public Class HDBoltCageIPlateTri
                                     If oPBPoints.Count > 0 Then
                                         Dim oOrderedPBPoints As List(Of Point3d) = Geometry.GetPointsSortedForPerimeter(oPBPoints)
                                         Select Case iLowPlateType
-                                            Case DatabaseTables.DataTablesFieldValues.LowPlateType.kPlate
+                                            Case LowPlateType.SingleRect
                                                 oHole.DrillPoints = oOrderedPBPoints
                                                 Create.CreateRefPlateAtPoint(CreatedObjects, dCageSizeX + dRefPlateWidth, dCageSizeY + dRefPlateHeight, Convert.ToDouble(LowPlatePropertiesRow.Item("Thickness")), dDirectionV,
                                                                       Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector),
                                                                       Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector),
                                                                       0, 0, oHole, FinalOutput, iNewPlateCount, Enums.eCageShape.CageRectangular)
                                                 dLPThickness = Convert.ToDouble(LowPlatePropertiesRow.Item("Thickness"))
-                                            Case DatabaseTables.DataTablesFieldValues.LowPlateType.kTriangular 'Triangle
+                                            Case LowPlateType.SplitByConst 'Triangle
                                                 ' The triangular case builds three plates: between
                                                 ' points 0 and 1, 1 and 2, and 2 and 0. It uses the
                                                 ' unsorted oPBPoints. Item(2) throws when fewer than
@@ -562,14 +562,14 @@ Public Class HDBoltCageIPlateTri
                                                 oHole.DrillPoints = New List(Of Point3d)({Geometry.GetPointInDirection(oPBPoints.Item(2), dApexV, -dLPOffset), Geometry.GetPointInDirection(oPBPoints.Item(0), dApexV, -dLPOffset)}) 'Base points
                                                 Create.CreateRefPlateBetweenPoints(CreatedObjects, Convert.ToDouble(LowPlatePropertiesRow.Item("Thickness")), dApexV, dRefPlateWidth, dRefPlateHeight, 0, oHole,
                                                                             FinalOutput, iNewPlateCount)
-                                            Case DatabaseTables.DataTablesFieldValues.LowPlateType.kDiamond
+                                            Case LowPlateType.SingleRectForEach
                                                 oHole.DrillPoints = oOrderedPBPoints
                                                 Create.CreateRefPlateAtPoint(CreatedObjects, dCageSizeX + dRefPlateWidth, dCageSizeY + dRefPlateHeight, Convert.ToDouble(LowPlatePropertiesRow.Item("Thickness")), dDirectionV,
                                                                       Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector),
                                                                       Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector),
                                                                       dRefPlateWidth * 2, dRefPlateHeight * 2, oHole, FinalOutput, iNewPlateCount, Enums.eCageShape.CageRectangular)
                                                 dLPThickness = Convert.ToDouble(LowPlatePropertiesRow.Item("Thickness"))
-                                            Case DatabaseTables.DataTablesFieldValues.LowPlateType.kNone
+                                            Case LowPlateType.NoPlate
                                                 'Do Nothing
                                         End Select
 
@@ -671,17 +671,17 @@ Public Class HDBoltCageIPlateTri
                         '#######################  Attempt to Create Welds
                         If m_iProjectOrigin = 4 Then
                             FinalOutput.Add(oPB)
-                            Create.CreateWeldAt(CreatedObjects, Enums.eWeldType.kWeldTypeIntermittentChain, 6, FinalOutput.ToArray, MyBolts.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iNewWeldIndex)
+                            Create.CreateWeldAt(CreatedObjects, Enums.eWeldType.weldTypeFilletBevel, 6, FinalOutput.ToArray, MyBolts.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iNewWeldIndex)
                         ElseIf bIsWeldAtStitch = True Then
                             ' bDebugMode is always True here, so this test passes whenever
                             ' stitch welding is selected.
                             If bIsWeldAtStitch = bDebugMode Then
                                 For Each cBoltGroup As BoltGroup In MyBolts.p_CreatedBolts
-                                    Create.CreateWeldAt(CreatedObjects, Enums.eWeldType.kWeldTypeCustom, 3, cBoltGroup.GetBoltGroupObjects.ToArray, cBoltGroup.WeldPoint, Vector3d.kXAxis, Vector3d.kYAxis, iNewWeldIndex)
+                                    Create.CreateWeldAt(CreatedObjects, Enums.eWeldType.weldTypeSlotSquare, 3, cBoltGroup.GetBoltGroupObjects.ToArray, cBoltGroup.WeldPoint, Vector3d.kXAxis, Vector3d.kYAxis, iNewWeldIndex)
                                 Next
                             End If
                         Else
-                            Create.CreateWeldAt(CreatedObjects, Enums.eWeldType.kWeldTypeCustom, 3, FinalOutput.ToArray, MyBolts.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iNewWeldIndex)
+                            Create.CreateWeldAt(CreatedObjects, Enums.eWeldType.weldTypeSlotSquare, 3, FinalOutput.ToArray, MyBolts.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iNewWeldIndex)
                         End If
 
                     End If

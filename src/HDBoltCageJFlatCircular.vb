@@ -191,8 +191,8 @@ Public Class HDBoltCageJFlatCircular
         m_iProjectOrigin = Convert.ToInt32(Filer.ReadItem("ProjectionOrigin"))
         m_iBoltShapeType = Convert.ToInt32(Filer.ReadItem("BoltShapeType"))
         ' This class builds only circular cages, so any stored shape is forced to circular.
-        If m_iBoltShapeType <> Enums.eHDShapeType.ShapeCircular Then
-            m_iBoltShapeType = Enums.eHDShapeType.ShapeCircular
+        If m_iBoltShapeType <> Enums.eHDCreateType.J_FlatType Then
+            m_iBoltShapeType = Enums.eHDCreateType.J_FlatType
         End If
         m_iBoltArranger = Convert.ToInt32(Filer.ReadItem("BoltArranger"))
         m_dProjection1 = Convert.ToDouble(Filer.ReadItem("Projection1"))
@@ -237,8 +237,8 @@ Public Class HDBoltCageJFlatCircular
         ' Applies only when another joint type was loaded last. Both values are read first and
         ' then overwritten.
         If oldJointName Then 'This line fixes a null reference if the washer plate or the tie bar case has a blank value
-            m_iBarCase = Enums.eBarCasings.BarCasingNone
-            m_iWasherPlates = Enums.eWasherPlates.WasherPlateNone
+            m_iBarCase = 0
+            m_iWasherPlates = 0
         End If
     End Sub
 
@@ -323,7 +323,7 @@ Public Class HDBoltCageJFlatCircular
                     ' This is the nut and washer stack height above the base plate. It is zero
                     ' when projecting from the bottom steel and is added only when projecting from
                     ' the top steel.
-                    dNuts = If(m_iProjectOrigin <> Enums.eHDProjectionType.ProjectFromBottomSteel, Common.GetNutsWasherHeight(m_iPlateFixtureAbove, oFixTable, oNutTable, oWasherTable), 0)
+                    dNuts = If(m_iProjectOrigin <> Enums.eHDProjectionType.eNoBasePlateLowerNutFixing, Common.GetNutsWasherHeight(m_iPlateFixtureAbove, oFixTable, oNutTable, oWasherTable), 0)
 
                     Dim oTieBarSpacings As List(Of Double) = Strings.GetSpacings(m_sTieBarCenters)
                     Dim oPlateFixSpacings As List(Of Double) = Strings.GetSpacings(m_sLowPlateFixCenters)
@@ -382,9 +382,9 @@ Public Class HDBoltCageJFlatCircular
                         ' the bolt profile.
                         Dim nRadType = Convert.ToInt32(nBoltRow("RadiusType"))
                         Select Case nRadType
-                            Case Enums.eBoltRadType.RadiusFixed
+                            Case HDCreator.eRadiusType.Constant
                                 oHDCreator.Radius = Convert.ToDouble(nBoltRow("Radius"))
-                            Case Enums.eBoltRadType.RadiusDiam
+                            Case HDCreator.eRadiusType.FromFormula
                                 oHDCreator.Radius = Strings.GetDiameterFromFormula(nBoltRow("Radius").ToString, m_sBoltProfile)
                         End Select
 
@@ -395,7 +395,7 @@ Public Class HDBoltCageJFlatCircular
                         ' includes the plate thickness, plus the nut stack only for top-steel
                         ' projection.
                         oHDCreator.ProjectionFromUBP = Common.GetProjectionFromUBP(CType(m_iProjectOrigin, Enums.eHDProjectionType), m_dProjection1,
-                                                                            oPlateBase.Thickness + If(m_iProjectOrigin = Enums.eHDProjectionType.ProjectFromTopSteel, dNuts, 0),
+                                                                            oPlateBase.Thickness + If(m_iProjectOrigin = Enums.eHDProjectionType.Proj_TON, dNuts, 0),
                                                                             m_dGrout)
 
                         oHDCreator.ProjectionOnFlatJ = m_dProjection3
@@ -474,8 +474,8 @@ Public Class HDBoltCageJFlatCircular
                                     If oPoints.Count > 0 Then
                                         Dim oOffsetPnts As List(Of Point3d) = oPoints
                                         Select Case m_iTieBarType
-                                            Case Enums.eTieRodTypes.TieRodNone
-                                            Case Enums.eTieRodTypes.LH
+                                            Case Enums.TieBarStyle.NoTieBar
+                                            Case Enums.TieBarStyle.OutterStraight
                                                 ' Each tie bar end sits one bolt radius plus one tie
                                                 ' radius from the bolt centre. For example, a 20
                                                 ' bolt and 10 tie give 10 + 5 = 15. LH also passes
@@ -483,15 +483,15 @@ Public Class HDBoltCageJFlatCircular
                                                 Dim ocreated = Common.CreateTieBars(m_sTieBarProfile, oOffsetPnts, dDiamBolt / 2 + dDiamTieBar / 2, dDiamBolt / 2 + dDiamTieBar / 2, True, True, dDiamBolt / 2, nCreated, nTieBar, False)
                                                 oCreationParts.AddRange(ocreated)
                                                 bNoTies = False
-                                            Case Enums.eTieRodTypes.T90_RH
+                                            Case Enums.TieBarStyle.FullGird
                                                 Dim ocreated = Common.CreateTieBars(m_sTieBarProfile, oOffsetPnts, dDiamBolt / 2 + dDiamTieBar / 2, dDiamBolt / 2 + dDiamTieBar / 2, True, True, 0, nCreated, nTieBar, False)
                                                 oCreationParts.AddRange(ocreated)
                                                 bNoTies = False
-                                            Case Enums.eTieRodTypes.T90_LH
+                                            Case Enums.TieBarStyle.NoTieBar_Single
                                                 Dim ocreated = Common.CreateTieBars(m_sTieBarProfile, oOffsetPnts, dDiamBolt / 2 + dDiamTieBar / 2, dDiamBolt / 2 + dDiamTieBar / 2, True, False, 0, nCreated, nTieBar, False)
                                                 oCreationParts.AddRange(ocreated)
                                                 bNoTies = False
-                                            Case Enums.eTieRodTypes.StraightRod
+                                            Case Enums.TieBarStyle.StraightRod
                                                 Dim ocreated = Common.CreateTieBars(m_sTieBarProfile, oOffsetPnts, dDiamBolt / 2 + dDiamTieBar / 2, dDiamBolt / 2 + dDiamTieBar / 2, True, False, 0, nCreated, nTieBar, True, oRefPnt)
                                                 oCreationParts.AddRange(ocreated)
                                                 bNoTies = False
@@ -505,7 +505,7 @@ Public Class HDBoltCageJFlatCircular
                             dBoltCenterOffset = 0.0
 
                             Dim nPlateType As Integer = Convert.ToInt32(oLowPlateTable("PlateType"))
-                            If nPlateType <> Enums.eHDLowerPlateType.LowerPlateNone Then
+                            If nPlateType <> Enums.LowPlateType.LowerPlateNone Then
 
                                 ' Sizes are token expressions evaluated against the bolt profile.
                                 Dim dSizeX As Double = Strings.EvaluateTokenValues(oLowPlateTable("SizeX").ToString, m_sBoltProfile)
@@ -525,7 +525,7 @@ Public Class HDBoltCageJFlatCircular
                                         ' perimeter. Tower plates use the points unsorted.
                                         Dim oFixPoints As List(Of Point3d) = Geometry.GetPointsSortedForPerimeter(points)
                                         Select Case nPlateType
-                                            Case Enums.eHDLowerPlateType.SingleSquarePlate
+                                            Case Enums.LowPlateType.SingleRect
                                                 oHoleData.DrillPoints = oFixPoints
                                                 ' Plate size is the cage size plus the row margin,
                                                 ' e.g. 400 + 100 gives 500 in each direction.
@@ -534,7 +534,7 @@ Public Class HDBoltCageJFlatCircular
                                                 ' Nuts above the lower plate start one plate
                                                 ' thickness up.
                                                 dHAbovePlate = Convert.ToDouble(oLowPlateTable("Thickness"))
-                                            Case Enums.eHDLowerPlateType.TowerPartialPlates
+                                            Case Enums.LowPlateType.SplitByConst
                                                 ' Tower plates take points in runs of CentersNY.
                                                 ' Each run gets one plate (flag 1), and the i-th
                                                 ' point of every run is also gathered into row i for
@@ -564,14 +564,14 @@ Public Class HDBoltCageJFlatCircular
                                                 ' the plate thickness.
                                                 dHAbovePlate = Convert.ToDouble(oLowPlateTable("Thickness"))
                                                 dHBelowPlate = Convert.ToDouble(oLowPlateTable("Thickness"))
-                                            Case Enums.eHDLowerPlateType.TieSquarePlates
+                                            Case Enums.LowPlateType.SingleRectForEach
                                                 oHoleData.DrillPoints = oFixPoints
                                                 ' Same as a single plate, but the margins are also
                                                 ' passed doubled as extra sizes.
                                                 Create.CreateRefPlateAtPoint(nCreated, dCageSizeX + dSizeX, dCageSizeY + dSizeY, Convert.ToDouble(oLowPlateTable("Thickness")), oRefPnt, Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector),
                                                                              Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), dSizeX * 2, dSizeY * 2, oHoleData, oCreationParts, nWeldPos, Enums.eCageShape.CageCircular)
                                                 dHAbovePlate = Convert.ToDouble(oLowPlateTable("Thickness"))
-                                            Case Enums.eHDLowerPlateType.None
+                                            Case Enums.LowPlateType.NoPlate
                                         End Select
 
                                         ' Nuts above a lower plate move up by its thickness. Nuts
@@ -598,13 +598,13 @@ Public Class HDBoltCageJFlatCircular
                         End If
 
                         'Test if select Bolt Orgin from the plate
-                        If m_iProjectOrigin = Enums.eHDProjectionType.ProjectFromBottomSteel Then
+                        If m_iProjectOrigin = Enums.eHDProjectionType.eNoBasePlateLowerNutFixing Then
 
                             'Plate Group
                             oCreationParts.Add(oPlateBase)
                             ' The base plate is added to the parts first, so this one flat-on-flat
                             ' weld at the cage origin joins the plate to everything created.
-                            Create.CreateWeldAt(nCreated, Enums.eCreateRuleShapeType.WeldFlatOnFlat, 6.0,
+                            Create.CreateWeldAt(nCreated, Enums.eWeldType.weldTypeFilletBevel, 6.0,
                                                                   oCreationParts.ToArray, oHDCreator.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, nNutPos)
 
                         ElseIf bNoTies Then
@@ -614,14 +614,14 @@ Public Class HDBoltCageJFlatCircular
                             ' own tack weld over its own objects.
                             If bNoTies = bDebug Then
                                 For Each bg As BoltGroup In oHDCreator.p_CreatedBolts
-                                    Create.CreateWeldAt(nCreated, Enums.eCreateRuleShapeType.WeldTackWeld, 3.0,
+                                    Create.CreateWeldAt(nCreated, Enums.eWeldType.weldTypeSlotSquare, 3.0,
                                                                   bg.GetBoltGroupObjects.ToArray, bg.WeldPoint, Vector3d.kXAxis, Vector3d.kYAxis, nNutPos)
                                 Next
                             End If
                         Else
                             ' With tie bars present, one tack weld at the cage origin joins all
                             ' created parts together.
-                            Create.CreateWeldAt(nCreated, Enums.eCreateRuleShapeType.WeldTackWeld, 3.0,
+                            Create.CreateWeldAt(nCreated, Enums.eWeldType.weldTypeSlotSquare, 3.0,
                                                                   oCreationParts.ToArray, oHDCreator.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, nNutPos)
                         End If
                     End If
@@ -734,8 +734,8 @@ Public Class HDBoltCageJFlatCircular
             m_iInsertPlane = 0
             m_iBoltConfig = 1
             m_iProjectOrigin = 0
-            m_iBoltShapeType = Enums.eHDShapeType.ShapeCircular
-            m_iBoltArranger = Enums.eCageBoltArranger.Default_Line_Mirror
+            m_iBoltShapeType = Enums.eHDCreateType.J_FlatType
+            m_iBoltArranger = Enums.eCageBoltArranger.Left
             m_dProjection1 = 50
             m_dProjection2 = 150
             m_dProjection3 = 100
@@ -747,27 +747,27 @@ Public Class HDBoltCageJFlatCircular
             m_dCentersDY = 300.00
             m_iCentersNX = 6
             m_iCentersNY = 6
-            m_iIgnoreInner = Enums.eIggoreInner.eIggoreInnerNONE
+            m_iIgnoreInner = 0
 
-            m_iTieBarType = Enums.eTieRodTypes.TieRodNone
+            m_iTieBarType = Enums.TieBarStyle.NoTieBar
             m_sTieBarProfile = "NZS_Round#@§@#RMS10"
             m_sTieBarCenters = Strings.LoadSpacingDefaultsTBBasedOnUnits()
 
-            m_iWasherPlates = Enums.eWasherPlates.WasherPlateNone
+            m_iWasherPlates = 0
             m_dWasherThickness = 5
             m_dWasherWidth = 100
             m_sWasherPlateCenters = Strings.LoadSpacingDefaultsWBasedOnUnits()
-            m_iWasherPlateFixtureAbove = Enums.eNutFixtureType.FixtureNone
-            m_iWasherPlateFixtureBelow = Enums.eNutFixtureType.FixtureNone
-            m_iBarCase = Enums.eBarCasings.BarCasingNone
+            m_iWasherPlateFixtureAbove = 0
+            m_iWasherPlateFixtureBelow = 0
+            m_iBarCase = 0
             m_sCasingProfile = "AS-NZS CHS - CF C250#@§@#CHS 33.7x4.0"
 
-            m_iPlateFixtureAbove = Enums.eNutFixtureType.FixtureNone
-            m_iPlateFixtureBelow = Enums.eNutFixtureType.FixtureNone
+            m_iPlateFixtureAbove = 0
+            m_iPlateFixtureBelow = 0
 
             m_iLowPlateType = 0
-            m_iLowPlateFixtureAbove = Enums.eNutFixtureType.FixtureNone
-            m_iLowPlateFixtureBelow = Enums.eNutFixtureType.FixtureNone
+            m_iLowPlateFixtureAbove = 0
+            m_iLowPlateFixtureBelow = 0
             m_sLowPlateFixCenters = Strings.LoadSpacingDefaultsWBasedOnUnits()
             AcadToolFunctions.PrintMessage(AstCrtlDb.Instance.readGUI_PRP(190071), True)
         End If

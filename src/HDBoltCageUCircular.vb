@@ -234,7 +234,7 @@ Public Class HDBoltCageUCircular
         If bSwitchActiveJoint Then
             ' This reset runs only on a switch from another rule, so in that case the values just
             ' read for these fields are thrown away.
-            m_iBoltShapeType = eHDCreateType.RectHD
+            m_iBoltShapeType = eHDCreateType.U_Type
             m_iIgnoreInner = 0 ' False
             m_iBoltArranger = 0 '0=auto, 1 = vertices
             m_iLowPlateType = 0 'none
@@ -331,7 +331,7 @@ Public Class HDBoltCageUCircular
                     Dim dProjectNutAndFixtures As Double = 0.0 'Projection below concrete
                     ' This is the height of the nuts and washers of the upper fixture. It is added
                     ' to the projection only when the origin is baseplateLower.
-                    If Me.m_iProjectOrigin <> eHDProjectionType.ExtSteelTask Then
+                    If Me.m_iProjectOrigin <> eHDProjectionType.eNoBasePlateLowerNutFixing Then
                         dProjectNutAndFixtures = Common.GetNutsWasherHeight(Me.m_iPlateFixtureAbove, datFixtures, datNuts, datWashers)
                     End If
                     ' Entries are spacings, not absolute offsets. The loops below add them up, so
@@ -401,7 +401,7 @@ Public Class HDBoltCageUCircular
                         ' For baseplateLower, the nut and washer stack height is added to the
                         ' plate thickness passed on. For example, a 25 plate with a 40 stack
                         ' passes 65.
-                        HDCreator.ProjectionFromUBP = Common.GetProjectionFromUBP(m_iProjectOrigin, m_dProjection1, aBasePlate.Thickness + If(m_iProjectOrigin = eHDProjectionType.baseplateLower, dProjectNutAndFixtures, 0), m_dGrout)
+                        HDCreator.ProjectionFromUBP = Common.GetProjectionFromUBP(m_iProjectOrigin, m_dProjection1, aBasePlate.Thickness + If(m_iProjectOrigin = eHDProjectionType.Proj_TON, dProjectNutAndFixtures, 0), m_dGrout)
                         ' Embedment is counted from the plate underside, so grout is added. The
                         ' fallback defaults give 300 + 30 = 330.
                         HDCreator.EmbedmentFromUBP = m_dEmbedment + m_dGrout
@@ -434,7 +434,7 @@ Public Class HDBoltCageUCircular
                             For Each oBoltGroup As BoltGroup In HDCreator.p_CreatedBolts
                                 If Me.m_iPlateFixtureAbove > 0 Then
                                     Dim oUpperGroupObjects As New List(Of Autodesk.AdvanceSteel.CADAccess.FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eNutWasher.PlateFixtureAbvLower, oBoltGroup.GetUpperPoints, HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iBoltCount, oUpperGroupObjects)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, oBoltGroup.GetUpperPoints, HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iBoltCount, oUpperGroupObjects)
                                     If oUpperGroupObjects.Count > 0 Then
                                         CreatedChildrenObjectIDs.AddRange(oUpperGroupObjects)
                                         oBoltGroup.AddParts = oUpperGroupObjects
@@ -442,7 +442,7 @@ Public Class HDBoltCageUCircular
                                 End If
                                 If Me.m_iPlateFixtureBelow > 0 Then
                                     Dim oLowerGroupObject As New List(Of Autodesk.AdvanceSteel.CADAccess.FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eNutWasher.PlateFixtureBelowBots, oBoltGroup.GetLowerPoints, HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iBoltCount, oLowerGroupObject)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, oBoltGroup.GetLowerPoints, HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iBoltCount, oLowerGroupObject)
                                     If oLowerGroupObject.Count > 0 Then
                                         CreatedChildrenObjectIDs.AddRange(oLowerGroupObject)
                                         oBoltGroup.AddParts = oLowerGroupObject
@@ -585,10 +585,10 @@ Public Class HDBoltCageUCircular
                                         'Fixtures
 
                                         If Me.m_iLowPlateFixtureAbove > 0 Then
-                                            Create.CreateNutsWasher(Me.m_sBoltProfile, Me.m_iLowPlateFixtureAbove, eNutWasher.PlateFixtureAbvLower, Geometry.GetPointsAdjustedByVector(vUniqueLayerPoints, Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_ZVector), dPlateToSameZ), HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iBoltCount, CreatedChildrenObjectIDs)
+                                            Create.CreateNutsWasher(Me.m_sBoltProfile, Me.m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(vUniqueLayerPoints, Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_ZVector), dPlateToSameZ), HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iBoltCount, CreatedChildrenObjectIDs)
                                         End If
                                         If Me.m_iLowPlateFixtureBelow > 0 Then
-                                            Create.CreateNutsWasher(Me.m_sBoltProfile, Me.m_iLowPlateFixtureBelow, eNutWasher.PlateFixtureBelowBots, Geometry.GetPointsAdjustedByVector(vUniqueLayerPoints, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_ZVector), False), dPlateToSameZ2), HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iBoltCount, CreatedChildrenObjectIDs)
+                                            Create.CreateNutsWasher(Me.m_sBoltProfile, Me.m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(vUniqueLayerPoints, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_ZVector), False), dPlateToSameZ2), HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iBoltCount, CreatedChildrenObjectIDs)
                                         End If
                                     End If
                                 Next
@@ -596,9 +596,9 @@ Public Class HDBoltCageUCircular
                             End If
                         End If
 
-                        ' ExtSteelTask welds everything, including the base plate itself, at the
+                        ' eNoBasePlateLowerNutFixing welds everything, including the base plate itself, at the
                         ' cage origin.
-                        If Me.m_iProjectOrigin = eHDProjectionType.ExtSteelTask Then 'add base plate to the weld
+                        If Me.m_iProjectOrigin = eHDProjectionType.eNoBasePlateLowerNutFixing Then 'add base plate to the weld
                             CreatedChildrenObjectIDs.Add(oPlateFo)
                             Create.CreateWeldAt(CreatedADSParts, 9, 6, CreatedChildrenObjectIDs.ToArray, HDCreator.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iPlatesCount)
                         Else
@@ -691,8 +691,8 @@ Public Class HDBoltCageUCircular
         If bValueLoaded = False Then
             m_iInsertPlane = 0
             m_iBoltConfig = 1 '0-lj 1-ou
-            m_iProjectOrigin = eHDProjectionType.DependOnCreatePoints
-            m_iBoltShapeType = eHDCreateType.RectHD
+            m_iProjectOrigin = eHDProjectionType.Proj_USBP
+            m_iBoltShapeType = eHDCreateType.U_Type
             m_iBoltArranger = 0 '0=auto, 1 = vertices
             m_dProjection1 = 50
             m_dProjection2 = 150

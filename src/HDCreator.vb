@@ -11,6 +11,13 @@ Imports BoltValues = HDBoltCage.PolylineFunc.BoltValues
 ''' </summary>
 Public Class HDCreator
     ''' <summary>
+    ''' How a BoltConfig row's Radius is read: a number, or a %D formula.
+    ''' </summary>
+    Public Enum eRadiusType
+        Constant = 0
+        FromFormula = 1
+    End Enum
+    ''' <summary>
     ''' One group per created bar, in creation order. It is never cleared, so a second Create call
     ''' adds to it. The point output functions intersect every group in it.
     ''' </summary>
@@ -419,7 +426,7 @@ Public Class HDCreator
     Private Sub AdjustArrangerListByVectorSide(ByVal Direction1 As Vector3d, ByVal Direction2 As Vector3d, ByVal Top As Boolean)
         Select Case Top
             Case True
-                For iif = 0 To m_ArrangerAngles.Count - 1
+                For iif As Integer = 0 To m_ArrangerAngles.Count - 1
                     Dim IFcount = m_ArrangerAngles.Item(iif).Count
                     For jj = 0 To IFcount - 1
                         Select Case CDbl(iif)
@@ -469,7 +476,7 @@ Public Class HDCreator
                     Next
                 Next
             Case False
-                For iif = 0 To m_ArrangerAngles.Count - 1
+                For iif As Integer = 0 To m_ArrangerAngles.Count - 1
                     Dim IFcount = m_ArrangerAngles.Item(iif).Count
                     For jj = 0 To IFcount - 1
                         Select Case iif
@@ -506,7 +513,7 @@ Public Class HDCreator
     ''' </summary>
     Private Sub AdjustArrangerListByCorners(ByVal Direction1 As Vector3d, ByVal Direction2 As Vector3d)
         Dim CornerVector3d As Vector3d = Direction1.CrossProduct(Direction2)
-        For iif = 0 To m_ArrangerAngles.Count - 1
+        For iif As Integer = 0 To m_ArrangerAngles.Count - 1
             Dim IFcount = m_ArrangerAngles.Item(iif).Count
             For jj = 0 To IFcount - 1
                 Select Case CDbl(iif)

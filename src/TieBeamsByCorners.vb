@@ -317,7 +317,7 @@ Public Class TieBeamsByCorners
 
         'Create start and end point with offset
         Me.m_arrMyPoints(0) = GetPointInDirection(m_lstOffsetCornerPoints(0), vec1, m_dOffSet)
-        Me.m_arrMyPoints(1) = GetPointInDirection(m_lstOffsetCornerPoints(0), GetVectorInverse(vec1, False), dRadOffset * 2)
+        Me.m_arrMyPoints(1) = GetPointInDirection(Me.m_arrMyPoints(0), GetVectorInverse(vec1, False), dRadOffset * 2)
         'Create VerticeInfo
         Me.m_arrMyVerts(0) = New VertexInfo(dRadOffset, CentrePoint, vecCirc)
         Me.m_arrMyVerts(1) = New VertexInfo(dRadOffset, CentrePoint, vecCirc)
