@@ -257,8 +257,8 @@ Public Class HDBoltCageIJTri
         Builder.AddSelectorCustom(theGroup, AstCrtlDb.Instance.readUPS_PRP(190591), "BoltShapeType", "RULE_HDBoltCage_2_ShapeType") 'circular/square
         Builder.AddTextBox(theGroup, AstCrtlDb.Instance.readUPS_PRP(190592), "CentersDX", GetType(Double), Unit.eUnitType.kDistance)
         Builder.AddTextBox(theGroup, AstCrtlDb.Instance.readUPS_PRP(190593), "CentersDY", GetType(Double), Unit.eUnitType.kDistance)
-        Builder.AddTextBox(theGroup, AstCrtlDb.Instance.readUPS_PRP(190593), "Rotation", GetType(Double), Unit.eUnitType.kAngle)
-        Builder.AddTextBox(theGroup, AstCrtlDb.Instance.readUPS_PRP(190594), "XOffset", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddTextBox(theGroup, AstCrtlDb.Instance.readUPS_PRP(190594), "Rotation", GetType(Double), Unit.eUnitType.kAngle)
+        Builder.AddTextBox(theGroup, AstCrtlDb.Instance.readUPS_PRP(190595), "XOffset", GetType(Double), Unit.eUnitType.kDistance)
         Builder.AddTextBox(theGroup, AstCrtlDb.Instance.readUPS_PRP(190596), "YOffset", GetType(Double), Unit.eUnitType.kDistance)
         Builder.AddTextBox(theGroup, AstCrtlDb.Instance.readUPS_PRP(190597), "Projection2", GetType(Double), Unit.eUnitType.kDistance)
         theGroup = Builder.BuildRulePage(190581, -1, 190012) 'Module title, Bitmap index
