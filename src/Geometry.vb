@@ -752,8 +752,8 @@ Module Geometry
                     If Acurve.HasStartPoint(StartPoint) AndAlso Acurve.HasEndPoint(EndPoint) Then
                         '' Get the midpoint of the line
                         Dim MidPoint As Point3d = GetMidPointBetween(StartPoint, EndPoint)
-                        '' Get the distance of the midpoint from the driving bolt point
-                        Dim MidPointDistance As Double = MidPoint.DistanceTo(RefPoint)
+                        '' Get the distance of the midpoint from the driving bolt point, in plan (Px Py)
+                        Dim MidPointDistance As Double = New Point3d(MidPoint.X, MidPoint.Y, RefPoint.Z).DistanceTo(RefPoint)
                         ' OuterStraightDistance starts at 0, because Nothing converts to 0 for a
                         ' Double. After the loop it holds the farthest midpoint distance of any
                         ' straight.
