@@ -19,7 +19,7 @@ Module Program
         column.WriteToDb()
         Dim basePlate As New Plate(New Plane(New Point3d(0, 0, 0), Vector3d.kXAxis, Vector3d.kYAxis), New Point3d(0, 0, 0), 400, 400)
         basePlate.Thickness = 25
-        basePlate.Portioning = 1
+        basePlate.Portioning = 0
         basePlate.WriteToDb()
 
         Dim ruleType As Type = GetType(HDBoltCage.BoltGroup).Assembly.GetType("HDBoltCage." & args(0))

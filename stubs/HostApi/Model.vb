@@ -237,7 +237,8 @@ Namespace Autodesk.AdvanceSteel.Modelling
     End Class
 
     ''' <summary>A plate: an outline in its definition plane, thickened along the plane normal.
-    ''' Portioning 0 puts the body on the normal's side of the plane, 1 on the other side.</summary>
+    ''' Portioning 1 puts the body on the normal's side of the plane, 0 on the other side, as the
+    ''' plug-in places fixtures on its plates.</summary>
     Public Class Plate
         Inherits PlateBase
         Public Property Portioning As Integer
@@ -266,8 +267,8 @@ Namespace Autodesk.AdvanceSteel.Modelling
         Public Overrides Function GetModeler(Context As Modeler.BodyContext.eBodyContext) As Modeler.Body
             Dim o As New Point3d, x As New Vector3d, y As New Vector3d, z As New Vector3d
             m_CS.GetCoordSystem(o, x, y, z)
-            Dim top = Corners.Select(Function(p) p + z * ((1 - Portioning) * Thickness)).ToArray()
-            Dim btm = Corners.Select(Function(p) p + z * (-Portioning * Thickness)).ToArray()
+            Dim top = Corners.Select(Function(p) p + z * (Portioning * Thickness)).ToArray()
+            Dim btm = Corners.Select(Function(p) p + z * ((Portioning - 1) * Thickness)).ToArray()
             Dim faces As New List(Of Point3d()) From {top, btm}
             For i = 0 To Corners.Length - 1
                 Dim j As Integer = (i + 1) Mod Corners.Length

@@ -21,7 +21,7 @@ Public Class Host
         Column.WriteToDb()
         BasePlate = New Plate(New Plane(New Point3d(0, 0, 0), Vector3d.kXAxis, Vector3d.kYAxis), New Point3d(0, 0, 0), 400, 400)
         BasePlate.Thickness = 25
-        BasePlate.Portioning = 1
+        BasePlate.Portioning = 0
         BasePlate.WriteToDb()
         Rule = CType(Activator.CreateInstance(GetType(HDBoltCage.BoltGroup).Assembly.GetType("HDBoltCage." & RuleClass)), IRule)
         Joint = New Joint(Rule)
