@@ -190,7 +190,7 @@ Public Class HDBoltCageJFlatCircular
         m_iBoltConfig = Convert.ToInt32(Filer.ReadItem("BoltConfig"))
         m_iProjectOrigin = Convert.ToInt32(Filer.ReadItem("ProjectionOrigin"))
         m_iBoltShapeType = Convert.ToInt32(Filer.ReadItem("BoltShapeType"))
-        ' This class builds only circular cages, so any stored shape is forced to circular.
+        ' This class builds only circular flat-J cages, so any stored shape is forced to J_FlatType.
         If m_iBoltShapeType <> Enums.eHDCreateType.J_FlatType Then
             m_iBoltShapeType = Enums.eHDCreateType.J_FlatType
         End If
