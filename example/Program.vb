@@ -42,7 +42,7 @@ Module Program
                 rule.Load(filer)
             End If
             rule.CreateObjects()
-        Catch ex As InvalidOperationException
+        Catch ex As Exception
             Console.WriteLine("stopped: " & ex.Message)
             Return 1
         End Try

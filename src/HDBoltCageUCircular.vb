@@ -80,14 +80,14 @@ Public Class HDBoltCageUCircular
         ' element 1 as the base plate.
         Dim vsfFilerColumn As Autodesk.AdvanceSteel.CADAccess.FilerObject() = UI.SelectObjects(eEntity.eBeam, eReturnState)
         If (eReturnState = eUIErrorCodes.IsEmpty OrElse eReturnState = eUIErrorCodes.IsNull) Then
-            Throw New InvalidOperationException(DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
+            Throw New Exception(DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
 
         ' Select Baseplate
         Dim eReturnState1 As eUIErrorCodes
         Dim vsfBasePlate As Autodesk.AdvanceSteel.CADAccess.FilerObject() = UI.SelectObjects(30287, eReturnState1)
         If (eReturnState1 = eUIErrorCodes.IsEmpty OrElse eReturnState1 = eUIErrorCodes.IsNull) Then
-            Throw New InvalidOperationException(DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
+            Throw New Exception(DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
         ' Only the first object of each selection is used; any extra selected objects are ignored.
         Dim vsfAllObjects = {vsfFilerColumn(0), vsfBasePlate(0)}
