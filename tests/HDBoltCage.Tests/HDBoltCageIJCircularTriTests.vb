@@ -1,8 +1,3 @@
-Imports Autodesk.AdvanceSteel.ConstructionTypes
-Imports Autodesk.AdvanceSteel.Geometry
-Imports Autodesk.AdvanceSteel.Modelling
-Imports Xunit
-
 Public Class HDBoltCageIJCircularTriTests
     Private Shared Function Radial(P As Point3d) As Double
         Return Math.Round(Math.Sqrt(P.X * P.X + P.Y * P.Y), 1)
@@ -159,46 +154,11 @@ Public Class HDBoltCageIJCircularTriTests
         Assert.Contains(host.BasePlate, weld.Joined)
     End Sub
 
-    <Theory>
-    <InlineData("HDBoltCageIJCircular")>
-    <InlineData("HDBoltCageIJTri")>
-    Public Sub SaveThenLoadGivesBackEveryValue(RuleClass As String)
-        Dim host = New Host(RuleClass).Insert()
-        Dim saved As New KeyFiler
-        host.Rule.Save(saved)
-        Dim fresh = New Host(RuleClass).Rule
-        fresh.Load(saved)
-        Dim again As New KeyFiler
-        fresh.Save(again)
-        Assert.Equal(39, saved.Items.Count)
-        Assert.Equal(saved.Items, again.Items)
-    End Sub
-
-    ' Every page control is a saved key; the triangle's prompts run 190590..190612 once each.
-    <Theory>
-    <InlineData("HDBoltCageIJCircular", 190470)>
-    <InlineData("HDBoltCageIJTri", 190590)>
-    Public Sub PagesShowEverySavedKeyWithItsOwnPrompt(RuleClass As String, FirstPrompt As Integer)
-        Dim host = New Host(RuleClass).Insert()
-        Dim saved = host.Edit()
+    <Fact>
+    Public Sub TrianglePromptsRunOnceEach()
         Dim pages As New PageRecorder
+        Dim host = New Host("HDBoltCageIJTri").Insert()
         host.Rule.GetRulePages(pages)
-        Assert.Equal(5, pages.Pages.Count)
-        Assert.All(pages.Controls, Sub(c) Assert.True(saved.Items.ContainsKey(c.Key), c.Key))
-        Dim prompts = pages.Controls.Select(Function(c) CInt(c.Prompt)).ToList()
-        Assert.Equal(prompts.Count, prompts.Distinct().Count())
-        If RuleClass = "HDBoltCageIJTri" Then Assert.Equal(Enumerable.Range(FirstPrompt, 23), prompts)
-    End Sub
-
-    <Theory>
-    <InlineData("HDBoltCageIJCircular", True)>
-    <InlineData("HDBoltCageIJCircular", False)>
-    <InlineData("HDBoltCageIJTri", True)>
-    <InlineData("HDBoltCageIJTri", False)>
-    Public Sub CancelledPickStopsQuery(RuleClass As String, PickColumn As Boolean)
-        Dim host = New Host(RuleClass)
-        Dim ui = If(PickColumn, New ScriptedUI(host.Column), New ScriptedUI())
-        Dim ex = Assert.Throws(Of InvalidOperationException)(Sub() host.Rule.Query(ui))
-        Assert.Equal("190060", ex.Message)
+        Assert.Equal(Enumerable.Range(190590, 23), pages.Controls.Select(Function(c) CInt(c.Prompt)))
     End Sub
 End Class

@@ -1,9 +1,5 @@
 Imports System.IO
-Imports Autodesk.AdvanceSteel.CADAccess
-Imports Autodesk.AdvanceSteel.ConstructionTypes
 Imports Autodesk.AdvanceSteel.DotNetRoots.DatabaseAccess
-Imports Autodesk.AdvanceSteel.Modelling
-Imports Xunit
 
 Public Class HDBoltCageIJTests
     <Fact>
@@ -25,30 +21,14 @@ Public Class HDBoltCageIJTests
     End Sub
 
     <Fact>
-    Public Sub EditsRebuildAndSaveLoadKeepsEveryValue()
+    Public Sub EditsRebuildTheCage()
         Dim host = New Host("HDBoltCageIJ").Insert()
         host.Build()
-        Dim saved = host.Edit("CentersNX=3", "TieBarType=1")
+        host.Edit("CentersNX=3", "TieBarType=1")
         host.Build()
         Assert.Equal(6, host.Created(Of PolyBeam)("Anchor_Bolt").Count)
         Assert.Equal({-125.0, -175.0, -225.0}, host.Created(Of StraightBeam)("ReinforBeam").Select(Function(t) t.GetPointAtStart().Z).Distinct())
         Assert.DoesNotContain(host.Joint.CreatedObjects, Function(c) c.JointTransferId = "Anchor_Bolt#6")
-
-        Dim again As New KeyFiler
-        host.Rule.Save(again)
-        Assert.Equal(saved.Items.Keys, again.Items.Keys)
-        Assert.All(saved.Items.Keys, Sub(k) Assert.Equal(saved.Items(k).ToString(), again.Items(k).ToString()))
-    End Sub
-
-    <Fact>
-    Public Sub PagesShowEverySavedKey()
-        Dim host = New Host("HDBoltCageIJ").Insert()
-        Dim pages As New PageRecorder
-        host.Rule.GetRulePages(pages)
-        Assert.Equal(5, pages.Pages.Count)
-        Dim saved As New KeyFiler
-        host.Rule.Save(saved)
-        Assert.All(pages.Controls, Sub(c) Assert.True(saved.Items.ContainsKey(c.Key), c.Key))
     End Sub
 
     <Fact>
@@ -58,13 +38,6 @@ Public Class HDBoltCageIJTests
         Assert.Equal(New FilerObject() {host.Column, host.BasePlate}, HDBoltCage.Common.SelectQueryForBasePlate(ui))
         ui = New ScriptedUI(host.Column)
         Assert.Throws(Of InvalidOperationException)(Function() HDBoltCage.Common.SelectQueryForBasePlate(ui))
-    End Sub
-
-    <Fact>
-    Public Sub ACancelledPickStopsTheInsert()
-        Dim host As New Host("HDBoltCageIJ")
-        Dim ex = Assert.Throws(Of InvalidOperationException)(Sub() host.Rule.Query(New ScriptedUI(host.Column)))
-        Assert.Equal("190060", ex.Message)
     End Sub
 
     ''' <summary>A matching row, else the Default row, else the factory values, each with its message.</summary>

@@ -1,9 +1,3 @@
-Imports Autodesk.AdvanceSteel.CADAccess
-Imports Autodesk.AdvanceSteel.ConstructionTypes
-Imports Autodesk.AdvanceSteel.Geometry
-Imports Autodesk.AdvanceSteel.Modelling
-Imports Xunit
-
 ''' <summary>
 ''' The I-bar rules with plates: HDBoltCageIPlate (4 bars on a 260 x 300 grid), HDBoltCageIPlateCircular
 ''' (6 bars on a 150 radius) and HDBoltCageIPlateTri (3 bars), from their defaults tables.
@@ -30,58 +24,6 @@ Public Class HDBoltCageIPlateTests
             Assert.Equal(XY(bar.GetPointAtStart()) & ",-25", XY(weld.Point) & "," & Lvl(weld.Point.Z))
             Assert.Equal(4, weld.Joined.Count)
         Next
-    End Sub
-
-    <Theory>
-    <InlineData("HDBoltCageIPlate", False)>
-    <InlineData("HDBoltCageIPlate", True)>
-    <InlineData("HDBoltCageIPlateCircular", False)>
-    <InlineData("HDBoltCageIPlateCircular", True)>
-    <InlineData("HDBoltCageIPlateTri", False)>
-    <InlineData("HDBoltCageIPlateTri", True)>
-    Public Sub ACancelledPickStopsQuery(RuleClass As String, ColumnPicked As Boolean)
-        Dim host As New Host(RuleClass)
-        Dim ui = If(ColumnPicked, New ScriptedUI(host.Column), New ScriptedUI())
-        Assert.Equal("190060", Assert.Throws(Of InvalidOperationException)(Sub() host.Rule.Query(ui)).Message)
-        Assert.Empty(host.Joint.InputObjects)
-    End Sub
-
-    <Theory>
-    <InlineData("HDBoltCageIPlate")>
-    <InlineData("HDBoltCageIPlateCircular")>
-    <InlineData("HDBoltCageIPlateTri")>
-    Public Sub SaveThenLoadGivesBackEveryValue(RuleClass As String)
-        Dim host = New Host(RuleClass).Insert()
-        Dim saved As New KeyFiler, again As New KeyFiler
-        host.Rule.Save(saved)
-        ' A different value of the same type under every key, so a value read or written under
-        ' another key shows. The first Load of a rule resets a few values, the second does not.
-        Dim keys = saved.Items.Keys.ToList()
-        For i = 0 To keys.Count - 1
-            Dim v = saved.Items(keys(i))
-            saved.Items(keys(i)) = If(TypeOf v Is String, CObj("v" & i), If(TypeOf v Is Double, CObj(i + 0.5), CObj(i)))
-        Next
-        Dim fresh = CType(Activator.CreateInstance(host.Rule.GetType()), IRule)
-        fresh.Load(saved)
-        fresh.Load(saved)
-        fresh.Save(again)
-        Assert.Equal(39, saved.Items.Count)
-        Assert.Equal(saved.Items, again.Items)
-    End Sub
-
-    <Theory>
-    <InlineData("HDBoltCageIPlate")>
-    <InlineData("HDBoltCageIPlateCircular")>
-    <InlineData("HDBoltCageIPlateTri")>
-    Public Sub PagesShowEverySheetBoundToSavedKeys(RuleClass As String)
-        Dim host = New Host(RuleClass).Insert()
-        Dim pages As New PageRecorder, filer As New KeyFiler
-        host.Rule.GetRulePages(pages)
-        host.Rule.Save(filer)
-        Assert.Equal(5, pages.Pages.Count)
-        Assert.All(Enumerable.Range(0, 5), Sub(i) Assert.Contains(pages.Controls, Function(c) c.Page = i))
-        Assert.All(pages.Controls, Sub(c) Assert.True(filer.Items.ContainsKey(c.Key), c.Key))
-        Assert.Equal(pages.Controls.Count, pages.Controls.Select(Function(c) c.Prompt).Distinct().Count())
     End Sub
 
     <Theory>

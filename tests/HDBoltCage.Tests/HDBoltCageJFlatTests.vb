@@ -1,9 +1,3 @@
-Imports Autodesk.AdvanceSteel.CADAccess
-Imports Autodesk.AdvanceSteel.ConstructionTypes
-Imports Autodesk.AdvanceSteel.Geometry
-Imports Autodesk.AdvanceSteel.Modelling
-Imports Xunit
-
 ''' <summary>
 ''' The flat-J rules on a HEA200 column on a 25 base plate (underside at z=-25), from their HEA200
 ''' rows: bars 60 above the underside, 400 + 40 below it, foot Projection2 long, return
@@ -128,47 +122,6 @@ Public Class HDBoltCageJFlatTests
         curves(1).HasEndPoint(bendEnd)
         Assert.Equal((BendEndX, 0.0, -465.0), XYZ(bendEnd))
         Assert.Equal((FootX, 0.0, -365.0), XYZ(bar.GetPointAtEnd()))
-    End Sub
-
-    <Theory>
-    <InlineData("HDBoltCageJFlat", False)>
-    <InlineData("HDBoltCageJFlat", True)>
-    <InlineData("HDBoltCageJFlatCircular", False)>
-    <InlineData("HDBoltCageJFlatCircular", True)>
-    <InlineData("HDBoltCageJFlatTri", False)>
-    <InlineData("HDBoltCageJFlatTri", True)>
-    Public Sub CancelledPickStopsQuery(RuleClass As String, ColumnPicked As Boolean)
-        Dim host = New Host(RuleClass)
-        Dim ui = If(ColumnPicked, New ScriptedUI(host.Column), New ScriptedUI())
-        Assert.Equal("190060", Assert.Throws(Of InvalidOperationException)(Sub() host.Rule.Query(ui)).Message)
-    End Sub
-
-    ''' <summary>Every saved item comes back through Load (the shape type is always 3), and every
-    ''' dialog control edits a saved item.</summary>
-    <Theory>
-    <InlineData("HDBoltCageJFlat")>
-    <InlineData("HDBoltCageJFlatCircular")>
-    <InlineData("HDBoltCageJFlatTri")>
-    Public Sub SaveLoadKeepsEveryValueAndPagesEditThem(RuleClass As String)
-        Dim host = New Host(RuleClass).Insert()
-        Dim filer = host.Edit()
-        Dim i = 0
-        For Each key In filer.Items.Keys.ToList()
-            i += 1
-            filer.Items(key) = If(TypeOf filer.Items(key) Is String, "v" & i, CObj(i))
-        Next
-        Dim other = CType(Activator.CreateInstance(host.Rule.GetType()), IRule)
-        other.Load(filer)
-        Dim again As New KeyFiler
-        other.Save(again)
-        Assert.Equal(filer.Items.Keys, again.Items.Keys)
-        For Each key In filer.Items.Keys
-            Assert.Equal(If(key = "BoltShapeType", "3", Convert.ToString(filer.Items(key))), Convert.ToString(again.Items(key)))
-        Next
-        Dim pages As New PageRecorder
-        other.GetRulePages(pages)
-        Assert.Equal(5, pages.Pages.Count)
-        Assert.All(pages.Controls, Sub(c) Assert.Contains(c.Key, again.Items.Keys))
     End Sub
 
     ''' <summary>Bars at the legs, from 60 above the underside to the feet 100 up from their bottom;

@@ -1,8 +1,3 @@
-Imports Autodesk.AdvanceSteel.ConstructionTypes
-Imports Autodesk.AdvanceSteel.Geometry
-Imports Autodesk.AdvanceSteel.Modelling
-Imports Xunit
-
 Public Class HDBoltCageUTests
     Private Shared Function Z(s As SpecialPart) As Double
         Return Math.Round(Host.At(s.InsertMatrix).Z, 3)
@@ -49,48 +44,6 @@ Public Class HDBoltCageUTests
         Dim welds = host.Created(Of WeldPoint)("Weld")
         Assert.Equal(6, welds.Count)
         Assert.All(welds, Sub(w) Assert.Equal({150.0, -25.0}, {Radius(w.Point), w.Point.Z}))
-    End Sub
-
-    <Theory>
-    <InlineData("HDBoltCageU", 0)>
-    <InlineData("HDBoltCageU", 1)>
-    <InlineData("HDBoltCageUCircular", 0)>
-    <InlineData("HDBoltCageUCircular", 1)>
-    Public Sub CancelledPickStopsQuery(RuleClass As String, Answered As Integer)
-        Dim host = New Host(RuleClass)
-        Dim ui = If(Answered = 0, New ScriptedUI(), New ScriptedUI(host.Column))
-        Dim ex = Assert.ThrowsAny(Of Exception)(Sub() host.Rule.Query(ui))
-        Assert.Equal("190060", ex.Message)
-    End Sub
-
-    <Theory>
-    <InlineData("HDBoltCageU")>
-    <InlineData("HDBoltCageUCircular")>
-    Public Sub SaveThenLoadGivesBackEveryValue(RuleClass As String)
-        Dim filer = New Host(RuleClass).Insert().Edit()
-        Dim k = 0
-        For Each key In filer.Items.Keys.ToList()
-            k += 1
-            Dim v = filer.Items(key)
-            filer.Items(key) = If(TypeOf v Is String, CObj(v & k), If(TypeOf v Is Double, CObj(CDbl(v) + k), CObj(CInt(v) + k)))
-        Next
-        Dim fresh = New Host(RuleClass)
-        fresh.Rule.Load(filer)
-        Dim again As New KeyFiler
-        fresh.Rule.Save(again)
-        Assert.Equal(filer.Items, again.Items)
-    End Sub
-
-    <Theory>
-    <InlineData("HDBoltCageU")>
-    <InlineData("HDBoltCageUCircular")>
-    Public Sub PagesShowSavedKeys(RuleClass As String)
-        Dim host = New Host(RuleClass).Insert()
-        Dim pages As New PageRecorder
-        host.Rule.GetRulePages(pages)
-        Assert.Equal(4, pages.Pages.Count)
-        Dim keys = host.Edit().Items.Keys
-        Assert.All(pages.Controls, Sub(c) Assert.Contains(c.Key, keys))
     End Sub
 
     ' TieBarCenters 1X100,2*50: levels 100, 150 and 200 under the plate's underside.

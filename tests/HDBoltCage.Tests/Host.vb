@@ -1,8 +1,3 @@
-Imports Autodesk.AdvanceSteel.CADAccess
-Imports Autodesk.AdvanceSteel.ConstructionTypes
-Imports Autodesk.AdvanceSteel.Geometry
-Imports Autodesk.AdvanceSteel.Modelling
-
 ' Rules keep state in Common.JOINTNAME, so tests run one at a time.
 <Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
 

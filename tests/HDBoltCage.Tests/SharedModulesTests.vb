@@ -1,9 +1,4 @@
-Imports Autodesk.AdvanceSteel.CADAccess
 Imports Autodesk.AdvanceSteel.CADLink
-Imports Autodesk.AdvanceSteel.ConstructionTypes
-Imports Autodesk.AdvanceSteel.Geometry
-Imports Autodesk.AdvanceSteel.Modelling
-Imports Xunit
 
 ''' <summary>
 ''' The shared modules as the rules call them. The cage's origin is the base plate's underside
