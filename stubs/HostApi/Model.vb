@@ -14,13 +14,11 @@ End Namespace
 Namespace Autodesk.AdvanceSteel.CADAccess
     Public Enum eBoolean
         kFalse = 0
-        kTrue = 1
     End Enum
 
     ''' <summary>Base of every model object; WriteToDb registers it in the model database.</summary>
     Public Class FilerObject
         Public Enum eFilletTypes
-            kFillet = 0
             kChamfer = 1
         End Enum
         Public Property Role As String
@@ -58,7 +56,6 @@ Namespace Autodesk.AdvanceSteel.ConstructionTypes
         Inherits CADAccess.FilerObject
         Public Enum eStructuralMember
             kNoStructuralMember = 0
-            kStructuralMember = 1
         End Enum
         Public Property StructuralMember As eStructuralMember
         Public Overridable Function GetModeler(Context As Modeler.BodyContext.eBodyContext) As Modeler.Body
