@@ -172,29 +172,29 @@ Public Module FinaliseObjects
     ''' Anchor bolt bar: the rules raise their own counter after each bar, so RoleIndex is left as is.
     ''' </summary>
     Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As PolyBeam, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
-        Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex)
+        Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex, False)
     End Function
 
     ''' <summary>
     ''' Nut or washer: every point of one stack item shares the index, and CreateNutsWasher raises it.
     ''' </summary>
     Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As SpecialPart, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
-        Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex)
+        Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex, False)
     End Function
 
     ''' <summary>
     ''' Plate: called in loops with one counter, so RoleIndex moves on with each record.
     ''' </summary>
     Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As Plate, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
-        Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex) AndAlso RaiseIndex(RoleIndex)
+        Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex, True)
     End Function
 
     Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As StraightBeam, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
-        Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex) AndAlso RaiseIndex(RoleIndex)
+        Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex, True)
     End Function
 
     Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As BentBeam, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
-        Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex) AndAlso RaiseIndex(RoleIndex)
+        Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex, True)
     End Function
 
     ''' <summary>
@@ -202,19 +202,15 @@ Public Module FinaliseObjects
     ''' </summary>
     Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As WeldPoint, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer, ByVal WeldObjects As FilerObject()) As Boolean
         If Not IsNothing(FinalObject) Then FinalObject.Connect(WeldObjects)
-        Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex) AndAlso RaiseIndex(RoleIndex)
+        Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex, True)
     End Function
 
-    Private Function AppendCreatedObject(ByVal FinalObject As FilerObject, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByVal RoleIndex As Integer) As Boolean
+    Private Function AppendCreatedObject(ByVal FinalObject As FilerObject, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer, ByVal RaiseIndex As Boolean) As Boolean
         If IsNothing(FinalObject) Then Return False
         FinalObject.Role = Role
         FinalObject.WriteToDb()
         arrCOI.Add(New CreatedObjectInformation() With {.CreatedObject = FinalObject, .JointTransferId = Role & "#" & RoleIndex.ToString(), .Attributes = {eObjectsAttribute.e_IsJointPart}})
-        Return True
-    End Function
-
-    Private Function RaiseIndex(ByRef RoleIndex As Integer) As Boolean
-        RoleIndex += 1
+        If RaiseIndex Then RoleIndex += 1
         Return True
     End Function
 
