@@ -57,11 +57,13 @@ Module Program
         If args.Contains("--pages") Then
             Dim pages As New PageRecorder
             rule.GetRulePages(pages)
-            For i = 0 To pages.Pages.Count - 1
-                Console.WriteLine($"page {pages.Pages(i)}")
-                For Each c In pages.Controls.Where(Function(x) x.Page = i)
-                    Console.WriteLine($"  {c.Key,-20} {c.Prompt,-8} {c.Kind}")
-                Next
+            Dim page As Integer = -1
+            For Each c In pages.Controls.OrderBy(Function(x) x.Page)
+                If c.Page <> page Then
+                    page = c.Page
+                    Console.WriteLine($"page {pages.Pages(page)}")
+                End If
+                Console.WriteLine($"  {c.Key,-20} {c.Prompt,-8} {c.Kind}")
             Next
         End If
         Return 0
