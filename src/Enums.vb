@@ -20,7 +20,7 @@ Public Module Enums
         Proj_TOBP = 2
         Proj_TON = 3
         ''' <summary>
-        ''' Bars stop at the base plate and are welded to it, with no fixtures below the plate.
+        ''' Bars stop at the base plate underside and are welded to it.
         ''' </summary>
         eNoBasePlateLowerNutFixing = 4
 
@@ -93,6 +93,18 @@ Public Module Enums
     Public Enum eHDCageSide
         Above = 0
         Below = 1
+    End Enum
+    Public Enum eBarCasings
+        BarCasingNone = 0
+    End Enum
+    Public Enum eWasherPlates
+        WasherPlateNone = 0
+    End Enum
+    Public Enum eIggoreInner
+        eIggoreInnerNONE = 0
+    End Enum
+    Public Enum eNutFixtureType
+        FixtureNone = 0
     End Enum
 
 End Module

@@ -190,7 +190,7 @@ Public Class HDBoltCageJFlatCircular
         m_iBoltConfig = Convert.ToInt32(Filer.ReadItem("BoltConfig"))
         m_iProjectOrigin = Convert.ToInt32(Filer.ReadItem("ProjectionOrigin"))
         m_iBoltShapeType = Convert.ToInt32(Filer.ReadItem("BoltShapeType"))
-        ' This class builds only circular flat-J cages, so any stored shape is forced to J_FlatType.
+        ' This class builds only circular cages, so any stored shape is forced to circular.
         If m_iBoltShapeType <> Enums.eHDCreateType.J_FlatType Then
             m_iBoltShapeType = Enums.eHDCreateType.J_FlatType
         End If
@@ -237,8 +237,8 @@ Public Class HDBoltCageJFlatCircular
         ' Applies only when another joint type was loaded last. Both values are read first and
         ' then overwritten.
         If oldJointName Then 'This line fixes a null reference if the washer plate or the tie bar case has a blank value
-            m_iBarCase = 0
-            m_iWasherPlates = 0
+            m_iBarCase = Enums.eBarCasings.BarCasingNone
+            m_iWasherPlates = Enums.eWasherPlates.WasherPlateNone
         End If
     End Sub
 
@@ -747,27 +747,27 @@ Public Class HDBoltCageJFlatCircular
             m_dCentersDY = 300.00
             m_iCentersNX = 6
             m_iCentersNY = 6
-            m_iIgnoreInner = 0
+            m_iIgnoreInner = Enums.eIggoreInner.eIggoreInnerNONE
 
             m_iTieBarType = Enums.TieBarStyle.NoTieBar
             m_sTieBarProfile = "NZS_Round#@§@#RMS10"
             m_sTieBarCenters = Strings.LoadSpacingDefaultsTBBasedOnUnits()
 
-            m_iWasherPlates = 0
+            m_iWasherPlates = Enums.eWasherPlates.WasherPlateNone
             m_dWasherThickness = 5
             m_dWasherWidth = 100
             m_sWasherPlateCenters = Strings.LoadSpacingDefaultsWBasedOnUnits()
-            m_iWasherPlateFixtureAbove = 0
-            m_iWasherPlateFixtureBelow = 0
-            m_iBarCase = 0
+            m_iWasherPlateFixtureAbove = Enums.eNutFixtureType.FixtureNone
+            m_iWasherPlateFixtureBelow = Enums.eNutFixtureType.FixtureNone
+            m_iBarCase = Enums.eBarCasings.BarCasingNone
             m_sCasingProfile = "AS-NZS CHS - CF C250#@§@#CHS 33.7x4.0"
 
-            m_iPlateFixtureAbove = 0
-            m_iPlateFixtureBelow = 0
+            m_iPlateFixtureAbove = Enums.eNutFixtureType.FixtureNone
+            m_iPlateFixtureBelow = Enums.eNutFixtureType.FixtureNone
 
             m_iLowPlateType = 0
-            m_iLowPlateFixtureAbove = 0
-            m_iLowPlateFixtureBelow = 0
+            m_iLowPlateFixtureAbove = Enums.eNutFixtureType.FixtureNone
+            m_iLowPlateFixtureBelow = Enums.eNutFixtureType.FixtureNone
             m_sLowPlateFixCenters = Strings.LoadSpacingDefaultsWBasedOnUnits()
             AcadToolFunctions.PrintMessage(AstCrtlDb.Instance.readGUI_PRP(190071), True)
         End If

@@ -596,7 +596,7 @@ Public Class HDBoltCageUCircular
                             End If
                         End If
 
-                        ' eNoBasePlateLowerNutFixing welds everything, including the base plate itself, at the
+                        ' ExtSteelTask welds everything, including the base plate itself, at the
                         ' cage origin.
                         If Me.m_iProjectOrigin = eHDProjectionType.eNoBasePlateLowerNutFixing Then 'add base plate to the weld
                             CreatedChildrenObjectIDs.Add(oPlateFo)

@@ -135,7 +135,7 @@ Namespace Autodesk.AdvanceSteel.Geometry
             Return New Vector3d(Y * v.Z - Z * v.Y, Z * v.X - X * v.Z, X * v.Y - Y * v.X)
         End Function
 
-        Public Function DotProduct(v As Vector3d) As Double
+        Friend Function DotProduct(v As Vector3d) As Double
             Return X * v.X + Y * v.Y + Z * v.Z
         End Function
 

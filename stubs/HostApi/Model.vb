@@ -89,7 +89,7 @@ Namespace Autodesk.AdvanceSteel.Modeler
             Dim a As Point3d = Line.StartPoint, b As Point3d = Line.EndPoint
             For Each face In m_Faces
                 Dim n As Vector3d = face(1).Subtract(face(0)).CrossProduct(face(2).Subtract(face(0)))
-                Dim da As Double = Dot(n, a.Subtract(face(0))), db As Double = Dot(n, b.Subtract(face(0)))
+                Dim da As Double = n.DotProduct(a.Subtract(face(0))), db As Double = n.DotProduct(b.Subtract(face(0)))
                 If da = db OrElse Math.Sign(da) = Math.Sign(db) AndAlso da <> 0 Then Continue For
                 Dim t As Double = da / (da - db)
                 Dim p As New Point3d(a.X + (b.X - a.X) * t, a.Y + (b.Y - a.Y) * t, a.Z + (b.Z - a.Z) * t)
@@ -99,16 +99,12 @@ Namespace Autodesk.AdvanceSteel.Modeler
             Return hits.Count > 0
         End Function
 
-        Private Shared Function Dot(U As Vector3d, V As Vector3d) As Double
-            Return U.X * V.X + U.Y * V.Y + U.Z * V.Z
-        End Function
-
         ' The point is inside when it lies on the same side of every edge (convex faces).
         Private Shared Function Inside(Face As Point3d(), N As Vector3d, P As Point3d) As Boolean
             Dim sign As Integer = 0
             For i = 0 To Face.Length - 1
                 Dim e As Vector3d = Face((i + 1) Mod Face.Length).Subtract(Face(i))
-                Dim s As Double = Dot(N, e.CrossProduct(P.Subtract(Face(i))))
+                Dim s As Double = N.DotProduct(e.CrossProduct(P.Subtract(Face(i))))
                 If Math.Abs(s) < 0.000001 Then Continue For
                 If sign = 0 Then sign = Math.Sign(s) Else If Math.Sign(s) <> sign Then Return False
             Next
@@ -159,7 +155,6 @@ Namespace Autodesk.AdvanceSteel.Modelling
         Public Property Note As String
         Public Property NoteUsedForNumbering As Integer
         Public ReadOnly Property ProfName As Profiles.ProfileName
-        Public ReadOnly Property Features As New List(Of CADAccess.FilerObject)
         Protected m_Start As Point3d, m_End As Point3d, m_Up As Vector3d
 
         Protected Sub New(Profile As String, StartPoint As Point3d, EndPoint As Point3d, Up As Vector3d)
@@ -175,7 +170,6 @@ Namespace Autodesk.AdvanceSteel.Modelling
             Return New Point3d(m_End)
         End Function
         Public Sub AddFeature(Feature As CADAccess.FilerObject)
-            Features.Add(Feature)
         End Sub
 
         ''' <summary>The beam's system at its start: X along the beam, Y the up vector.</summary>
@@ -293,38 +287,22 @@ Namespace Autodesk.AdvanceSteel.Modelling
 
     Public Class BeamShortening
         Inherits CADAccess.FilerObject
-        Public Property Point As Point3d
-        Public Property Normal As Vector3d
-        Public Property BeamEnd As Beam.eEnd
         Public Sub [Set](Point As Point3d, Normal As Vector3d, BeamEnd As Beam.eEnd)
-            Me.Point = Point
-            Me.Normal = Normal
-            Me.BeamEnd = BeamEnd
         End Sub
     End Class
 
     Public Class PlateFeatVertFillet
         Inherits CADAccess.FilerObject
         Public Property FilletType As eFilletTypes
-        Public ReadOnly Property Vertex As Short
-        Public ReadOnly Property Length As Double
         Public Sub New(Contour As Short, Vertex As Short, Length As Double)
-            Me.Vertex = Vertex
-            Me.Length = Length
         End Sub
     End Class
 
     Public Class PlateFeatContour
         Inherits CADAccess.FilerObject
-        Public ReadOnly Property Position As Matrix2d
-        Public ReadOnly Property Sizes As Double()
         Public Sub New(Position As Matrix2d, Radius As Double)
-            Me.Position = Position
-            Sizes = {Radius}
         End Sub
         Public Sub New(Position As Matrix2d, Length As Double, Width As Double)
-            Me.Position = Position
-            Sizes = {Length, Width}
         End Sub
     End Class
 
@@ -334,13 +312,11 @@ Namespace Autodesk.AdvanceSteel.Modelling
         Public ReadOnly Property CS As Matrix3d
         Public Property Arranger As Arrangement.Arranger
         Public Property Hole As Contours.Hole
-        Public Property HoleType As Contours.Hole.eHoleType
         Public Sub New(Plate As Plate, CS As Matrix3d)
             Me.Plate = Plate
             Me.CS = CS
         End Sub
         Public Sub SetHoleType(HoleType As Contours.Hole.eHoleType)
-            Me.HoleType = HoleType
         End Sub
     End Class
 

@@ -140,11 +140,9 @@ Namespace Autodesk.AdvanceSteel.Profiles
 End Namespace
 
 Namespace Autodesk.AdvanceSteel.DatabaseServices
-    ''' <summary>The host drawing's markers: circles drawn at a centre.</summary>
+    ''' <summary>The host drawing: markers drawn into it are not kept here.</summary>
     Public Module Drawing
-        Public ReadOnly Property Circles As New List(Of (Center As Autodesk.AutoCAD.Geometry.Point3d, Radius As Double))
         Public Sub AddCircle(Center As Autodesk.AutoCAD.Geometry.Point3d, Radius As Double, Highlight As Boolean)
-            Circles.Add((Center, Radius))
         End Sub
     End Module
 End Namespace

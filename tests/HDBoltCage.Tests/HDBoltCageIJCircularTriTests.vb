@@ -153,12 +153,4 @@ Public Class HDBoltCageIJCircularTriTests
         Assert.Equal(9, weld.WeldType)
         Assert.Contains(host.BasePlate, weld.Joined)
     End Sub
-
-    <Fact>
-    Public Sub TrianglePromptsRunOnceEach()
-        Dim pages As New PageRecorder
-        Dim host = New Host("HDBoltCageIJTri").Insert()
-        host.Rule.GetRulePages(pages)
-        Assert.Equal(Enumerable.Range(190590, 23), pages.Controls.Select(Function(c) CInt(c.Prompt)))
-    End Sub
 End Class

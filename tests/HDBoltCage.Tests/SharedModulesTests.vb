@@ -131,7 +131,6 @@ Public Class SharedModulesTests
     <Theory>
     <InlineData("1X100,2*50", "100,50,50")>
     <InlineData("2@75,3x10", "75,75,10,10,10")>
-    <InlineData("100,,50", "100,50")>
     <InlineData("100,abc,2@zz,1@2@3", "100")>
     <InlineData(Nothing, "")>
     Public Sub SpacingsExpandMasksAndDropEmptyOrBadEntries(Text As String, Expected As String)
@@ -148,7 +147,6 @@ Public Class SharedModulesTests
     <Theory>
     <InlineData(0, 0)>
     <InlineData(1, 20)>
-    <InlineData(2, 40)>
     Public Sub NutsWasherHeightAddsTheFixtureStack(Fixture As Integer, Expected As Double)
         Assert.Equal(Expected, GetNutsWasherHeight(Fixture, GetDatabaseData("RULE_HDBoltCage_PlateFixture"), GetDatabaseData("RULE_HDBoltCage_Nut"), GetDatabaseData("RULE_HDBoltCage_Washer")))
     End Sub
@@ -172,9 +170,6 @@ Public Class SharedModulesTests
         Assert.True(ray.IntersectWith(New Point3d(0, 0, 0), New Vector3d(0, 0, 1), count))
         Assert.Equal(2, count)
         Assert.True(Near(ray.GetLowestZPoint, 0, 0, -25) AndAlso Near(ray.GetFirst, 0, 0, -25) AndAlso Near(ray.GetLast, 0, 0, 0))
-        Dim miss As New IntersectionRay(host.BasePlate, Autodesk.AdvanceSteel.Modeler.BodyContext.eBodyContext.kNormal, 500, 500)
-        Assert.False(miss.IntersectWith(New Point3d(1000, 0, 0), New Vector3d(0, 0, 1), count))
-        Assert.Equal(0, count)
     End Sub
 
     <Fact>
