@@ -1,8 +1,4 @@
 Public Class HDBoltCageIJCircularTriTests
-    Private Shared Function Radial(P As Point3d) As Double
-        Return Math.Round(Math.Sqrt(P.X * P.X + P.Y * P.Y), 1)
-    End Function
-
     <Fact>
     Public Sub CircularInsertAndBuildPutsSixIBarsOnTheCircle()
         Dim host = New Host("HDBoltCageIJCircular").Insert()
@@ -10,7 +6,7 @@ Public Class HDBoltCageIJCircularTriTests
         Dim bars = host.Created(Of PolyBeam)("Anchor_Bolt")
         Assert.Equal(6, bars.Count)
         For Each bar In bars
-            Assert.Equal(150, Radial(bar.GetPointAtStart()))
+            Assert.Equal(150, Host.Radial(bar.GetPointAtStart()))
             Assert.Equal(35, bar.GetPointAtStart().Z, 3)
             Assert.Equal(-465, bar.GetPointAtEnd().Z, 3)
         Next
@@ -39,7 +35,7 @@ Public Class HDBoltCageIJCircularTriTests
         host.Edit("BoltShapeType=2", "IgnoreInner=" & IgnoreInner)
         host.Build()
         For Each bar In host.Created(Of PolyBeam)("Anchor_Bolt")
-            Assert.Equal(HookEnd, Radial(bar.GetPointAtEnd()))
+            Assert.Equal(HookEnd, Host.Radial(bar.GetPointAtEnd()))
         Next
     End Sub
 
@@ -68,7 +64,7 @@ Public Class HDBoltCageIJCircularTriTests
         Dim bars = host.Created(Of Beam)("ReinforBeam")
         Assert.Equal(Count, bars.Count)
         Assert.Equal({-125.0, -175.0, -225.0}, bars.Select(Function(b) b.GetPointAtStart().Z).Distinct())
-        Assert.Equal(StartRadius, Radial(bars(0).GetPointAtStart()))
+        Assert.Equal(StartRadius, Host.Radial(bars(0).GetPointAtStart()))
         Assert.Equal(6 + 18 + Count, host.Created(Of WeldPoint)("Weld").Single().Joined.Count)
     End Sub
 

@@ -3,10 +3,6 @@ Public Class HDBoltCageUTests
         Return Math.Round(Host.At(s.InsertMatrix).Z, 3)
     End Function
 
-    Private Shared Function Radius(p As Point3d) As Double
-        Return Math.Round(Math.Sqrt(p.X * p.X + p.Y * p.Y), 1)
-    End Function
-
     <Fact>
     Public Sub UInsertAndBuildHangsTwoUBarsAcrossThePlate()
         Dim host = New Host("HDBoltCageU").Insert()
@@ -35,7 +31,7 @@ Public Class HDBoltCageUTests
         Dim bars = host.Created(Of PolyBeam)("Anchor_Bolt")
         Assert.Equal(6, bars.Count)
         For Each bar In bars
-            Assert.Equal({210.0, 90.0}, {Radius(bar.GetPointAtStart()), Radius(bar.GetPointAtEnd())})
+            Assert.Equal({210.0, 90.0}, {Host.Radial(bar.GetPointAtStart()), Host.Radial(bar.GetPointAtEnd())})
             Assert.Equal(35, bar.GetPointAtStart().Z, 3)
         Next
         Dim nuts = host.Created(Of SpecialPart)("Nut")
@@ -43,7 +39,7 @@ Public Class HDBoltCageUTests
         Assert.Equal(12, nuts.Where(Function(n) Z(n) = -25).Count())
         Dim welds = host.Created(Of WeldPoint)("Weld")
         Assert.Equal(6, welds.Count)
-        Assert.All(welds, Sub(w) Assert.Equal({150.0, -25.0}, {Radius(w.Point), w.Point.Z}))
+        Assert.All(welds, Sub(w) Assert.Equal({150.0, -25.0}, {Host.Radial(w.Point), w.Point.Z}))
     End Sub
 
     ' TieBarCenters 1X100,2*50: levels 100, 150 and 200 under the plate's underside.
@@ -77,7 +73,7 @@ Public Class HDBoltCageUTests
         Dim ties = host.Created(Of Beam)("ReinforBeam")
         Assert.Equal(Count, ties.Count)
         Assert.All(ties, Sub(t) Assert.Equal(-125, t.GetPointAtStart().Z, 3))
-        Assert.Equal(StartRadius, Radius(ties(0).GetPointAtStart()))
+        Assert.Equal(StartRadius, Host.Radial(ties(0).GetPointAtStart()))
         Assert.Single(host.Created(Of WeldPoint)("Weld"))
     End Sub
 
@@ -89,7 +85,7 @@ Public Class HDBoltCageUTests
         host.Build()
         ' Legs 60 either side of the centre at 150, across the radius.
         For Each bar In host.Created(Of PolyBeam)("Anchor_Bolt")
-            Assert.Equal({161.6, 161.6}, {Radius(bar.GetPointAtStart()), Radius(bar.GetPointAtEnd())})
+            Assert.Equal({161.6, 161.6}, {Host.Radial(bar.GetPointAtStart()), Host.Radial(bar.GetPointAtEnd())})
         Next
     End Sub
 

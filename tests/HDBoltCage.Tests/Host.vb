@@ -52,6 +52,11 @@ Public Class Host
         Return o
     End Function
 
+    ''' <summary>A point's distance from the column axis, to 0.1.</summary>
+    Public Shared Function Radial(P As Point3d) As Double
+        Return Math.Round(Math.Sqrt(P.X * P.X + P.Y * P.Y), 1)
+    End Function
+
     ''' <summary>The created objects whose identifier starts with Role and a #.</summary>
     Public Function Created(Of T)(Role As String) As List(Of T)
         Return Joint.CreatedObjects.Where(Function(c) c.JointTransferId.StartsWith(Role & "#")).Select(Function(c) CType(CObj(c.CreatedObject), T)).ToList()
