@@ -305,7 +305,7 @@ Public Class HDBoltCageIJTri
                 Dim filerObjBM As FilerObject = GetObjects.ElementAt(0)
                 Dim filerObjPL As FilerObject = GetObjects.ElementAt(1)
                 If Not IsNothing(filerObjBM) AndAlso Not IsNothing(filerObjPL) Then
-                    ' First throws if no row has Key = m_iBoltConfig. The Catch below swallows
+                    ' First throws if no row has Key = m_iBoltConfig. The Catch below reports
                     ' it, so nothing is created for this joint.
                     Dim MyRowBolts As DataRow = (From myRow In Common.GetDatabaseData("RULE_HDBoltCage_BoltConfig") Where myRow.Field(Of Integer)("Key") = m_iBoltConfig Select myRow).First
                     Dim NutData As DataTable = Common.GetDatabaseData("RULE_HDBoltCage_Nut")
@@ -600,6 +600,7 @@ Public Class HDBoltCageIJTri
                 End If
             End If
         Catch ex As Exception
+            AcadToolFunctions.PrintMessage("Error/Exception Create Objects - " & ex.Message, True)
         End Try
         ' Always called, so a failed or partial build replaces the joint's previous parts with
         ' what was recorded.

@@ -789,6 +789,7 @@ Public Class HDBoltCageIJ
 
 
         Catch ex As Exception
+            AcadToolFunctions.PrintMessage("Error/Exception Create Objects - " & ex.Message, True)
         End Try
         ' This runs after the Try even when an exception was caught. The joint gets every part
         ' collected up to that point, or an empty list.

@@ -1031,6 +1031,7 @@ Public Class HDBoltCageIJCircular
             End If
 
         Catch ex As Exception
+            AcadToolFunctions.PrintMessage("Error/Exception Create Objects - " & ex.Message, True)
 
         End Try
 

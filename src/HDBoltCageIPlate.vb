@@ -694,6 +694,7 @@ Public Class HDBoltCageIPlate
 
 
 	  Catch ex As Exception
+		AcadToolFunctions.PrintMessage("Error/Exception Create Objects - " & ex.Message, True)
 	End Try
 	  ' This runs after the Try block even when creation stopped partway, so the joint keeps every
 	  ' part recorded in allObjectsCoverXInfoList up to that point. When the inputs are not

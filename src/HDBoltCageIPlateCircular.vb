@@ -613,6 +613,7 @@ Public Class HDBoltCageIPlateCircular
                 End If
             End If
         Catch ex As Exception
+            AcadToolFunctions.PrintMessage("Error/Exception Create Objects - " & ex.Message, True)
         End Try
 
 

@@ -282,7 +282,7 @@ Public Class HDBoltCageIPlateTri
 
     ''' <summary>
     ''' Builds the cage from the two stored inputs, element 0 as the column and element 1 as the
-    ''' base plate. Every failure inside the Try is swallowed, leaving the objects made so far.
+    ''' base plate. A failure inside the Try is reported, leaving the objects made so far.
     ''' </summary>
     Public Sub CreateObjects() Implements IRule.CreateObjects
 
@@ -310,7 +310,7 @@ Public Class HDBoltCageIPlateTri
                                                                                 Where myRow.Field(Of Integer)("Key") = m_iBoltConfig
                                                                                 Select myRow
                     ' First() throws InvalidOperationException when no row has Key =
-                    ' m_iBoltConfig. The outer Catch swallows it and nothing is built.
+                    ' m_iBoltConfig. The outer Catch reports it and nothing is built.
                     Dim BoltPropertiesRow As DataRow = BoltProperties.First()
                     Dim NDT As DataTable = Common.GetDatabaseData("RULE_HDBoltCage_Nut")
                     Dim WDT As DataTable = Common.GetDatabaseData("RULE_HDBoltCage_Washer")
@@ -691,6 +691,7 @@ Public Class HDBoltCageIPlateTri
             End If
 
         Catch ex As Exception
+            AcadToolFunctions.PrintMessage("Error/Exception Create Objects - " & ex.Message, True)
 
         End Try
         ' This runs even after an exception in the Try block, so whatever was already added to

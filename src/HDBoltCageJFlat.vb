@@ -660,6 +660,7 @@ Public Class HDBoltCageJFlat
             End If
 
         Catch ex As Exception
+            AcadToolFunctions.PrintMessage("Error/Exception Create Objects - " & ex.Message, True)
             'Continue processing after the catch
         End Try
 

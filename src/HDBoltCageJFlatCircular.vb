@@ -297,8 +297,8 @@ Public Class HDBoltCageJFlatCircular
         ' Collects every created object for SetCreatedObjects at the end.
         Dim nCreated As New List(Of CreatedObjectInformation)
 
-        ' Any exception below is swallowed, so whatever was already added to nCreated still
-        ' reaches SetCreatedObjects. Creation can stop part way without an error shown.
+        ' Any exception below is reported, and whatever was already added to nCreated still
+        ' reaches SetCreatedObjects.
         Try
             If InputObjects.Count = 2 Then
                 Dim oFrame As CADAccess.FilerObject = InputObjects.ElementAt(0)
@@ -629,6 +629,7 @@ Public Class HDBoltCageJFlatCircular
             End If
 
         Catch ex As Exception
+            AcadToolFunctions.PrintMessage("Error/Exception Create Objects - " & ex.Message, True)
         End Try
 
 

@@ -695,6 +695,7 @@ Public Class HDBoltCageJFlatTri
                 End If
             End If
         Catch ex As Exception
+            AcadToolFunctions.PrintMessage("Error/Exception Create Objects - " & ex.Message, True)
         End Try
 
         'set created objects to host joint -- used to erase objects when rule joint is erased

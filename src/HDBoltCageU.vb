@@ -253,7 +253,7 @@ Public Class HDBoltCageU
         Dim createdObjects As New List(Of CreatedObjectInformation)
 
 
-        ' Any exception inside, including First finding no row, ends creation silently; objects
+        ' Any exception inside, including First finding no row, ends creation with a message; objects
         ' gathered so far are still handed to the joint below.
         Try
             If inputList.Count = 2 Then
@@ -483,6 +483,7 @@ Public Class HDBoltCageU
             End If
 
         Catch ex As Exception
+            AcadToolFunctions.PrintMessage("Error/Exception Create Objects - " & ex.Message, True)
         End Try
 
         ' Called even after an exception or a missed intersection, so the joint always receives

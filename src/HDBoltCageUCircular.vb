@@ -306,7 +306,7 @@ Public Class HDBoltCageUCircular
         ' exception cut the build short.
         Dim CreatedADSParts As New List(Of CreatedObjectInformation)
 
-        ' Every exception below is swallowed. The parts gathered up to that point are still handed
+        ' Every exception below is reported. The parts gathered up to that point are still handed
         ' to the joint afterwards.
         Try
             ' Exactly two inputs are expected, in the order Query stored them: column first, then
@@ -318,7 +318,7 @@ Public Class HDBoltCageUCircular
                 If Not (oBeamFO Is Nothing) AndAlso Not (oPlateFo Is Nothing) Then
 
                     ' First throws when no row has Key = m_iBoltConfig. The catch below then
-                    ' swallows the error, and the joint receives only the parts made so far, which
+                    ' reports the error, and the joint receives only the parts made so far, which
                     ' is none at this point.
                     Dim rowHDBoltConfig As DataRow = Common.GetDatabaseData("RULE_HDBoltCage_BoltConfig").AsEnumerable.Where(Function(myRow) myRow.Field(Of Integer)("Key") = Me.m_iBoltConfig).Select(Function(myRow) myRow).First 'bolt table as specified
                     Dim datNuts As DataTable = Common.GetDatabaseData("RULE_HDBoltCage_Nut")
@@ -620,6 +620,7 @@ Public Class HDBoltCageUCircular
                 End If
             End If
         Catch ex As Exception
+            AcadToolFunctions.PrintMessage("Error/Exception Create Objects - " & ex.Message, True)
 
         End Try
         ' This runs after the Try in every case and hands the joint whatever was gathered.

@@ -1,3 +1,5 @@
+Imports System.IO
+
 ''' <summary>What every rule owes the host: a cancelled pick stops the insert with the rule's message,
 ''' Save and Load keep every value under its key, and each page control edits a saved key.</summary>
 Public Class RuleDialogTests
@@ -35,6 +37,21 @@ Public Class RuleDialogTests
         Dim again As New KeyFiler
         fresh.Save(again)
         Assert.Equal(saved.Items, again.Items)
+    End Sub
+
+    <Theory>
+    <MemberData(NameOf(Rules))>
+    Public Sub AFailedBuildSaysSo(RuleClass As String, Pages As Integer)
+        Dim host = New Host(RuleClass).Insert()
+        host.Edit("BoltConfig=99")
+        Dim printed As New StringWriter
+        Console.SetOut(printed)
+        Try
+            host.Build()
+        Finally
+            Console.SetOut(New StreamWriter(Console.OpenStandardOutput()) With {.AutoFlush = True})
+        End Try
+        Assert.StartsWith("Error/Exception Create Objects - ", printed.ToString())
     End Sub
 
     <Theory>
