@@ -172,11 +172,9 @@ Public Class HDBoltCageIJTri
     End Sub
 
     Public Sub Load(ByVal Filer As Autodesk.AdvanceSteel.ConstructionTypes.IFiler) Implements IRule.Load
-        ' Must be computed before the next line overwrites Common.JOINTNAME. It is True only
-        ' when the last rule to load in this session was not this one.
-        Dim zeroOutMissingDBTypes As Boolean = (Common.JOINTNAME <> "HDBoltCageIJTri")
         Common.JOINTNAME = "HDBoltCageIJTri"
-        Filer.ReadVersion()
+        ' True only for data saved before version 1.
+        Dim zeroOutMissingDBTypes As Boolean = (Filer.ReadVersion() < 1)
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
         m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))
         m_iInsertPlane = Convert.ToInt32(Filer.ReadItem("InsertPlane"))
@@ -224,7 +222,7 @@ Public Class HDBoltCageIJTri
         m_iLowPlateFixtureBelow = Convert.ToInt32(Filer.ReadItem("LowPlateFixBelow"))
         m_sLowPlateFixCenters = DirectCast(Filer.ReadItem("LowPlateCenters"), String)
 
-        ' When another rule loaded last, these fields are forced back. Bar casing and washer
+        ' For data saved before version 1, these fields are forced back. Bar casing and washer
         ' plates are turned off, the grid is reset to 2 x 2, tie bar type 4 becomes 3 and
         ' arranger -1 becomes 0, whatever the joint had saved.
         If zeroOutMissingDBTypes Then

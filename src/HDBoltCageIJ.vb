@@ -214,13 +214,10 @@ Public Class HDBoltCageIJ
 #End Region
 #Region "Load"
     Public Sub Load(ByVal Filer As IFiler) Implements IRule.Load
-        ' Common.JOINTNAME is compared before it is overwritten. The first Load after it held any
-        ' other value counts as an old rule. Later loads in the same session see "HDBoltCageIJ"
-        ' and keep their saved values.
-        Dim bOldRule As Boolean = Common.JOINTNAME <> "HDBoltCageIJ"
         Common.JOINTNAME = "HDBoltCageIJ"
 
-        Filer.ReadVersion()
+        ' Data saved before version 1 counts as an old rule; newer data keeps its saved values.
+        Dim bOldRule As Boolean = Filer.ReadVersion() < 1
 
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
         m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))

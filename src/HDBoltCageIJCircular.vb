@@ -371,13 +371,11 @@ Public Class HDBoltCageIJCircular
 
     Public Sub Load(ByVal Filer As ConstructionTypes.IFiler) Implements ConstructionTypes.IRule.Load
 
-        ' The joint name is shared state. The first Load after another joint type set it is
-        ' treated as seeding, and that run clears bar casing and washer plates and raises the bolt
-        ' count.
-        Dim isSeeding As Boolean = Not Common.JOINTNAME = "HDBoltCageIJCircular"
         Common.JOINTNAME = "HDBoltCageIJCircular"
 
-        Filer.ReadVersion()
+        ' Data saved before version 1 is treated as seeding, and that run clears bar casing and
+        ' washer plates and raises the bolt count.
+        Dim isSeeding As Boolean = Filer.ReadVersion() < 1
 
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
         m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))

@@ -170,17 +170,13 @@ Public Class HDBoltCageIPlate
 	''' <param name="Filer"></param>
 	Public Sub Load(Filer As Autodesk.AdvanceSteel.ConstructionTypes.IFiler) Implements IRule.Load
 		Dim bVersionChanged As Boolean = False
-		If Common.JOINTNAME <> "HDBoltCageIPlate" Then
-			bVersionChanged = True
-		End If
-		' This is set after the comparison above, so a second Load of this same rule does not
-		' reset the values again.
 		Common.JOINTNAME = "HDBoltCageIPlate"
 
 
 		Dim retVersion As Integer = 0
 		' The version is read before any item, matching the order Save writes it in.
 		retVersion = Filer.ReadVersion()
+		bVersionChanged = (retVersion < 1)
 		m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
     m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))
     
@@ -223,7 +219,7 @@ Public Class HDBoltCageIPlate
     m_iLowPlateFixtureBelow = Convert.ToInt32(Filer.ReadItem("LowPlateFixBelow"))
     m_sLowPlateFixCenters = DirectCast(Filer.ReadItem("LowPlateCenters"), String)
 
-    ' The reset runs only on the first Load after Common.JOINTNAME held another rule's name. It
+    ' The reset runs only for data saved before version 1. It
     ' overrides the values just read from the filer: shape 1, arranger 0, low plate 0, and tie bar
     ' type 4 becomes 3.
     If bVersionChanged = True Then

@@ -158,15 +158,12 @@ Public Class HDBoltCageIPlateCircular
     ''' </summary>
     Public Sub Load(ByVal Filer As Autodesk.AdvanceSteel.ConstructionTypes.IFiler) Implements Autodesk.AdvanceSteel.ConstructionTypes.IRule.Load
         Dim iForceInitiateBecauseNotStoredinJobFile = False
-        ' Common.JOINTNAME is shared across rules. When another rule set it last, a few selections
-        ' are forced after reading so the dialog shows the right parameters.
-        If Common.JOINTNAME = "HDBoltCageIPlateCircular" Then
-        Else
-            Common.JOINTNAME = "HDBoltCageIPlateCircular"
-            iForceInitiateBecauseNotStoredinJobFile = True
-        End If
+        Common.JOINTNAME = "HDBoltCageIPlateCircular"
         'always load the version first - to know what you load
         Dim version = Filer.ReadVersion()
+        ' Data saved before version 1 does not store a few selections, so they are forced after
+        ' reading and the dialog shows the right parameters.
+        iForceInitiateBecauseNotStoredinJobFile = (version < 1)
         'now read your data - but remember to only load data you define in the .xu file
         'anything inherited from a base rule is load by that same base rule
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))

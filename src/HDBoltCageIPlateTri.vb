@@ -152,12 +152,10 @@ Public Class HDBoltCageIPlateTri
     End Sub
 
     Public Sub Load(Filer As Autodesk.AdvanceSteel.ConstructionTypes.IFiler) Implements IRule.Load
-        ' Common.JOINTNAME is shared state. When the last joint loaded was a different rule,
-        ' bIsJointAltered is True and the block after the reads overrides several loaded
-        ' settings.
-        Dim bIsJointAltered As Boolean = If(Common.JOINTNAME <> "HDBoltCageIPlateTri", True, False)
         Common.JOINTNAME = "HDBoltCageIPlateTri"
 
+        ' For data saved before version 1, the block after the reads overrides several loaded
+        ' settings.
         Dim ver As Integer = Filer.ReadVersion()
 
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
@@ -203,7 +201,7 @@ Public Class HDBoltCageIPlateTri
         m_sLowPlateFixCenters = DirectCast(Filer.ReadItem("LowPlateCenters"), String)
 
         'Upgrade
-        If bIsJointAltered = True Then
+        If ver < 1 Then
             m_iBoltShapeType = 1 'Gap Cage
             m_iBarCase = 0
             m_iWasherPlates = 1

@@ -151,11 +151,10 @@ Public Class HDBoltCageJFlat
     End Sub
 
     Public Sub Load(ByVal Filer As IFiler) Implements IRule.Load
-        Dim bFullUpgrade As Boolean = (Common.JOINTNAME <> "HDBoltCageJFlat")
         Common.JOINTNAME = "HDBoltCageJFlat"
-        ' The version is read but never checked. Every key is read the same way whatever version
-        ' was written.
-        Filer.ReadVersion()
+        ' Every key is read the same way whatever version was written; data saved before version
+        ' 1 is upgraded at the end.
+        Dim bFullUpgrade As Boolean = (Filer.ReadVersion() < 1)
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
         m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))
         m_iInsertPlane = Convert.ToInt32(Filer.ReadItem("InsertPlane"))

@@ -175,14 +175,12 @@ Public Class HDBoltCageJFlatCircular
     End Sub
 
     ''' <summary>
-    ''' Common.JOINTNAME is shared, so oldJointName must be read before it is overwritten. It is
-    ''' True whenever this joint type was not the last one loaded.
+    ''' oldJointName is True for data saved before version 1.
     ''' </summary>
     Public Sub Load(Filer As ConstructionTypes.IFiler) Implements ConstructionTypes.IRule.Load
         ' Issue 145406 -- This is a hack
-        Dim oldJointName As Boolean = (Common.JOINTNAME <> "HDBoltCageJFlatCircular")
         Common.JOINTNAME = "HDBoltCageJFlatCircular"
-        Filer.ReadVersion()
+        Dim oldJointName As Boolean = (Filer.ReadVersion() < 1)
 
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
         m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))
@@ -234,7 +232,7 @@ Public Class HDBoltCageJFlatCircular
         m_iLowPlateFixtureAbove = Convert.ToInt32(Filer.ReadItem("LowPlateFixAbove"))
         m_iLowPlateFixtureBelow = Convert.ToInt32(Filer.ReadItem("LowPlateFixBelow"))
         m_sLowPlateFixCenters = DirectCast(Filer.ReadItem("LowPlateCenters"), String)
-        ' Applies only when another joint type was loaded last. Both values are read first and
+        ' Applies only to data saved before version 1. Both values are read first and
         ' then overwritten.
         If oldJointName Then 'This line fixes a null reference if the washer plate or the tie bar case has a blank value
             m_iBarCase = Enums.eBarCasings.BarCasingNone

@@ -175,15 +175,12 @@ Public Class HDBoltCageJFlatTri
 
 #Region "Loaded"
     Public Sub Load(ByVal Filer As Autodesk.AdvanceSteel.ConstructionTypes.IFiler) Implements Autodesk.AdvanceSteel.ConstructionTypes.IRule.Load
-        ' Common.JOINTNAME is shared state. When the last joint loaded was a different rule,
-        ' the values read below are normalised for this triangular cage by the isNewRule
-        ' block.
-        Dim isNewRule As Boolean = Common.JOINTNAME <> "HDBoltCageJFlatTri"
         Common.JOINTNAME = "HDBoltCageJFlatTri"
 
-        ' The version is read but not checked. Every key below must exist in the saved data
-        ' under the same name Save wrote.
-        Filer.ReadVersion()
+        ' Every key below must exist in the saved data under the same name Save wrote. For data
+        ' saved before version 1, the values read below are normalised for this triangular cage
+        ' by the isNewRule block.
+        Dim isNewRule As Boolean = Filer.ReadVersion() < 1
         'read all data here' 
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
         m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))
@@ -237,7 +234,7 @@ Public Class HDBoltCageJFlatTri
         m_iLowPlateFixtureBelow = Convert.ToInt32(Filer.ReadItem("LowPlateFixBelow"))
         m_sLowPlateFixCenters = DirectCast(Filer.ReadItem("LowPlateCenters"), String)
 
-        ' Normalised only when switching from another rule: no casing and no washer plates, a
+        ' Normalised only for data saved before version 1: no casing and no washer plates, a
         ' 2 x 2 centre count, tie bar type 4 mapped to 3, and bolt arranger -1 mapped to 0.
         If isNewRule Then
             m_iBarCase = 0

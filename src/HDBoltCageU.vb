@@ -134,12 +134,10 @@ Public Class HDBoltCageU
 
     Public Sub Load(ByVal Filer As IFiler) Implements IRule.Load
 
-        ' Common.JOINTNAME is shared with other rules, so it is compared before being overwritten;
-        ' bNewRule is True when the last joint loaded was a different rule.
-        Dim bNewRule As Boolean = (Common.JOINTNAME <> "HDBoltCageU")
         Common.JOINTNAME = "HDBoltCageU"
 
-        Filer.ReadVersion()
+        ' bNewRule is True for data saved before version 1, which the block at the end upgrades.
+        Dim bNewRule As Boolean = (Filer.ReadVersion() < 1)
 
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
         m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))
@@ -180,7 +178,7 @@ Public Class HDBoltCageU
         m_iLowPlateFixtureAbove = Convert.ToInt32(Filer.ReadItem("LowPlateFixAbove"))
         m_iLowPlateFixtureBelow = Convert.ToInt32(Filer.ReadItem("LowPlateFixBelow"))
         m_sLowPlateFixCenters = DirectCast(Filer.ReadItem("LowPlateCenters"), String)
-        ' After a load under a different rule name, the options that have no dialog control are
+        ' For data saved before version 1, the options that have no dialog control are
         ' forced off, and tie bar type 4, which CreateObjects has no case for, becomes 3.
         If bNewRule Then
             m_iBoltShapeType = 0

@@ -173,13 +173,10 @@ Public Class HDBoltCageUCircular
     ''' <param name="Filer">The filer where our properties has been written</param>
     Public Sub Load(ByVal Filer As Autodesk.AdvanceSteel.ConstructionTypes.IFiler) Implements Autodesk.AdvanceSteel.ConstructionTypes.IRule.Load
 
-        ' True only when the shared Common.JOINTNAME last named a different rule. It must be read
-        ' before the next line overwrites it, or the reset at the end of Load would never run.
-        Dim bSwitchActiveJoint As Boolean = If(Common.JOINTNAME <> "HDBoltCageUCircular", True, False)
-        ' Claiming the shared name means later Loads of this same rule keep their saved values.
         Common.JOINTNAME = "HDBoltCageUCircular"
 
-        Filer.ReadVersion()
+        ' True only for data saved before version 1; the reset at the end of Load upgrades it.
+        Dim bSwitchActiveJoint As Boolean = If(Filer.ReadVersion() < 1, True, False)
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
         m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))
         m_iInsertPlane = Convert.ToInt32(Filer.ReadItem("InsertPlane"))
@@ -232,8 +229,8 @@ Public Class HDBoltCageUCircular
 
         'if something was load from old versions, reset defaults
         If bSwitchActiveJoint Then
-            ' This reset runs only on a switch from another rule, so in that case the values just
-            ' read for these fields are thrown away.
+            ' This reset runs only for old data, so in that case the values just read for these
+            ' fields are thrown away.
             m_iBoltShapeType = eHDCreateType.U_Type
             m_iIgnoreInner = 0 ' False
             m_iBoltArranger = 0 '0=auto, 1 = vertices

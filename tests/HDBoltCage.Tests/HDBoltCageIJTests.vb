@@ -66,12 +66,13 @@ Public Class HDBoltCageIJTests
     Public Sub LoadingAnOldRuleSwitchesOffCasingAndWasherPlates()
         Dim host = New Host("HDBoltCageIJ").Insert()
         HDBoltCage.Common.JOINTNAME = "HDBoltCageU"
-        host.Edit("BarCase=1", "WasherPlates=1", "TieBarType=4")
+        Dim old = host.Edit("BarCase=1", "WasherPlates=1", "TieBarType=4")
+        ' Data saved at version 1 keeps its values, whichever rule loaded last.
+        Assert.Equal("1", host.Edit().Items("BarCase").ToString())
+        old.Version = 0
+        host.Rule.Load(old)
         Dim saved = host.Edit()
         Assert.Equal({"0", "0", "3"}, {saved.Items("BarCase").ToString(), saved.Items("WasherPlates").ToString(), saved.Items("TieBarType").ToString()})
-        ' Later loads in the same session keep what was saved.
-        host.Edit("BarCase=1")
-        Assert.Equal("1", host.Edit().Items("BarCase").ToString())
     End Sub
 
     ''' <summary>Types 1 and 2 make straight bars at each level, type 3 one bent loop per level.</summary>

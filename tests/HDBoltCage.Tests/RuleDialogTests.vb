@@ -30,9 +30,9 @@ Public Class RuleDialogTests
             Dim v = saved.Items(keys(i))
             saved.Items(keys(i)) = If(TypeOf v Is String, CObj("v" & i), If(TypeOf v Is Double, CObj(i + 0.5), CObj(i)))
         Next
-        ' The first Load of a rule resets a few values as for an old rule; the second keeps them.
+        ' The first Load of a session keeps them too: the data was saved at version 1.
+        HDBoltCage.Common.JOINTNAME = Nothing
         Dim fresh = New Host(RuleClass).Rule
-        fresh.Load(saved)
         fresh.Load(saved)
         Dim again As New KeyFiler
         fresh.Save(again)
