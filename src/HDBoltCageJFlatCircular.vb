@@ -538,14 +538,15 @@ Public Class HDBoltCageJFlatCircular
                                                 ' point of every run is also gathered into row i for
                                                 ' a second set of plates (flag 0). For example, 12
                                                 ' points with NY = 6 give 2 run plates, then 6 row
-                                                ' plates of 2 points each. The point count must be a
-                                                ' multiple of CentersNY, or GetRange throws.
+                                                ' plates of 2 points each. A last run shorter than
+                                                ' CentersNY takes the points left, and a row of one
+                                                ' point gets no plate.
                                                 Dim nCountRowList(m_iCentersNY - 1) As List(Of Point3d)
                                                 For i = 0 To m_iCentersNY - 1
                                                     nCountRowList(i) = New List(Of Point3d)
                                                 Next
                                                 For n As Integer = 0 To points.Count - 1 Step m_iCentersNY
-                                                    oHoleData.DrillPoints = points.GetRange(n, m_iCentersNY)
+                                                    oHoleData.DrillPoints = points.GetRange(n, Math.Min(m_iCentersNY, points.Count - n))
                                                     Create.CreateRefPlateBetweenPoints(nCreated, Convert.ToDouble(oLowPlateTable("Thickness")), Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector),
                                                                                        dSizeX, dSizeY, 1, oHoleData, oCreationParts, nWeldPos)
                                                     For rowCount As Integer = 0 To oHoleData.DrillPoints.Count - 1
@@ -555,8 +556,10 @@ Public Class HDBoltCageJFlatCircular
 
                                                 For y As Integer = 0 To nCountRowList.Count - 1
                                                     oHoleData.DrillPoints = nCountRowList(y)
-                                                    Create.CreateRefPlateBetweenPoints(nCreated, Convert.ToDouble(oLowPlateTable("Thickness")), Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector),
-                                                                                       dSizeX, dSizeY, 0, oHoleData, oCreationParts, nWeldPos)
+                                                    If oHoleData.DrillPoints.Count > 1 Then
+                                                        Create.CreateRefPlateBetweenPoints(nCreated, Convert.ToDouble(oLowPlateTable("Thickness")), Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector),
+                                                                                           dSizeX, dSizeY, 0, oHoleData, oCreationParts, nWeldPos)
+                                                    End If
                                                 Next
                                                 ' Tower plates offset nuts both above and below by
                                                 ' the plate thickness.

@@ -541,13 +541,12 @@ Public Class HDBoltCageUCircular
                                                     oPointLists(Counter) = New List(Of Point3d)
                                                 Next
 
-                                                ' m_iCentersNY must be at least 1 and must divide
-                                                ' the point count, or GetRange throws. For example,
-                                                ' 12 points with 6 per group give groups 0-5 and
-                                                ' 6-11.
+                                                ' m_iCentersNY must be at least 1. For example, 12
+                                                ' points with 6 per group give groups 0-5 and 6-11;
+                                                ' 8 points give 0-5 and a last group 6-7.
                                                 For iStep As Integer = 0 To vUniqueLayerPoints.Count - 1 Step m_iCentersNY 'Circular group size = m_iCentersNY, Rectangular Group size = m_iCentersNy -1
 
-                                                    holeDetail.DrillPoints = vUniqueLayerPoints.GetRange(iStep, m_iCentersNY)
+                                                    holeDetail.DrillPoints = vUniqueLayerPoints.GetRange(iStep, Math.Min(m_iCentersNY, vUniqueLayerPoints.Count - iStep))
                                                     ' Flag 1 lays bars along each group; the second pass
                                                     ' uses 0 to lay them across groups.
                                                     Create.CreateRefPlateBetweenPoints(CreatedADSParts, Convert.ToDouble(rowPlateLow("Thickness")), GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_ZVector), dPlateSizeX, dPlateSizeY, 1, holeDetail, CreatedChildrenObjectIDs, iHDFixNum)
@@ -559,11 +558,12 @@ Public Class HDBoltCageUCircular
                                                         oPointLists(i).Add(holeDetail.DrillPoints(i))
                                                     Next
                                                 Next
-                                                'bars in other dir for circular
+                                                'bars in other dir for circular; a single point has no other to span to
                                                 For iStep As Integer = 0 To oPointLists.Count - 1
                                                     holeDetail.DrillPoints = oPointLists(iStep)
-                                                    Create.CreateRefPlateBetweenPoints(CreatedADSParts, Convert.ToDouble(rowPlateLow("Thickness")), GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_ZVector), dPlateSizeX, dPlateSizeY, 0, holeDetail, CreatedChildrenObjectIDs, iHDFixNum)
-
+                                                    If holeDetail.DrillPoints.Count > 1 Then
+                                                        Create.CreateRefPlateBetweenPoints(CreatedADSParts, Convert.ToDouble(rowPlateLow("Thickness")), GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_ZVector), dPlateSizeX, dPlateSizeY, 0, holeDetail, CreatedChildrenObjectIDs, iHDFixNum)
+                                                    End If
                                                 Next
 
                                                 dPlateToSameZ = Convert.ToDouble(rowPlateLow("Thickness"))

@@ -80,7 +80,6 @@ Public Class HDBoltCageUTests
     <Fact>
     Public Sub UCircularIgnoreInnerTurnsTheBars()
         Dim host = New Host("HDBoltCageUCircular").Insert()
-        host.Edit()
         host.Edit("IgnoreInner=1")
         host.Build()
         ' Legs 60 either side of the centre at 150, across the radius.
@@ -90,15 +89,16 @@ Public Class HDBoltCageUTests
     End Sub
 
     ' LowPlateCenters 1*250: one level 250 under the underside. Keys 1..4 are plate types 0..3.
+    ' Four bars give 8 points: plates between bolts take a group of 6 and the 2 left over.
     <Theory>
-    <InlineData(1, 1, 12, -265, -275)>
-    <InlineData(2, 8, 24, -265, -285)>
-    <InlineData(3, 1, 12, -263, -275)>
-    <InlineData(4, 0, 0, -275, -275)>
-    Public Sub UCircularLowPlatesWithHolesAndFixtures(LowPlateType As Integer, PlateCount As Integer, HoleCount As Integer, AboveZ As Double, BelowZ As Double)
+    <InlineData(1, 1, 12, -265, -275, 6)>
+    <InlineData(2, 8, 24, -265, -285, 6)>
+    <InlineData(2, 4, 12, -265, -285, 4)>
+    <InlineData(3, 1, 12, -263, -275, 6)>
+    <InlineData(4, 0, 0, -275, -275, 6)>
+    Public Sub UCircularLowPlatesWithHolesAndFixtures(LowPlateType As Integer, PlateCount As Integer, HoleCount As Integer, AboveZ As Double, BelowZ As Double, CentersNX As Integer)
         Dim host = New Host("HDBoltCageUCircular").Insert()
-        host.Edit()
-        host.Edit("LowPlateType=" & LowPlateType, "PlateFixAbove=0", "PlateFixBelow=0", "LowPlateFixAbove=3", "LowPlateFixBelow=3")
+        host.Edit("LowPlateType=" & LowPlateType, "PlateFixAbove=0", "PlateFixBelow=0", "LowPlateFixAbove=3", "LowPlateFixBelow=3", "CentersNX=" & CentersNX)
         host.Build()
         Dim plates = host.Created(Of Plate)("ReinforPlate")
         Assert.Equal(PlateCount, plates.Count)
@@ -109,7 +109,7 @@ Public Class HDBoltCageUTests
         Dim nuts = host.Joint.CreatedObjects.Where(Function(c) c.JointTransferId.StartsWith("Nut#"))
         Assert.All(nuts.Where(Function(c) c.JointTransferId = "Nut#0"), Sub(c) Assert.Equal(AboveZ, Z(CType(c.CreatedObject, SpecialPart)), 3))
         Assert.All(nuts.Where(Function(c) c.JointTransferId = "Nut#1"), Sub(c) Assert.Equal(BelowZ, Z(CType(c.CreatedObject, SpecialPart)), 3))
-        Assert.Equal(24, nuts.Count())
+        Assert.Equal(4 * CentersNX, nuts.Count())
     End Sub
 
     <Theory>
