@@ -193,7 +193,7 @@ Public Class HDBoltCageIJCircular
 
         Try
 
-            If AstorRules.Instance.TableExist("RULE_HDBoltCage_1") Then
+            If AstorRules.Instance.TableExist("RULE_HDBoltCage_6") Then
 
                 ' Both defaults and GetTableName use the RULE_HDBoltCage_6 table.
                 Dim myTable As DataTable = AstorRules.Instance.ReadTable("RULE_HDBoltCage_6")

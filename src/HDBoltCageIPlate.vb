@@ -728,7 +728,7 @@ Public Class HDBoltCageIPlate
 		bResult = False
 		Try
 
-			If DotNetRoots.DatabaseAccess.AstorRules.Instance.TableExist("RULE_HDBoltCage_1") Then
+			If DotNetRoots.DatabaseAccess.AstorRules.Instance.TableExist("RULE_HDBoltCage_4") Then
 
 				Dim ColoumnDatabase As DataTable = DotNetRoots.DatabaseAccess.AstorRules.Instance.ReadTable("RULE_HDBoltCage_4") 'new table required
 				Dim MyDataRow As DataRow = Nothing

@@ -642,7 +642,7 @@ Public Class HDBoltCageIPlateCircular
     Private Sub loadDefaultValues()
         Dim bLoadDefaults As Boolean = False
         Try
-            If (AstorRules.Instance.TableExist("RULE_HDBoltCage_1")) Then
+            If (AstorRules.Instance.TableExist("RULE_HDBoltCage_8")) Then
 
                 Dim tbl As System.Data.DataTable = AstorRules.Instance.ReadTable("RULE_HDBoltCage_8")
                 Dim dRowVal As System.Data.DataRow = Nothing

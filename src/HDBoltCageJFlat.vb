@@ -688,7 +688,7 @@ Public Class HDBoltCageJFlat
 
         'Read the table content
         Try
-            If DotNetRoots.DatabaseAccess.AstorRules.Instance.TableExist("RULE_HDBoltCage_1") Then
+            If DotNetRoots.DatabaseAccess.AstorRules.Instance.TableExist("RULE_HDBoltCage_3") Then
                 Dim hdBoltCageData As DataTable = DotNetRoots.DatabaseAccess.AstorRules.Instance.ReadTable("RULE_HDBoltCage_3")
                 Dim foundRow As DataRow = Nothing
 

@@ -670,7 +670,7 @@ Public Class HDBoltCageJFlatCircular
         ' Default in one of three casings, then the hard-coded values below. A ColumnName that is
         ' empty after removing % matches any column, and a BaseThick of "%" matches any thickness.
         Try
-            If AstorRules.Instance.TableExist("RULE_HDBoltCage_1") Then
+            If AstorRules.Instance.TableExist("RULE_HDBoltCage_7") Then
                 'Load table from DB
                 Dim defaultTable As DataTable = AstorRules.Instance.ReadTable("RULE_HDBoltCage_7")
 

@@ -640,7 +640,7 @@ Public Class HDBoltCageUCircular
     Private Sub loadDefaultValues()
         Dim bValueLoaded As Boolean = False
         Try
-            If Autodesk.AdvanceSteel.DotNetRoots.DatabaseAccess.AstorRules.Instance.TableExist("RULE_HDBoltCage_1") Then 'Try read the table we need data from
+            If Autodesk.AdvanceSteel.DotNetRoots.DatabaseAccess.AstorRules.Instance.TableExist("RULE_HDBoltCage_5") Then 'Try read the table we need data from
                 Dim dataTable As DataTable = Autodesk.AdvanceSteel.DotNetRoots.DatabaseAccess.AstorRules.Instance.ReadTable("RULE_HDBoltCage_5")
                 Dim connRow As DataRow = Nothing
                 Dim sComment As String = DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190072)

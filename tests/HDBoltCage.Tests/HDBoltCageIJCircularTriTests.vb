@@ -16,6 +16,21 @@ Public Class HDBoltCageIJCircularTriTests
         Assert.Equal(6, host.Created(Of WeldPoint)("Weld").Count)
     End Sub
 
+    ''' <summary>The defaults need only the rule's own table: its HEA200 row puts the bars at 150, not the factory 200.</summary>
+    <Fact>
+    Public Sub CircularDefaultsComeFromItsOwnTableAlone()
+        Dim other = Autodesk.AdvanceSteel.DotNetRoots.DatabaseAccess.AstorRules.Instance.ReadTable("RULE_HDBoltCage_1")
+        Dim tables = other.DataSet.Tables
+        tables.Remove(other)
+        Try
+            Dim host = New Host("HDBoltCageIJCircular").Insert()
+            host.Build()
+            Assert.All(host.Created(Of PolyBeam)("Anchor_Bolt"), Sub(b) Assert.Equal(150, Host.Radial(b.GetPointAtStart())))
+        Finally
+            tables.Add(other)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub TriInsertAndBuildPutsThreeBarsOnTheTriangle()
         Dim host = New Host("HDBoltCageIJTri").Insert()
