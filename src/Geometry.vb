@@ -785,9 +785,9 @@ Module Geometry
 
                 Case WhichStraights.InnerStraights
 
-                    ' Inner keeps the straights whose midpoint distance is less than the farthest
-                    ' distance plus 1.
-                    CheckDist = (item.DistanceLower < OuterStraightDistance)
+                    ' Inner keeps the straights that Outer leaves: those more than 1 unit nearer
+                    ' than the farthest one.
+                    CheckDist = (item.DistanceUpper <= OuterStraightDistance)
 
             End Select
 

@@ -93,7 +93,9 @@ Public Class IntersectionRay
         Dim InterSectionLine As New Line3d
         InterSectionLine.Set(VectorStartPoint, VectorEndPoint)
 
-        ' The modeler fills m_HitPoints in its own order; the next steps reorder it.
+        ' The modeler fills m_HitPoints in its own order; the next steps reorder it. Hits of an
+        ' earlier ray are dropped first.
+        m_LstPoints.Clear()
         Result = m_IntersectionObject.GetModeler(m_eResolution).IntersectWith(InterSectionLine, m_HitPoints)
         If Result Then
             For Each PT In m_HitPoints
@@ -150,8 +152,8 @@ Public Class IntersectionRay
     ''' <returns>The hitpoint at that index or nothing when index is out of the range of the collection</returns>
     Default Public ReadOnly Property GetHitPoint(PointIndex As Integer) As Point3d
         Get
-            ' An index at or past the hit count returns Nothing instead of throwing.
-            If m_HitPoints.Count <= PointIndex Then Return Nothing
+            ' An index below 0 or at or past the hit count returns Nothing instead of throwing.
+            If PointIndex < 0 OrElse m_HitPoints.Count <= PointIndex Then Return Nothing
             Return m_HitPoints(PointIndex)
         End Get
     End Property

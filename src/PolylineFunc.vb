@@ -17,7 +17,7 @@ Module PolylineFunc
             Return Projection + Embedment
         End Function
         Function ValueMinusRad(Distance As Double) As Double
-            Return Projection + Embedment
+            Return Distance - Radius
         End Function
     End Structure
 
@@ -28,7 +28,7 @@ Module PolylineFunc
         ' bottom. The test is exact equality on doubles, so nearly equal values take the six point
         ' path.
         If (BoltDets.Radius * 2) = BoltDets.Width_Extension Then
-            PointCount = 5
+            PointCount = 4
             IndexVert = 1
         Else
             PointCount = 6

@@ -11,7 +11,7 @@ Module Strings
         Dim TheProfileType As ProfileType = ProfilesManager.GetProfileType(New ProfileName(TheProfileName))
         ' Every %D is replaced by the profile's DSTV H1 value. For example, with H1 of 20,
         ' "%D+10" becomes "20+10".
-        Formula = Formula.Replace("%D", TheProfileType.GetDSTVValues.H1.ToString())
+        Formula = Formula.Replace("%D", TheProfileType.GetDSTVValues.H1.ToString(Globalization.CultureInfo.InvariantCulture))
         'use a datatable to evaluate, contains parentheses for math evaluation and other math functions.
         Dim TempDatatable As New DataTable
         ' DataTable.Compute evaluates the arithmetic, including parentheses, and the Object
@@ -111,7 +111,7 @@ Module Strings
                     Select Case i
                         Case 0
                             ' If the multiplier does not parse, it stays 0, so the entry
-                            ' expands to an empty string.
+                            ' expands to an empty string, as a negative multiplier does.
                             Integer.TryParse(CurrentString, Multiplier)
                             Continue For
                         Case 1
@@ -119,7 +119,7 @@ Module Strings
                                 ' The distance is read in the drawing's units and stored as a
                                 ' plain number, so "2@50" becomes "50,50".
                                 Dim ReturnValue As String = UnitsAS.GetUnit(Unit.eUnitType.kDistance).GetDoubleValue(CurrentString).ToString()
-                                InsertStringValue = String.Join(",", Enumerable.Repeat(ReturnValue, Multiplier).ToArray())
+                                InsertStringValue = String.Join(",", Enumerable.Repeat(ReturnValue, Math.Max(Multiplier, 0)).ToArray())
                                 MultiplySpaces = True
                                 Multiplier = 0
                             Else

@@ -144,6 +144,18 @@ Public Class SharedModulesTests
         Assert.Equal(Expected, Strings.EvaluateTokenValues(Text, Bar))
     End Sub
 
+    ''' <summary>A fractional H1 goes into the formula as a number the evaluator reads in any locale.</summary>
+    <Fact>
+    Public Sub DiameterFormulasReadAFractionalDiameterInACommaLocale()
+        Dim culture = Globalization.CultureInfo.CurrentCulture
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal(67.4, Strings.GetDiameterFromFormula("%D*2", "AS-NZS CHS - CF C250#@§@#CHS 33.7x4.0"), 6)
+        Finally
+            Globalization.CultureInfo.CurrentCulture = culture
+        End Try
+    End Sub
+
     <Theory>
     <InlineData(0, 0)>
     <InlineData(1, 20)>
@@ -170,6 +182,33 @@ Public Class SharedModulesTests
         Assert.True(ray.IntersectWith(New Point3d(0, 0, 0), New Vector3d(0, 0, 1), count))
         Assert.Equal(2, count)
         Assert.True(Near(ray.GetLowestZPoint, 0, 0, -25) AndAlso Near(ray.GetFirst, 0, 0, -25) AndAlso Near(ray.GetLast, 0, 0, 0))
+        ' A second ray keeps only its own hits, and one that misses has no last hit.
+        Assert.True(ray.IntersectWith(New Point3d(100, 100, 0), New Vector3d(0, 0, 1), count))
+        Assert.Equal(2, count)
+        Assert.True(Near(ray.GetLowestZPoint, 100, 100, -25) AndAlso Near(ray.GetFirst, 100, 100, -25))
+        Assert.False(ray.IntersectWith(New Point3d(1000, 0, 0), New Vector3d(0, 0, 1), count))
+        Assert.Equal(0, count)
+        Assert.Null(ray.GetLast)
+    End Sub
+
+    ''' <summary>Outer straights lie within 1 of the farthest from the bolt in plan; inner ones are the rest.</summary>
+    <Theory>
+    <InlineData(1, "100")>
+    <InlineData(2, "50")>
+    Public Sub StraightsSplitIntoOuterAndInner(Which As Integer, Expected As String)
+        Dim curves As New List(Of Curve3d) From {New LineSeg3d(New Point3d(100, -10, 0), New Point3d(100, 10, -50)), New LineSeg3d(New Point3d(50, -10, 0), New Point3d(50, 10, 0))}
+        Dim found = Geometry.GetStraightsFromList(curves, New Point3d(0, 0, 0), CType(Which, Geometry.WhichStraights))
+        Assert.Equal(Expected, String.Join(",", found.Select(Function(c) Ends(c)(0).X)))
+    End Sub
+
+    ''' <summary>A U as wide as two radii has one half turn between its legs: line, arc, line.</summary>
+    <Fact>
+    Public Sub UBarTwoRadiiWideTurnsOnceBetweenItsLegs()
+        Dim bolt As New PolylineFunc.BoltValues With {.Projection = 50, .Embedment = 300, .Radius = 50, .Width_Extension = 100}
+        Dim curves As Curve3d() = Nothing
+        PolylineFunc.GetU(New Point3d(0, 0, -25), bolt, Vector3d.kXAxis, Vector3d.kZAxis, False).GetCurves(curves)
+        Assert.Equal("AdLine AdArc AdLine", String.Join(" ", curves.Select(Function(c) c.GetType().ToString())))
+        Assert.True(Near(Ends(curves.Last())(1), -50, 0, 25))
     End Sub
 
     <Fact>
