@@ -652,8 +652,9 @@ Public Class HDBoltCageIJ
 
                                             'add inner bars
                                             lstGroupCageParts.AddRange(lstInnerCreatedTBRods)
+                                            lstInnerCreatedTBRods.Clear()
                                         End If ' If inner bars
-                                        lstGroupCageParts.AddRange(lstCreatedTBRods) ' Outer
+                                        lstGroupCageParts.AddRange(lstCreatedTBRods.Except(lstGroupCageParts).ToList()) ' Outer, those not added above
                                     End If
                                 Next
                             End If

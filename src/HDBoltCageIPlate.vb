@@ -514,8 +514,9 @@ Public Class HDBoltCageIPlate
 
               Next
               objectCoverX2DRef.AddRange(casingObjByLayer) 'TieBar Centrally
+              casingObjByLayer.Clear()
             End If
-            objectCoverX2DRef.AddRange(tiebarObjByLayer) 'TieBar edge
+            objectCoverX2DRef.AddRange(tiebarObjByLayer.Except(objectCoverX2DRef).ToList()) 'TieBar edge, unless added above
           End If
 
 

@@ -498,10 +498,11 @@ Public Class HDBoltCageJFlat
                                             Next
 
                                             ToolsArray.AddRange(TieBarsInMiddlePoints)
+                                            TieBarsInMiddlePoints.Clear()
                                         End If
 
-                                        'Adding the TieBars to the Weld Object Array at the End.
-                                        ToolsArray.AddRange(TieBarsInCSPoints)
+                                        'Adding the TieBars not added above to the Weld Object Array at the End.
+                                        ToolsArray.AddRange(TieBarsInCSPoints.Except(ToolsArray).ToList())
 
                                     End If
 
