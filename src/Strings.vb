@@ -31,7 +31,7 @@ Module Strings
     Public Function GetDiameterFromToken(ByVal TokenisedString As String, ByVal TheProfileName As String) As String
         Dim TheProfileType As ProfileType = ProfilesManager.GetProfileType(New ProfileName(TheProfileName))
         'in the case %D appears multiple times.
-        Return TokenisedString.Replace("%D", TheProfileType.GetDSTVValues.H1.ToString())
+        Return TokenisedString.Replace("%D", TheProfileType.GetDSTVValues.H1.ToString(Globalization.CultureInfo.InvariantCulture))
     End Function
 
     ''' <summary>

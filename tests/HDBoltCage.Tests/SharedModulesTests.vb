@@ -144,13 +144,14 @@ Public Class SharedModulesTests
         Assert.Equal(Expected, Strings.EvaluateTokenValues(Text, Bar))
     End Sub
 
-    ''' <summary>A fractional H1 goes into the formula as a number the evaluator reads in any locale.</summary>
+    ''' <summary>A fractional H1 goes into formulas and block names in the same form in any locale.</summary>
     <Fact>
     Public Sub DiameterFormulasReadAFractionalDiameterInACommaLocale()
         Dim culture = Globalization.CultureInfo.CurrentCulture
         Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("de-DE")
         Try
             Assert.Equal(67.4, Strings.GetDiameterFromFormula("%D*2", "AS-NZS CHS - CF C250#@§@#CHS 33.7x4.0"), 6)
+            Assert.Equal("NUT_M33.7", Strings.GetDiameterFromToken("NUT_M%D", "AS-NZS CHS - CF C250#@§@#CHS 33.7x4.0"))
         Finally
             Globalization.CultureInfo.CurrentCulture = culture
         End Try
