@@ -82,7 +82,7 @@ Public Class HDBoltCageIJTri
         'asks for a column/beam
         Dim colBeams() As FilerObject
         colBeams = UI.SelectObjects(163, selectError)
-        If selectError = eUIErrorCodes.kUICancel OrElse selectError = eUIErrorCodes.kUIError Then
+        If selectError = eUIErrorCodes.eCancel OrElse selectError = eUIErrorCodes.eRTCancel Then
             Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
 
@@ -90,7 +90,7 @@ Public Class HDBoltCageIJTri
         selectError = Nothing
         Dim basePlates() As FilerObject
         basePlates = UI.SelectObjects(30287, selectError)
-        If selectError = eUIErrorCodes.kUICancel OrElse selectError = eUIErrorCodes.kUIError Then
+        If selectError = eUIErrorCodes.eCancel OrElse selectError = eUIErrorCodes.eRTCancel Then
             Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
         ' Order matters: CreateObjects reads element 0 as the column beam and element 1 as the
@@ -249,7 +249,7 @@ Public Class HDBoltCageIJTri
         Dim theGroup As Integer
         Builder.SheetPromptId = 190258 ' Cage design project（HD Bolt Cage)
         Builder.FirstPageBitmapIdx = 190034 'define the symbol on the first page with index
-        Builder.SheetDimension = IRuleUIBuilder.eSheetDimension.SingleDimension 'one dimension
+        Builder.SheetDimension = IRuleUIBuilder.eSheetDimension.eSmall
         theGroup = Builder.BuildRulePage(190580, -1, 190019) 'Module titles, Bitmap index
         Builder.AddSelectorCustom(theGroup, AstCrtlDb.Instance.readUPS_PRP(190590), "BoltConfig", "RULE_HDBoltCage_BoltConfig") 'Bolt configuration
         Builder.AddSelectorCustom(theGroup, AstCrtlDb.Instance.readUPS_PRP(190591), "BoltShapeType", "RULE_HDBoltCage_2_ShapeType") 'circular/square
@@ -275,7 +275,7 @@ Public Class HDBoltCageIJTri
         ' selector offers.
         reqDBCol.Add("D")
         Builder.AddSelectorCustom(theGroup, AstCrtlDb.Instance.readUPS_PRP(190606), "TieBarType", "RULE_HDBoltCage_TieBarTypes") 'tie bar options
-        Builder.AddSelector(theGroup, SelectorType.ST_AllowProfGroupAndShape, AstCrtlDb.Instance.readUPS_PRP(190607), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", reqDBCol)) 'tie bar profile
+        Builder.AddSelector(theGroup, SelectorType.selectorProfile, AstCrtlDb.Instance.readUPS_PRP(190607), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", reqDBCol)) 'tie bar profile
         Builder.AddTextBox(theGroup, AstCrtlDb.Instance.readUPS_PRP(190608), "TieBarCenters", GetType(String)) 'tie bar centers
         theGroup = Builder.BuildRulePage(190584, -1, 190015) 'Module title, Bitmap index
         Builder.AddSelectorCustom(theGroup, AstCrtlDb.Instance.readUPS_PRP(190609), "LowPlateType", "RULE_HDBoltCage_PlateConfig")

@@ -257,12 +257,12 @@ Public Module Common
         Dim error1 As IJ.eUIErrorCodes = Nothing
         Dim arrSelectedObjectsBaseplate = UI.SelectObjects(163, error1)
         ' Cancelling either selection throws rather than returning a partial result.
-        If error1 = IJ.eUIErrorCodes.eUIUserCancel OrElse error1 = IJ.eUIErrorCodes.eUIEvaluatedCancel Then _
+        If error1 = IJ.eUIErrorCodes.eCancel OrElse error1 = IJ.eUIErrorCodes.eRTCancel Then _
            Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(SteelErections.L.Index("IDS_GUI_Direct_Selection")))
 
         Dim error2 As IJ.eUIErrorCodes = Nothing
         Dim arrSelectedObjects = UI.SelectObjects(30287, error2)
-        If error2 = IJ.eUIErrorCodes.eUIUserCancel OrElse error2 = IJ.eUIErrorCodes.eUIEvaluatedCancel Then _
+        If error2 = IJ.eUIErrorCodes.eCancel OrElse error2 = IJ.eUIErrorCodes.eRTCancel Then _
            Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(SteelErections.L.Index("IDS_GUI_Direct_Selection")))
 
         ' The base plate is always at index 0 and the second object at index 1. An empty selection

@@ -110,14 +110,14 @@ Public Class HDBoltCageIJ
         'coming here after the plate has been picked and the beam has been picked 
         Dim pnt As New Point3d
         Dim iJointError As eUIErrorCodes
-        Dim objectBeam() As FilerObject = UI.SelectObjects(eSelOptions.selSingleBeam, iJointError)
+        Dim objectBeam() As FilerObject = UI.SelectObjects(eFilterType.kBeam, iJointError)
         ' Only the cancel codes abort here. Other error codes fall through to the next step.
         Select Case iJointError
             Case eUIErrorCodes.eNoError
             Case eUIErrorCodes.eCancel, eUIErrorCodes.eRTCancel
                 Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(190060))
         End Select
-        Dim objectPlate() As FilerObject = UI.SelectObjects(eSelOptions.selBasePlate, iJointError)
+        Dim objectPlate() As FilerObject = UI.SelectObjects(eFilterType.kPlateBase, iJointError)
         Select Case iJointError
             Case eUIErrorCodes.eNoError
             Case eUIErrorCodes.eCancel, eUIErrorCodes.eRTCancel
@@ -299,7 +299,7 @@ Public Class HDBoltCageIJ
 
         Builder.SheetPromptId = 190251 ' Prompt asocated with the rule
         Builder.FirstPageBitmapIdx = 190027 ' Icon asociated with the rule
-        Builder.SheetDimension = eSheetDimension.Width120
+        Builder.SheetDimension = eSheetDimension.eSmall
 
         ' Setting and getting Arguments page
         Dim PageId As Integer = Builder.BuildRulePage(190290, -1, 190017)
@@ -316,7 +316,7 @@ Public Class HDBoltCageIJ
         Builder.AddTextBox(PageId, AstCrtlDb.Instance.readUPS_PRP(190305), "CentersNY", GetType(Integer))
 
 
-        Builder.AddTextBox(PageId, AstCrtlDb.Instance.readUPS_PRP(190306), "Rotation", GetType(Double), Unit.eUnitType.kAngleUnit)
+        Builder.AddTextBox(PageId, AstCrtlDb.Instance.readUPS_PRP(190306), "Rotation", GetType(Double), Unit.eUnitType.kAngle)
         Builder.AddTextBox(PageId, AstCrtlDb.Instance.readUPS_PRP(190307), "XOffset", GetType(Double), Unit.eUnitType.kDistance)
         Builder.AddTextBox(PageId, AstCrtlDb.Instance.readUPS_PRP(190308), "YOffset", GetType(Double), Unit.eUnitType.kDistance)
         Builder.AddTextBox(PageId, AstCrtlDb.Instance.readUPS_PRP(190309), "Projection2", GetType(Double), Unit.eUnitType.kDistance)
@@ -346,7 +346,7 @@ Public Class HDBoltCageIJ
         lstsTypes.Add("D")
         Builder.AddSelectorCustom(PageTieBarsId, AstCrtlDb.Instance.readUPS_PRP(190323), "TieBarType", "RULE_HDBoltCage_TieBarTypes")
         ' The allowed tie bar profiles are restricted through lstsTypes.
-        Builder.AddSelector(PageTieBarsId, eSelectorType.eDbSechsKant, AstCrtlDb.Instance.readUPS_PRP(190324), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", lstsTypes))
+        Builder.AddSelector(PageTieBarsId, eSelectorType.selectorProfile, AstCrtlDb.Instance.readUPS_PRP(190324), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", lstsTypes))
         Builder.AddTextBox(PageTieBarsId, AstCrtlDb.Instance.readUPS_PRP(190325), "TieBarCenters", GetType(String))
 
         'Page for Low plate
@@ -426,7 +426,7 @@ Public Class HDBoltCageIJ
                         Dim lowestAPPoint As Point3d = rInterBottoRay.GetLowestZPoint
                         Dim myBolts As New HDCreator(m_iBoltShapeType, m_iProjectOrigin, lowestAPPoint)
 
-                        Dim closestBeamEnd As Beam.eEnd = Beam.eEnd.kNoEnd
+                        Dim closestBeamEnd As Beam.eEnd = Beam.eEnd.kBoth
                         Geometry.GetCloesetEndPoint(objBeam, lowestAPPoint, closestBeamEnd)
                         Dim beamPhysicalCS As Matrix3d = Nothing
                         ' Only a start or end result gives a coordinate system. Any other result

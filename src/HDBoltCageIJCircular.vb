@@ -94,13 +94,13 @@ Public Class HDBoltCageIJCircular
         ' The column is picked first and the base plate second. CreateObjects reads the inputs in
         ' that order as column and plate.
         Dim SelectedColumn As FilerObject() = UI.SelectObjects(eFilterType.kBeam, errorCode)
-        If errorCode = eUIErrorCodes.kUIError OrElse errorCode = eUIErrorCodes.kUICancel Then
+        If errorCode = eUIErrorCodes.eRTCancel OrElse errorCode = eUIErrorCodes.eCancel Then
             Throw New InvalidOperationException(DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
 
         errorCode = Nothing
         Dim SelectedBasePlate As FilerObject() = UI.SelectObjects(eFilterType.kPlateBase, errorCode)
-        If errorCode = eUIErrorCodes.kUIError OrElse errorCode = eUIErrorCodes.kUICancel Then
+        If errorCode = eUIErrorCodes.eRTCancel OrElse errorCode = eUIErrorCodes.eCancel Then
             Throw New InvalidOperationException(DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
 
@@ -450,7 +450,7 @@ Public Class HDBoltCageIJCircular
         'Sheet
         Builder.SheetPromptId = 190255
         Builder.FirstPageBitmapIdx = 190031
-        Builder.SheetDimension = ConstructionTypes.IRuleUIBuilder.eSheetDimension.kDefault
+        Builder.SheetDimension = ConstructionTypes.IRuleUIBuilder.eSheetDimension.eSmall
 
         'Tab1 - checkpage yes
         Dim p_Bolts As Integer = Builder.BuildRulePage(190000 + 460, -1, 190000 + 18)
@@ -493,7 +493,7 @@ Public Class HDBoltCageIJCircular
         Builder.AddSelectorCustom(p_Tiebar, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 27 + 400), "TieBarType", "RULE_HDBoltCage_TieBarTypesCirc")
         ' The allowed shape list holds only "D", so the tie bar selector offers profiles of that
         ' class.
-        Builder.AddSelector(p_Tiebar, ConstructionTypes.IRuleUIBuilder.eSelectorType.kProfileSelectorWithTablePromptOrigin, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 28 + 400), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", m_sFlange))
+        Builder.AddSelector(p_Tiebar, ConstructionTypes.IRuleUIBuilder.eSelectorType.selectorProfile, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 28 + 400), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", m_sFlange))
         Builder.AddTextBox(p_Tiebar, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 29 + 400), "TieBarCenters", GetType(String))
         'Tab4
         Dim p_LowPlate As Integer = Builder.BuildRulePage(190000 + 464, -1, 190000 + 15)
@@ -583,7 +583,7 @@ Public Class HDBoltCageIJCircular
                         ' plates share this hole setup; only DrillPoints changes per plate.
                         .Diameter = dBoltSize + Convert.ToDouble(bData("HoleClear"))
                         .HoleArranger = New RectangularArranger(New Matrix2d, 0, 0, 1, 1)
-                        .HoleType = Contours.Hole.eHoleType.kCylindric
+                        .HoleType = Contours.Hole.eHoleType.kRound
                     End With
 
 

@@ -72,17 +72,17 @@ Public Class HDBoltCageIPlate
 		Dim vecDir As New Autodesk.AdvanceSteel.Geometry.Point3d
 
 		Dim seResult As eUIErrorCodes
-		Dim aoSelect As Autodesk.AdvanceSteel.CADAccess.FilerObject() = UI.SelectObjects(eUIFilters.SteelBeam, seResult)
+		Dim aoSelect As Autodesk.AdvanceSteel.CADAccess.FilerObject() = UI.SelectObjects(eFilterType.kBeam, seResult)
 		' Cancelling or selecting nothing throws, so no inputs are set and defaults are not
 		' loaded.
-		If (seResult = eUIErrorCodes.ERROR_EXIT_BY_CANCEL OrElse seResult = eUIErrorCodes.ERROR_NO_OBJECT_SELECTED) Then
+		If (seResult = eUIErrorCodes.eCancel OrElse seResult = eUIErrorCodes.eRTCancel) Then
 			Throw New InvalidOperationException(DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
 		End If
 
 		Dim seResultPl As eUIErrorCodes
-		Dim anSelect As FilerObject() = UI.SelectObjects(eUIFilters.SteelBasePlate, seResultPl)
+		Dim anSelect As FilerObject() = UI.SelectObjects(eFilterType.kPlateBase, seResultPl)
 
-		If (seResultPl = eUIErrorCodes.ERROR_EXIT_BY_CANCEL OrElse seResultPl = eUIErrorCodes.ERROR_NO_OBJECT_SELECTED) Then
+		If (seResultPl = eUIErrorCodes.eCancel OrElse seResultPl = eUIErrorCodes.eRTCancel) Then
 			Throw New InvalidOperationException(DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
 		End If
     'When the BasePlate and Columns are selected
@@ -245,22 +245,22 @@ Public Class HDBoltCageIPlate
 
     newPageHandle2 = Builder.BuildRulePage(190370, -1, 190025)
     Builder.AddSelectorCustom(newPageHandle2, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190380), "BoltConfig", "RULE_HDBoltCage_BoltConfig")
-    Builder.AddTextBox(newPageHandle2, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190381), "CentersDX", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kUTSmallLength)
-    Builder.AddTextBox(newPageHandle2, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190382), "CentersDY", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kUTSmallLength)
+    Builder.AddTextBox(newPageHandle2, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190381), "CentersDX", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kDistance)
+    Builder.AddTextBox(newPageHandle2, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190382), "CentersDY", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kDistance)
     Builder.AddTextBox(newPageHandle2, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190383), "CentersNX", GetType(Integer))
     Builder.AddTextBox(newPageHandle2, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190384), "CentersNY", GetType(Integer))
-    Builder.AddTextBox(newPageHandle2, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190385), "Rotation", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kUTAngle)
-    Builder.AddTextBox(newPageHandle2, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190386), "XOffset", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kUTSmallLength)
-    Builder.AddTextBox(newPageHandle2, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190387), "YOffset", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kUTSmallLength)
+    Builder.AddTextBox(newPageHandle2, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190385), "Rotation", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kAngle)
+    Builder.AddTextBox(newPageHandle2, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190386), "XOffset", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kDistance)
+    Builder.AddTextBox(newPageHandle2, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190387), "YOffset", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kDistance)
     Builder.AddCheckBox(newPageHandle2, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190388), "IgnoreInner")
     '-------------------Page 1------------------
     Dim newPageHandle0 As Integer
 
     newPageHandle0 = Builder.BuildRulePage(190371, -1, 190012)
     Builder.AddSelectorCustom(newPageHandle0, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190395), "ProjectionOrigin", "RULE_HDBoltCage_ProjectionOrigin")
-    Builder.AddTextBox(newPageHandle0, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190396), "Projection1", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kUTSmallLength)
-    Builder.AddTextBox(newPageHandle0, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190397), "GroutThickness", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kUTSmallLength)
-    Builder.AddTextBox(newPageHandle0, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190398), "Embedment", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kUTSmallLength)
+    Builder.AddTextBox(newPageHandle0, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190396), "Projection1", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kDistance)
+    Builder.AddTextBox(newPageHandle0, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190397), "GroutThickness", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kDistance)
+    Builder.AddTextBox(newPageHandle0, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190398), "Embedment", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kDistance)
     Builder.AddTextBox(newPageHandle0, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190399), "ThreadLength1", GetType(String))
     '----------------------------------------------------
     Dim newPageHandle1 As Integer
@@ -282,8 +282,8 @@ Public Class HDBoltCageIPlate
     Dim newPageHandle5 As Integer
     newPageHandle5 = Builder.BuildRulePage(190374, -1, 190016)
     Builder.AddCheckBox(newPageHandle5, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190406), "WasherPlates")
-    Builder.AddTextBox(newPageHandle5, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190407), "WasherThickness", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kUTSmallLength)
-    Builder.AddTextBox(newPageHandle5, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190408), "WasherWidth", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kUTSmallLength)
+    Builder.AddTextBox(newPageHandle5, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190407), "WasherThickness", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kDistance)
+    Builder.AddTextBox(newPageHandle5, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190408), "WasherWidth", GetType(Double), DotNetRoots.Units.Unit.eUnitType.kDistance)
     Builder.AddTextBox(newPageHandle5, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190409), "WasherPlateCenters", GetType(String))
     Builder.AddSelectorCustom(newPageHandle5, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190410), "WasherPlateFixAbove", "RULE_HDBoltCage_PlateFixture")
     Builder.AddSelectorCustom(newPageHandle5, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190411), "WasherPlateFixBelow", "RULE_HDBoltCage_PlateFixture")
@@ -359,15 +359,15 @@ Public Class HDBoltCageIPlate
           ' 22.
           HoleData.Diameter = D1 + Convert.ToDouble(PrimaryDrilldata("HoleClear"))
           HoleData.HoleArranger = New Autodesk.AdvanceSteel.Arrangement.RectangularArranger(New Autodesk.AdvanceSteel.Geometry.Matrix2d(), 0.0, 0.0, 1, 1)
-          HoleData.HoleType = Autodesk.AdvanceSteel.Contours.Hole.eHoleType.kCircular
+          HoleData.HoleType = Autodesk.AdvanceSteel.Contours.Hole.eHoleType.kRound
 
-          Dim rayInt As New IntersectionRay(basJAstPlate, Autodesk.AdvanceSteel.Modeler.BodyContext.eBodyContext.eAllModels, 500.0, 500.0)
+          Dim rayInt As New IntersectionRay(basJAstPlate, Autodesk.AdvanceSteel.Modeler.BodyContext.eBodyContext.kNormal, 500.0, 500.0)
           ' Nothing is built unless the column axis, cast from its start point toward its end,
           ' hits the base plate. The lowest Z point of that hit becomes the cage origin.
           If rayInt.IntersectWith(coluJAstBeam.GetPointAtStart, Geometry.GetVectorBetweenPoints(coluJAstBeam.GetPointAtStart, coluJAstBeam.GetPointAtEnd), nIntersect) Then
             Dim GetPointCeneter As Point3d = rayInt.GetLowestZPoint
             Dim HDCreatorObj As New HDCreator(CType(m_iBoltShapeType, Enums.eHDCreateType), CType(m_iProjectOrigin, Enums.eHDProjectionType), GetPointCeneter)
-            Dim astBeamEndAndDistance As Beam.eEnd = Beam.eEnd.kNoEnd
+            Dim astBeamEndAndDistance As Beam.eEnd = Beam.eEnd.kBoth
             Geometry.GetCloesetEndPoint(coluJAstBeam, GetPointCeneter, astBeamEndAndDistance)
             Dim ePointFlangeWeb As Autodesk.AdvanceSteel.Geometry.Matrix3d = Nothing
             ' Only kStart or kEnd sets the matrix. Any other result leaves ePointFlangeWeb as

@@ -225,22 +225,22 @@ Public Class HDBoltCageIPlateCircular
     Public Sub GetRulePages(ByVal Builder As Autodesk.AdvanceSteel.ConstructionTypes.IRuleUIBuilder) Implements Autodesk.AdvanceSteel.ConstructionTypes.IRule.GetRulePages
         Builder.SheetPromptId = 190257
         Builder.FirstPageBitmapIdx = 190033
-        Builder.SheetDimension = CType(0, IRuleUIBuilder.eSheetDimension)
+        Builder.SheetDimension = IRuleUIBuilder.eSheetDimension.eSmall
         'Bolt Config Page
         Dim pageNum0 = Builder.BuildRulePage(190540, -1, 190024)
         Builder.AddSelectorCustom(pageNum0, AstCrtlDb.Instance.readUPS_PRP(190550), "BoltConfig", "RULE_HDBoltCage_BoltConfig")
-        Builder.AddTextBox(pageNum0, AstCrtlDb.Instance.readUPS_PRP(190551), "CentersDX", GetType(Double), CType(0, Unit.eUnitType))
+        Builder.AddTextBox(pageNum0, AstCrtlDb.Instance.readUPS_PRP(190551), "CentersDX", GetType(Double), Unit.eUnitType.kDistance)
         Builder.AddTextBox(pageNum0, AstCrtlDb.Instance.readUPS_PRP(190552), "CentersNX", GetType(Integer))
         ' Rotation is entered in degrees; CreateObjects converts it to radians.
-        Builder.AddTextBox(pageNum0, AstCrtlDb.Instance.readUPS_PRP(190553), "Rotation", GetType(Double), CType(1, Unit.eUnitType))
-        Builder.AddTextBox(pageNum0, AstCrtlDb.Instance.readUPS_PRP(190554), "XOffset", GetType(Double), CType(0, Unit.eUnitType))
-        Builder.AddTextBox(pageNum0, AstCrtlDb.Instance.readUPS_PRP(190555), "YOffset", GetType(Double), CType(0, Unit.eUnitType))
+        Builder.AddTextBox(pageNum0, AstCrtlDb.Instance.readUPS_PRP(190553), "Rotation", GetType(Double), Unit.eUnitType.kAngle)
+        Builder.AddTextBox(pageNum0, AstCrtlDb.Instance.readUPS_PRP(190554), "XOffset", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddTextBox(pageNum0, AstCrtlDb.Instance.readUPS_PRP(190555), "YOffset", GetType(Double), Unit.eUnitType.kDistance)
         'Projection Page
         Dim pageNum1 = Builder.BuildRulePage(190541, -1, 190012)
         Builder.AddSelectorCustom(pageNum1, AstCrtlDb.Instance.readUPS_PRP(190560), "ProjectionOrigin", "RULE_HDBoltCage_ProjectionOrigin")
-        Builder.AddTextBox(pageNum1, AstCrtlDb.Instance.readUPS_PRP(190561), "Projection1", GetType(Double), CType(0, Unit.eUnitType))
-        Builder.AddTextBox(pageNum1, AstCrtlDb.Instance.readUPS_PRP(190562), "GroutThickness", GetType(Double), CType(0, Unit.eUnitType))
-        Builder.AddTextBox(pageNum1, AstCrtlDb.Instance.readUPS_PRP(190563), "Embedment", GetType(Double), CType(0, Unit.eUnitType))
+        Builder.AddTextBox(pageNum1, AstCrtlDb.Instance.readUPS_PRP(190561), "Projection1", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddTextBox(pageNum1, AstCrtlDb.Instance.readUPS_PRP(190562), "GroutThickness", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddTextBox(pageNum1, AstCrtlDb.Instance.readUPS_PRP(190563), "Embedment", GetType(Double), Unit.eUnitType.kDistance)
         Builder.AddTextBox(pageNum1, AstCrtlDb.Instance.readUPS_PRP(190564), "ThreadLength1", GetType(String))
         Builder.AddCheckBox(pageNum1, AstCrtlDb.Instance.readUPS_PRP(190565), "IgnoreInner")
         'Plate fixture page
@@ -252,18 +252,18 @@ Public Class HDBoltCageIPlateCircular
         'Tie Bar config page
         Dim pageNum3 = Builder.BuildRulePage(190543, -1, 190014)
         Builder.AddSelectorCustom(pageNum3, AstCrtlDb.Instance.readUPS_PRP(190568), "TieBarType", "RULE_HDBoltCage_TieBarTypesCirc")
-        Builder.AddSelector(pageNum3, CType(0, IRuleUIBuilder.eSelectorType), AstCrtlDb.Instance.readUPS_PRP(190569), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", New List(Of String) From {"D"}))
+        Builder.AddSelector(pageNum3, IRuleUIBuilder.eSelectorType.selectorProfile, AstCrtlDb.Instance.readUPS_PRP(190569), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", New List(Of String) From {"D"}))
         Builder.AddTextBox(pageNum3, AstCrtlDb.Instance.readUPS_PRP(190570), "TieBarCenters", GetType(String))
         'Washer page
         Dim pageNum5 = Builder.BuildRulePage(190544, -1, 190016)
         Builder.AddCheckBox(pageNum5, AstCrtlDb.Instance.readUPS_PRP(190571), "WasherPlates")
-        Builder.AddTextBox(pageNum5, AstCrtlDb.Instance.readUPS_PRP(190572), "WasherThickness", GetType(Double), CType(0, Unit.eUnitType))
-        Builder.AddTextBox(pageNum5, AstCrtlDb.Instance.readUPS_PRP(190573), "WasherWidth", GetType(Double), CType(0, Unit.eUnitType))
+        Builder.AddTextBox(pageNum5, AstCrtlDb.Instance.readUPS_PRP(190572), "WasherThickness", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddTextBox(pageNum5, AstCrtlDb.Instance.readUPS_PRP(190573), "WasherWidth", GetType(Double), Unit.eUnitType.kDistance)
         Builder.AddTextBox(pageNum5, AstCrtlDb.Instance.readUPS_PRP(190574), "WasherPlateCenters", GetType(String))
         Builder.AddSelectorCustom(pageNum5, AstCrtlDb.Instance.readUPS_PRP(190575), "WasherPlateFixAbove", "RULE_HDBoltCage_PlateFixture")
         Builder.AddSelectorCustom(pageNum5, AstCrtlDb.Instance.readUPS_PRP(190576), "WasherPlateFixBelow", "RULE_HDBoltCage_PlateFixture")
         Builder.AddCheckBox(pageNum5, AstCrtlDb.Instance.readUPS_PRP(190577), "BarCase")
-        Builder.AddSelector(pageNum5, CType(0, IRuleUIBuilder.eSelectorType), AstCrtlDb.Instance.readUPS_PRP(190578), "BarCasing", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "BarCasingProfile", New List(Of String) From {"O"}))
+        Builder.AddSelector(pageNum5, IRuleUIBuilder.eSelectorType.selectorProfile, AstCrtlDb.Instance.readUPS_PRP(190578), "BarCasing", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "BarCasingProfile", New List(Of String) From {"O"}))
     End Sub
 
     Public Sub CreateObjects() Implements Autodesk.AdvanceSteel.ConstructionTypes.IRule.CreateObjects
@@ -325,8 +325,8 @@ Public Class HDBoltCageIPlateCircular
                     ' Hole diameter is the stud height plus the row's clearance, e.g. 20 + 2 = 22.
                     oHole.Diameter = dStudWidth + Convert.ToDouble(drowBoltConfig("HoleClear"))
                     oHole.HoleArranger = New RectangularArranger(New Matrix2d(), 0, 0, 1, 1)
-                    oHole.HoleType = CType(1, Hole.eHoleType)
-                    Dim intR As New IntersectionRay(PlateBaseObj, CType(0, BodyContext.eBodyContext), 500, 500)
+                    oHole.HoleType = Hole.eHoleType.kRound
+                    Dim intR As New IntersectionRay(PlateBaseObj, BodyContext.eBodyContext.kNormal, 500, 500)
                     Dim vActDir As Vector3d = Geometry.GetVectorBetweenPoints(StraightBeamObj.GetPointAtStart, StraightBeamObj.GetPointAtEnd)
                     ' If the column axis does not hit the base plate, nothing is created, welds
                     ' included.

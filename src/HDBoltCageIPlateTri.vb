@@ -68,14 +68,14 @@ Public Class HDBoltCageIPlateTri
         Dim oSelectedPoint As New Point3d
 
         Dim status_column As eUIErrorCodes
-        Dim obColumn() As FilerObject = UI.SelectObjects(eUIFilter.kBeam, status_column)
-        If (status_column = eUIErrorCodes.kNone) = False Then
+        Dim obColumn() As FilerObject = UI.SelectObjects(eFilterType.kBeam, status_column)
+        If (status_column = eUIErrorCodes.eNoError) = False Then
             Throw New InvalidOperationException(DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
 
         Dim status_plate As eUIErrorCodes
-        Dim obPlate() As FilerObject = UI.SelectObjects(eUIFilter.kPlateBase, status_plate)
-        If (status_plate = eUIErrorCodes.kNone) = False Then
+        Dim obPlate() As FilerObject = UI.SelectObjects(eFilterType.kPlateBase, status_plate)
+        If (status_plate = eUIErrorCodes.eNoError) = False Then
             Throw New InvalidOperationException(DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
 
@@ -226,13 +226,13 @@ Public Class HDBoltCageIPlateTri
     Public Sub GetRulePages(Builder As IRuleUIBuilder) Implements IRule.GetRulePages
         Builder.SheetPromptId = 190260
         Builder.FirstPageBitmapIdx = 190036
-        Builder.SheetDimension = ConstructionTypes.IRuleUIBuilder.eSheetDimension.kRectangular
+        Builder.SheetDimension = ConstructionTypes.IRuleUIBuilder.eSheetDimension.eSmall
         Dim g1 As Integer = Builder.BuildRulePage(190660, True, 190020)
         Builder.AddSelectorCustom(g1, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190670), "BoltConfig", "RULE_HDBoltCage_BoltConfig")
 
         Builder.AddTextBox(g1, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190671), "CentersDX", GetType(Double))
         Builder.AddTextBox(g1, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190672), "CentersDY", GetType(Double))
-        Builder.AddTextBox(g1, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190673), "Rotation", GetType(Double), Unit.eUnitType.kUT_Pol_Angle)
+        Builder.AddTextBox(g1, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190673), "Rotation", GetType(Double), Unit.eUnitType.kAngle)
         Builder.AddTextBox(g1, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190674), "XOffset", GetType(Double))
         Builder.AddTextBox(g1, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190675), "YOffset", GetType(Double))
 
@@ -254,7 +254,7 @@ Public Class HDBoltCageIPlateTri
         sList.Add("D")
         Builder.AddSelectorCustom(g4, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190687), "TieBarType", "RULE_HDBoltCage_TieBarTypes") '"Tie Bar Type"
         Builder.AddSelector(g4,
-                            IRuleUIBuilder.eSelectorType.kProfileNameSort,
+                            IRuleUIBuilder.eSelectorType.selectorProfile,
                             DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190688),
                             "TieBarProfile",
                             Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", sList))
@@ -272,7 +272,7 @@ Public Class HDBoltCageIPlateTri
         Dim sList2 As New List(Of String)
         sList2.Add("O")
         Builder.AddSelector(g5,
-                            IRuleUIBuilder.eSelectorType.kProfileNameSort,
+                            IRuleUIBuilder.eSelectorType.selectorProfile,
                              DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190697), "BarCasing",
                             Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "BarCasingProfile", sList2))
 
@@ -351,9 +351,9 @@ Public Class HDBoltCageIPlateTri
                     ' gives 22.
                     oHole.Diameter = dBoltDiameter + Convert.ToDouble(BoltPropertiesRow.Item("HoleClear"))
                     oHole.HoleArranger = New RectangularArranger(New Matrix2d, 0, 0, 1, 1)
-                    oHole.HoleType = Hole.eHoleType.kCircular
+                    oHole.HoleType = Hole.eHoleType.kRound
 
-                    Dim MyRayIntersection As IntersectionRay = New IntersectionRay(oPB, Modeler.BodyContext.eBodyContext.kGraphicBody, 500, 500)
+                    Dim MyRayIntersection As IntersectionRay = New IntersectionRay(oPB, Modeler.BodyContext.eBodyContext.kNormal, 500, 500)
                     ' The ray runs from the column start along its axis. If it misses the
                     ' plate, nothing at all is created.
                     If MyRayIntersection.IntersectWith(oBeam.GetPointAtStart, Geometry.GetVectorBetweenPoints(oBeam.GetPointAtStart, oBeam.GetPointAtEnd), iIdxInters) Then
@@ -366,7 +366,7 @@ Public Class HDBoltCageIPlateTri
                         Geometry.GetCloesetEndPoint(oBeam, oPoint, eClosestEnd) 'Check closest end to the intersection point
 
                         Dim oPhysCSClosestEnd As Matrix3d = Nothing
-                        If eClosestEnd = Modelling.Beam.eEnd.kBegin Then
+                        If eClosestEnd = Modelling.Beam.eEnd.kStart Then
                             oPhysCSClosestEnd = oBeam.PhysCSStart 'Match to the beam end orientation
                         ElseIf eClosestEnd = Modelling.Beam.eEnd.kEnd Then
                             oPhysCSClosestEnd = oBeam.PhysCSEnd 'Match to the beam end orientation

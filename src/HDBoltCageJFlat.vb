@@ -66,15 +66,15 @@ Public Class HDBoltCageJFlat
     Public Sub Query(ByVal UI As IUI) Implements IRule.Query
         Dim dWeldPoint As New Point3d
         Dim eError As eUIErrorCodes = 0
-        Dim oColObject() As FilerObject = UI.SelectObjects(eInputFilerObject.kStraightBeam, eError)
+        Dim oColObject() As FilerObject = UI.SelectObjects(eFilterType.kBeam, eError)
 
         ' A cancelled or invalid selection aborts Query with the localized message, and no input
         ' objects are attached to the joint.
-        If eError = eUIErrorCodes.kCanceled OrElse eError = eUIErrorCodes.kInvalidArg Then Throw New InvalidOperationException(DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
+        If eError = eUIErrorCodes.eCancel OrElse eError = eUIErrorCodes.eRTCancel Then Throw New InvalidOperationException(DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
 
         eError = 0
-        Dim oColObjects2() As FilerObject = UI.SelectObjects(eInputFilerObject.kPlateBase, eError)
-        If eError = eUIErrorCodes.kCanceled OrElse eError = eUIErrorCodes.kInvalidArg Then Throw New InvalidOperationException(DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
+        Dim oColObjects2() As FilerObject = UI.SelectObjects(eFilterType.kPlateBase, eError)
+        If eError = eUIErrorCodes.eCancel OrElse eError = eUIErrorCodes.eRTCancel Then Throw New InvalidOperationException(DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
 
         ' Only the first object of each selection is used, in the order column then base plate.
         ' CreateObjects relies on this order when it reads the inputs back.
@@ -217,7 +217,7 @@ Public Class HDBoltCageJFlat
         'Set the header of the tab
         Builder.SheetPromptId = 190252
         Builder.FirstPageBitmapIdx = 190028
-        Builder.SheetDimension = IRuleUIBuilder.eSheetDimension.kStandard
+        Builder.SheetDimension = IRuleUIBuilder.eSheetDimension.eSmall
 
         'Main page
         Dim MainPageId As Integer = Builder.BuildRulePage(190330, -1, 190021)
@@ -226,27 +226,27 @@ Public Class HDBoltCageJFlat
         Builder.AddSelectorCustom(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190340), "BoltConfig", "RULE_HDBoltCage_BoltConfig")
         ' Each control name must equal a key written in Save so the dialog edits the saved value.
         ' Lengths use kAuto so they follow the drawing units.
-        Builder.AddTextBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190341), "CentersDX", GetType(Double), Units.Unit.eUnitType.kAuto)
-        Builder.AddTextBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190342), "CentersDY", GetType(Double), Units.Unit.eUnitType.kAuto)
+        Builder.AddTextBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190341), "CentersDX", GetType(Double), Units.Unit.eUnitType.kDistance)
+        Builder.AddTextBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190342), "CentersDY", GetType(Double), Units.Unit.eUnitType.kDistance)
         Builder.AddTextBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190343), "CentersNX", GetType(Integer))
         Builder.AddTextBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190344), "CentersNY", GetType(Integer))
         ' Rotation is entered and stored in degrees. CreateObjects converts it to radians.
         Builder.AddTextBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190345), "Rotation", GetType(Double), Units.Unit.eUnitType.kAngle)
-        Builder.AddTextBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190346), "XOffset", GetType(Double), Units.Unit.eUnitType.kAuto)
-        Builder.AddTextBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190347), "YOffset", GetType(Double), Units.Unit.eUnitType.kAuto)
+        Builder.AddTextBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190346), "XOffset", GetType(Double), Units.Unit.eUnitType.kDistance)
+        Builder.AddTextBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190347), "YOffset", GetType(Double), Units.Unit.eUnitType.kDistance)
         ' Projection2 becomes the cage leg extension, and Projection3 becomes the projection on
         ' the flat J.
-        Builder.AddTextBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190348), "Projection2", GetType(Double), Units.Unit.eUnitType.kAuto)
-        Builder.AddTextBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190349), "Projection3", GetType(Double), Units.Unit.eUnitType.kAuto)
+        Builder.AddTextBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190348), "Projection2", GetType(Double), Units.Unit.eUnitType.kDistance)
+        Builder.AddTextBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190349), "Projection3", GetType(Double), Units.Unit.eUnitType.kDistance)
         ' IgnoreInner is stored as 0 or 1. CreateObjects treats any non-zero value as true.
         Builder.AddCheckBox(MainPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190350), "IgnoreInner")
 
         'Bolt Settings
         Dim BoltPageId As Integer = Builder.BuildRulePage(190331, -1, 190012)
         Builder.AddSelectorCustom(BoltPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190355), "ProjectionOrigin", "RULE_HDBoltCage_ProjectionOrigin")
-        Builder.AddTextBox(BoltPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190356), "Projection1", GetType(Double), Units.Unit.eUnitType.kAuto)
-        Builder.AddTextBox(BoltPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190357), "GroutThickness", GetType(Double), Units.Unit.eUnitType.kAuto)
-        Builder.AddTextBox(BoltPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190358), "Embedment", GetType(Double), Units.Unit.eUnitType.kAuto)
+        Builder.AddTextBox(BoltPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190356), "Projection1", GetType(Double), Units.Unit.eUnitType.kDistance)
+        Builder.AddTextBox(BoltPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190357), "GroutThickness", GetType(Double), Units.Unit.eUnitType.kDistance)
+        Builder.AddTextBox(BoltPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190358), "Embedment", GetType(Double), Units.Unit.eUnitType.kDistance)
         Builder.AddTextBox(BoltPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190359), "ThreadLength1", GetType(String))
         Builder.AddSelectorCustom(BoltPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190360), "BoltArranger", "RULE_HDBoltCage_Arranger")
 
@@ -260,7 +260,7 @@ Public Class HDBoltCageJFlat
         ' The tie bar profile combo lists only the shapes Common allows for this grade list.
         Dim allowedGrades As New List(Of String) From {"D"}
         Builder.AddSelectorCustom(TieBarPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190363), "TieBarType", "RULE_HDBoltCage_TieBarTypes")
-        Builder.AddSelector(TieBarPageId, IRuleUIBuilder.eSelectorType.kCombo, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190364), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", allowedGrades))
+        Builder.AddSelector(TieBarPageId, IRuleUIBuilder.eSelectorType.selectorProfile, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190364), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", allowedGrades))
         ' Tie bar centres are free text, parsed by Strings.GetSpacings into successive downward
         ' steps.
         Builder.AddTextBox(TieBarPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190365), "TieBarCenters", GetType(String))

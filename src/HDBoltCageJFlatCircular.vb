@@ -90,12 +90,12 @@ Public Class HDBoltCageJFlatCircular
         ' Only the first selected object of each pick is used. Cancel or invalid input aborts with
         ' a message.
         Dim oObjs1 As CADAccess.FilerObject() = UI.SelectObjects(163, eUIError)
-        If eUIError = eUIErrorCodes.eUserExit OrElse eUIError = eUIErrorCodes.eInvalidInput Then Throw New System.InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(190060))
+        If eUIError = eUIErrorCodes.eCancel OrElse eUIError = eUIErrorCodes.eRTCancel Then Throw New System.InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(190060))
 
         ' Plate
         eUIError = eUIErrorCodes.eNoError
         Dim oObjs2 As CADAccess.FilerObject() = UI.SelectObjects(30287, eUIError)
-        If eUIError = eUIErrorCodes.eUserExit OrElse eUIError = eUIErrorCodes.eInvalidInput Then Throw New System.InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(190060))
+        If eUIError = eUIErrorCodes.eCancel OrElse eUIError = eUIErrorCodes.eRTCancel Then Throw New System.InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(190060))
 
         'Add Objects
         Dim oObjsAll = New CADAccess.FilerObject() {oObjs1(0), oObjs2(0)}
@@ -243,26 +243,26 @@ Public Class HDBoltCageJFlatCircular
     Public Sub GetRulePages(Builder As ConstructionTypes.IRuleUIBuilder) Implements ConstructionTypes.IRule.GetRulePages
         Builder.SheetPromptId = 190256
         Builder.FirstPageBitmapIdx = 190032
-        Builder.SheetDimension = ConstructionTypes.IRuleUIBuilder.eSheetDimension.eAuto
+        Builder.SheetDimension = ConstructionTypes.IRuleUIBuilder.eSheetDimension.eSmall
 
         ' Control names match the filer keys used in Save and Load.
         Dim rulePage1 = Builder.BuildRulePage(190500, -1, 190022)
         Builder.AddSelectorCustom(rulePage1, AstCrtlDb.Instance.readUPS_PRP(190510), "BoltConfig", "RULE_HDBoltCage_BoltConfig")
-        Builder.AddTextBox(rulePage1, AstCrtlDb.Instance.readUPS_PRP(190511), "CentersDX", GetType(Double), Unit.eUnitType.kLength)
+        Builder.AddTextBox(rulePage1, AstCrtlDb.Instance.readUPS_PRP(190511), "CentersDX", GetType(Double), Unit.eUnitType.kDistance)
         Builder.AddTextBox(rulePage1, AstCrtlDb.Instance.readUPS_PRP(190512), "CentersNX", GetType(Integer))
         Builder.AddTextBox(rulePage1, AstCrtlDb.Instance.readUPS_PRP(190513), "Rotation", GetType(Double), Unit.eUnitType.kAngle)
-        Builder.AddTextBox(rulePage1, AstCrtlDb.Instance.readUPS_PRP(190514), "XOffset", GetType(Double), Unit.eUnitType.kLength)
-        Builder.AddTextBox(rulePage1, AstCrtlDb.Instance.readUPS_PRP(190515), "YOffset", GetType(Double), Unit.eUnitType.kLength)
-        Builder.AddTextBox(rulePage1, AstCrtlDb.Instance.readUPS_PRP(190516), "Projection2", GetType(Double), Unit.eUnitType.kLength)
+        Builder.AddTextBox(rulePage1, AstCrtlDb.Instance.readUPS_PRP(190514), "XOffset", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddTextBox(rulePage1, AstCrtlDb.Instance.readUPS_PRP(190515), "YOffset", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddTextBox(rulePage1, AstCrtlDb.Instance.readUPS_PRP(190516), "Projection2", GetType(Double), Unit.eUnitType.kDistance)
 
-        Builder.AddTextBox(rulePage1, AstCrtlDb.Instance.readUPS_PRP(190517), "Projection3", GetType(Double), Unit.eUnitType.kLength)
+        Builder.AddTextBox(rulePage1, AstCrtlDb.Instance.readUPS_PRP(190517), "Projection3", GetType(Double), Unit.eUnitType.kDistance)
         Builder.AddCheckBox(rulePage1, AstCrtlDb.Instance.readUPS_PRP(190518), "IgnoreInner")
 
         Dim rulePage2 = Builder.BuildRulePage(190501, -1, 190012)
         Builder.AddSelectorCustom(rulePage2, AstCrtlDb.Instance.readUPS_PRP(190525), "ProjectionOrigin", "RULE_HDBoltCage_ProjectionOrigin")
-        Builder.AddTextBox(rulePage2, AstCrtlDb.Instance.readUPS_PRP(190526), "Projection1", GetType(Double), Unit.eUnitType.kLength)
-        Builder.AddTextBox(rulePage2, AstCrtlDb.Instance.readUPS_PRP(190527), "GroutThickness", GetType(Double), Unit.eUnitType.kLength)
-        Builder.AddTextBox(rulePage2, AstCrtlDb.Instance.readUPS_PRP(190528), "Embedment", GetType(Double), Unit.eUnitType.kLength)
+        Builder.AddTextBox(rulePage2, AstCrtlDb.Instance.readUPS_PRP(190526), "Projection1", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddTextBox(rulePage2, AstCrtlDb.Instance.readUPS_PRP(190527), "GroutThickness", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddTextBox(rulePage2, AstCrtlDb.Instance.readUPS_PRP(190528), "Embedment", GetType(Double), Unit.eUnitType.kDistance)
         Builder.AddTextBox(rulePage2, AstCrtlDb.Instance.readUPS_PRP(190529), "ThreadLength1", GetType(String))
 
         Dim rulePage3 = Builder.BuildRulePage(190502, -1, 190013)
@@ -273,7 +273,7 @@ Public Class HDBoltCageJFlatCircular
         Dim LHeadshape As New List(Of String)
         LHeadshape.Add("D")
         Builder.AddSelectorCustom(rulePage4, AstCrtlDb.Instance.readUPS_PRP(190532), "TieBarType", "RULE_HDBoltCage_TieBarTypesCirc")
-        Builder.AddSelector(rulePage4, IRuleUIBuilder.eSelectorType.eShapeDialog, AstCrtlDb.Instance.readUPS_PRP(190533), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", LHeadshape))
+        Builder.AddSelector(rulePage4, IRuleUIBuilder.eSelectorType.selectorProfile, AstCrtlDb.Instance.readUPS_PRP(190533), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", LHeadshape))
         Builder.AddTextBox(rulePage4, AstCrtlDb.Instance.readUPS_PRP(190534), "TieBarCenters", GetType(String))
 
         Dim rulePage5 = Builder.BuildRulePage(190504, -1, 190015)
@@ -350,7 +350,7 @@ Public Class HDBoltCageJFlatCircular
 
                     ' A ray cast from the column start along its axis finds the base plate. The
                     ' lowest Z hit point becomes the cage origin. With no hit, nothing is built.
-                    Dim oIntersectionRay As New IntersectionRay(oPlateBase, eBodyContext.kBasic, 500, 500)
+                    Dim oIntersectionRay As New IntersectionRay(oPlateBase, eBodyContext.kNormal, 500, 500)
                     If oIntersectionRay.IntersectWith(oBeam.GetPointAtStart,
                                                       Geometry.GetVectorBetweenPoints(oBeam.GetPointAtStart, oBeam.GetPointAtEnd), nFace) Then
                         Dim lowerPoint As Point3d = oIntersectionRay.GetLowestZPoint

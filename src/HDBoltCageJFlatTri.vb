@@ -77,12 +77,12 @@ Public Class HDBoltCageJFlatTri
         Dim err As eUIErrorCodes
 
         Dim pcols() As FilerObject = UI.SelectObjects(163, err)
-        If (err = eUIErrorCodes.eCancel Or err = eUIErrorCodes.eKeywordEntered) Then
+        If (err = eUIErrorCodes.eCancel Or err = eUIErrorCodes.eRTCancel) Then
             Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
 
         Dim pamplPlates() As FilerObject = UI.SelectObjects(30287, err)
-        If (err = eUIErrorCodes.eCancel Or err = eUIErrorCodes.eKeywordEntered) Then
+        If (err = eUIErrorCodes.eCancel Or err = eUIErrorCodes.eRTCancel) Then
             Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
         ' Only the first object of each selection is used. The column goes first and the base
@@ -321,7 +321,7 @@ Public Class HDBoltCageJFlatTri
 
         Builder.AddSelectorCustom(pgTieBars, AstCrtlDb.Instance.readUPS_PRP(190648), "TieBarType", "RULE_HDBoltCage_TieBarTypes")
         ' profile
-        Builder.AddSelector(pgTieBars, IRuleUIBuilder.eSelectorType.eProfile, AstCrtlDb.Instance.readUPS_PRP(190649), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", allowedList))
+        Builder.AddSelector(pgTieBars, IRuleUIBuilder.eSelectorType.selectorProfile, AstCrtlDb.Instance.readUPS_PRP(190649), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", allowedList))
 
         'centers
         Builder.AddTextBox(pgTieBars, AstCrtlDb.Instance.readUPS_PRP(190650), "TieBarCenters", GetType(String))
@@ -414,7 +414,7 @@ Public Class HDBoltCageJFlatTri
                     ' A single 1 x 1 arranger. The actual hole positions are supplied per
                     ' plate through DrillPoints before each plate is created.
                     holedata.HoleArranger = New RectangularArranger(New Matrix2d, 0, 0, 1, 1)
-                    holedata.HoleType = CType(1, Hole.eHoleType)
+                    holedata.HoleType = Hole.eHoleType.kRound
 
                     ' insert height positions for the different planes
                     Dim myIntersectionRay As IntersectionRay = New IntersectionRay(basePlateBeam, 0, 500, 500)

@@ -46,16 +46,16 @@ Public Class HDBoltCageU
         Dim inputList As IEnumerable(Of Autodesk.AdvanceSteel.CADAccess.FilerObject)            ' Liste von Input objekts
 
         ' Reset before each selection so the plate check does not see the column's code.
-        Dim errorCode = Autodesk.AdvanceSteel.ConstructionTypes.eUIErrorCodes.NoError
-        column = UI.SelectObjects(Autodesk.AdvanceSteel.ConstructionTypes.IUI.eFilterType.kEditBeam, errorCode)
+        Dim errorCode = Autodesk.AdvanceSteel.ConstructionTypes.eUIErrorCodes.eNoError
+        column = UI.SelectObjects(Autodesk.AdvanceSteel.ConstructionTypes.eFilterType.kBeam, errorCode)
         ' Only UserCancel and Unspecified abort; other codes go on to the indexing below.
-        If errorCode = Autodesk.AdvanceSteel.ConstructionTypes.eUIErrorCodes.UserCancel Or errorCode = Autodesk.AdvanceSteel.ConstructionTypes.eUIErrorCodes.Unspecified Then
+        If errorCode = Autodesk.AdvanceSteel.ConstructionTypes.eUIErrorCodes.eCancel Or errorCode = Autodesk.AdvanceSteel.ConstructionTypes.eUIErrorCodes.eRTCancel Then
             Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(190060))           ' 'Selection cancelled'
         End If
 
-        errorCode = Autodesk.AdvanceSteel.ConstructionTypes.eUIErrorCodes.NoError
-        plate = UI.SelectObjects(Autodesk.AdvanceSteel.ConstructionTypes.IUI.eFilterType.kEditPlate, errorCode)
-        If errorCode = Autodesk.AdvanceSteel.ConstructionTypes.eUIErrorCodes.UserCancel Or errorCode = Autodesk.AdvanceSteel.ConstructionTypes.eUIErrorCodes.Unspecified Then
+        errorCode = Autodesk.AdvanceSteel.ConstructionTypes.eUIErrorCodes.eNoError
+        plate = UI.SelectObjects(Autodesk.AdvanceSteel.ConstructionTypes.eFilterType.kPlateBase, errorCode)
+        If errorCode = Autodesk.AdvanceSteel.ConstructionTypes.eUIErrorCodes.eCancel Or errorCode = Autodesk.AdvanceSteel.ConstructionTypes.eUIErrorCodes.eRTCancel Then
             Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(190060))           ' 'Selection cancelled'
         End If
 
@@ -198,25 +198,25 @@ Public Class HDBoltCageU
         Builder.SheetPromptId = 190250 ' %1 Dialog
         Builder.FirstPageBitmapIdx = 190026 ' Bitmap=
 
-        Builder.SheetDimension = Autodesk.AdvanceSteel.ConstructionTypes.IRuleUIBuilder.eSheetDimension.kLarge
+        Builder.SheetDimension = Autodesk.AdvanceSteel.ConstructionTypes.IRuleUIBuilder.eSheetDimension.eSmall
 
         Dim rulePageID = Builder.BuildRulePage(190265, -1, 190025)   ' 'Bolts Setup', 'Bolt Config'
 
         ' The chosen Key is looked up in the same table in CreateObjects.
         Builder.AddSelectorCustom(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190270), "BoltConfig", "RULE_HDBoltCage_BoltConfig")
 
-        Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190271), "CentersDX", GetType(Double), eUnitType.kLinear)
+        Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190271), "CentersDX", GetType(Double), eUnitType.kDistance)
         Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190272), "CentersNY", GetType(Integer))
-        Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190273), "CentersDY", GetType(Double), eUnitType.kLinear)
+        Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190273), "CentersDY", GetType(Double), eUnitType.kDistance)
         Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190274), "Rotation", GetType(Double), eUnitType.kAngle)
-        Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190275), "XOffset", GetType(Double), eUnitType.kLinear)
-        Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190276), "YOffset", GetType(Double), eUnitType.kLinear)
+        Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190275), "XOffset", GetType(Double), eUnitType.kDistance)
+        Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190276), "YOffset", GetType(Double), eUnitType.kDistance)
 
         rulePageID = Builder.BuildRulePage(190266, -1, 190012)
         Builder.AddSelectorCustom(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190280), "ProjectionOrigin", "RULE_HDBoltCage_ProjectionOrigin")
-        Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190281), "Projection1", GetType(Double), eUnitType.kLinear)
-        Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190282), "GroutThickness", GetType(Double), eUnitType.kLinear)
-        Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190283), "Embedment", GetType(Double), eUnitType.kLinear)
+        Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190281), "Projection1", GetType(Double), eUnitType.kDistance)
+        Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190282), "GroutThickness", GetType(Double), eUnitType.kDistance)
+        Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190283), "Embedment", GetType(Double), eUnitType.kDistance)
         Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190284), "ThreadLength1", GetType(String))
 
         rulePageID = Builder.BuildRulePage(190267, -1, 190013)
@@ -230,7 +230,7 @@ Public Class HDBoltCageU
         allowedName.Add("D")
         ' Only keys 1, 2 and 3 produce bars in CreateObjects.
         Builder.AddSelectorCustom(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190287), "TieBarType", "RULE_HDBoltCage_TieBarTypes")
-        Builder.AddSelector(rulePageID, Autodesk.AdvanceSteel.ConstructionTypes.IRuleUIBuilder.eSelectorType.kEditText, AstCrtlDb.Instance.readUPS_PRP(190288), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", allowedName))
+        Builder.AddSelector(rulePageID, Autodesk.AdvanceSteel.ConstructionTypes.IRuleUIBuilder.eSelectorType.selectorProfile, AstCrtlDb.Instance.readUPS_PRP(190288), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", allowedName))
         ' Parsed by GetSpacings as successive distances down from the plate.
         Builder.AddTextBox(rulePageID, AstCrtlDb.Instance.readUPS_PRP(190289), "TieBarCenters", GetType(String))
     End Sub
@@ -308,7 +308,7 @@ Public Class HDBoltCageU
 
 
                     'with baseplate, find the lowest point on the column
-                    Dim oPlateSubRay As New IntersectionRay(CType(oPlate, AtomicElement), eBodyContext.eTheModel, 500, 500)
+                    Dim oPlateSubRay As New IntersectionRay(CType(oPlate, AtomicElement), eBodyContext.kNormal, 500, 500)
 
                     ' The ray runs from the column start toward its end; with no hit on the plate,
                     ' nothing is created.

@@ -78,15 +78,15 @@ Public Class HDBoltCageUCircular
         Dim eReturnState As eUIErrorCodes
         ' Selection order fixes input order. CreateObjects reads element 0 as the column and
         ' element 1 as the base plate.
-        Dim vsfFilerColumn As Autodesk.AdvanceSteel.CADAccess.FilerObject() = UI.SelectObjects(eEntity.eBeam, eReturnState)
-        If (eReturnState = eUIErrorCodes.IsEmpty OrElse eReturnState = eUIErrorCodes.IsNull) Then
+        Dim vsfFilerColumn As Autodesk.AdvanceSteel.CADAccess.FilerObject() = UI.SelectObjects(eFilterType.kBeam, eReturnState)
+        If (eReturnState = eUIErrorCodes.eCancel OrElse eReturnState = eUIErrorCodes.eRTCancel) Then
             Throw New Exception(DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
 
         ' Select Baseplate
         Dim eReturnState1 As eUIErrorCodes
         Dim vsfBasePlate As Autodesk.AdvanceSteel.CADAccess.FilerObject() = UI.SelectObjects(30287, eReturnState1)
-        If (eReturnState1 = eUIErrorCodes.IsEmpty OrElse eReturnState1 = eUIErrorCodes.IsNull) Then
+        If (eReturnState1 = eUIErrorCodes.eCancel OrElse eReturnState1 = eUIErrorCodes.eRTCancel) Then
             Throw New Exception(DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
         ' Only the first object of each selection is used; any extra selected objects are ignored.
@@ -251,25 +251,25 @@ Public Class HDBoltCageUCircular
     Public Sub GetRulePages(ByVal Builder As Autodesk.AdvanceSteel.ConstructionTypes.IRuleUIBuilder) Implements Autodesk.AdvanceSteel.ConstructionTypes.IRule.GetRulePages
         Builder.SheetPromptId = 190254 ' eRule_UI
         Builder.FirstPageBitmapIdx = 190030
-        Builder.SheetDimension = Autodesk.AdvanceSteel.ConstructionTypes.IRuleUIBuilder.eSheetDimension.smallest
+        Builder.SheetDimension = Autodesk.AdvanceSteel.ConstructionTypes.IRuleUIBuilder.eSheetDimension.eSmall
         ' rule page 0 - no parts visibility
         Dim ipageBoltLayout As Integer = Builder.BuildRulePage(190420, -1, 190024)
         ' The selected value is the table Key that CreateObjects uses to look up the bolt row.
         Builder.AddSelectorCustom(ipageBoltLayout, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190430), "BoltConfig", "RULE_HDBoltCage_BoltConfig")
         ' Each property name passed to the builder must equal the filer key used in Save and Load.
-        Builder.AddTextBox(ipageBoltLayout, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190431), "CentersDX", GetType(Double), Autodesk.AdvanceSteel.DotNetRoots.Units.Unit.eUnitType.kLength)
-        Builder.AddTextBox(ipageBoltLayout, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190432), "CentersDY", GetType(Double), Autodesk.AdvanceSteel.DotNetRoots.Units.Unit.eUnitType.kLength)
+        Builder.AddTextBox(ipageBoltLayout, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190431), "CentersDX", GetType(Double), Autodesk.AdvanceSteel.DotNetRoots.Units.Unit.eUnitType.kDistance)
+        Builder.AddTextBox(ipageBoltLayout, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190432), "CentersDY", GetType(Double), Autodesk.AdvanceSteel.DotNetRoots.Units.Unit.eUnitType.kDistance)
         Builder.AddTextBox(ipageBoltLayout, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190433), "CentersNX", GetType(Integer))
         Builder.AddTextBox(ipageBoltLayout, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190434), "Rotation", GetType(Double), Autodesk.AdvanceSteel.DotNetRoots.Units.Unit.eUnitType.kAngle)
-        Builder.AddTextBox(ipageBoltLayout, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190435), "XOffset", GetType(Double), Autodesk.AdvanceSteel.DotNetRoots.Units.Unit.eUnitType.kLength)
-        Builder.AddTextBox(ipageBoltLayout, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190436), "YOffset", GetType(Double), Autodesk.AdvanceSteel.DotNetRoots.Units.Unit.eUnitType.kLength)
+        Builder.AddTextBox(ipageBoltLayout, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190435), "XOffset", GetType(Double), Autodesk.AdvanceSteel.DotNetRoots.Units.Unit.eUnitType.kDistance)
+        Builder.AddTextBox(ipageBoltLayout, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190436), "YOffset", GetType(Double), Autodesk.AdvanceSteel.DotNetRoots.Units.Unit.eUnitType.kDistance)
         Builder.AddCheckBox(ipageBoltLayout, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190437), "IgnoreInner")
         'Bolt Properties
         Dim ipageBoltProp As Integer = Builder.BuildRulePage(190421, -1, 190012) 'Bolt Properties
         Builder.AddSelectorCustom(ipageBoltProp, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190440), "ProjectionOrigin", "RULE_HDBoltCage_ProjectionOrigin")
-        Builder.AddTextBox(ipageBoltProp, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190441), "Projection1", GetType(Double), Autodesk.AdvanceSteel.DotNetRoots.Units.Unit.eUnitType.kLength)
-        Builder.AddTextBox(ipageBoltProp, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190442), "GroutThickness", GetType(Double), Autodesk.AdvanceSteel.DotNetRoots.Units.Unit.eUnitType.kLength)
-        Builder.AddTextBox(ipageBoltProp, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190443), "Embedment", GetType(Double), Autodesk.AdvanceSteel.DotNetRoots.Units.Unit.eUnitType.kLength)
+        Builder.AddTextBox(ipageBoltProp, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190441), "Projection1", GetType(Double), Autodesk.AdvanceSteel.DotNetRoots.Units.Unit.eUnitType.kDistance)
+        Builder.AddTextBox(ipageBoltProp, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190442), "GroutThickness", GetType(Double), Autodesk.AdvanceSteel.DotNetRoots.Units.Unit.eUnitType.kDistance)
+        Builder.AddTextBox(ipageBoltProp, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190443), "Embedment", GetType(Double), Autodesk.AdvanceSteel.DotNetRoots.Units.Unit.eUnitType.kDistance)
         Builder.AddTextBox(ipageBoltProp, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190444), "ThreadLength1", GetType(String))
 
         Dim ipageFixtures As Integer = Builder.BuildRulePage(190422, -1, 190013)
@@ -283,7 +283,7 @@ Public Class HDBoltCageUCircular
         Dim strlstSOItems As New List(Of String) From {"D"}
         ' A value of 0 means no tie bars; CreateObjects builds types 1 to 4.
         Builder.AddSelectorCustom(ipageTieBars, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190447), "TieBarType", "RULE_HDBoltCage_TieBarTypesCirc") 'Type of tie bar
-        Builder.AddSelector(ipageTieBars, Autodesk.AdvanceSteel.ConstructionTypes.IRuleUIBuilder.eSelectorType.kProfileSelectorList, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190448), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", strlstSOItems)) 'Tie bar profile
+        Builder.AddSelector(ipageTieBars, Autodesk.AdvanceSteel.ConstructionTypes.IRuleUIBuilder.eSelectorType.selectorProfile, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190448), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", strlstSOItems)) 'Tie bar profile
         Builder.AddTextBox(ipageTieBars, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190449), "TieBarCenters", GetType(String)) 'Centers
     End Sub
 
@@ -358,7 +358,7 @@ Public Class HDBoltCageUCircular
                     ' This is a single-position arranger. Each plate gets its hole positions from
                     ' the DrillPoints set below.
                     holeDetail.HoleArranger = New Autodesk.AdvanceSteel.Arrangement.RectangularArranger(New Autodesk.AdvanceSteel.Geometry.Matrix2d, 0.0, 0.0, 1, 1)
-                    holeDetail.HoleType = Autodesk.AdvanceSteel.Contours.Hole.eHoleType.kCircular
+                    holeDetail.HoleType = Autodesk.AdvanceSteel.Contours.Hole.eHoleType.kRound
 
                     Dim column_ray As New IntersectionRay(aBasePlate, Autodesk.AdvanceSteel.Modeler.BodyContext.eBodyContext.kNormal, 500.0, 500.0)
                     ' The column axis runs from its start towards its end and is intersected with
@@ -368,7 +368,7 @@ Public Class HDBoltCageUCircular
                         Dim ptMiddle As Autodesk.AdvanceSteel.Geometry.Point3d = column_ray.GetLowestZPoint
 
                         Dim HDCreator As New HDCreator(m_iBoltShapeType, m_iProjectOrigin, ptMiddle)
-                        Dim vBoltEnd As Beam.eEnd = Beam.eEnd.kNoEnd
+                        Dim vBoltEnd As Beam.eEnd = Beam.eEnd.kBoth
                         ' The insert matrix follows the physical coordinate system of the column
                         ' end nearest the hit point.
                         Geometry.GetCloesetEndPoint(aSteelCol, ptMiddle, vBoltEnd)

@@ -14,7 +14,7 @@ Public Class IntersectionRay
     ''' earlier body.
     ''' </summary>
     Private m_IntersectionObject As AtomicElement
-    Private m_eResolution As BodyContext.eBodyContext = BodyContext.eBodyContext.NormalBody
+    Private m_eResolution As BodyContext.eBodyContext = BodyContext.eBodyContext.kNormal
     Private m_LstPoints As New List(Of MyPoint)
     Private m_HitPoints() As Point3d
     ''' <summary>

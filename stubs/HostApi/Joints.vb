@@ -15,50 +15,14 @@ Namespace Autodesk.AdvanceSteel.ConstructionTypes
     ''' <summary>0 is success, 1 a cancelled pick, 2 a pick that gave nothing.</summary>
     Public Enum eUIErrorCodes
         eNoError = 0
-        kNone = 0
-        NoError = 0
         eCancel = 1
-        kUICancel = 1
-        eUIUserCancel = 1
-        ERROR_EXIT_BY_CANCEL = 1
-        kCanceled = 1
-        eUserExit = 1
-        UserCancel = 1
-        IsEmpty = 1
         eRTCancel = 2
-        kUIError = 2
-        eUIEvaluatedCancel = 2
-        ERROR_NO_OBJECT_SELECTED = 2
-        kInvalidArg = 2
-        eInvalidInput = 2
-        Unspecified = 2
-        IsNull = 2
-        eKeywordEntered = 2
     End Enum
 
-    ' Selection filters: a column (163) or a base plate (30287), under each name the rules use.
-    Public Enum eSelOptions
-        selSingleBeam = 163
-        selBasePlate = 30287
-    End Enum
+    ' Selection filters: a column (163) or a base plate (30287).
     Public Enum eFilterType
         kBeam = 163
         kPlateBase = 30287
-    End Enum
-    Public Enum eUIFilters
-        SteelBeam = 163
-        SteelBasePlate = 30287
-    End Enum
-    Public Enum eUIFilter
-        kBeam = 163
-        kPlateBase = 30287
-    End Enum
-    Public Enum eInputFilerObject
-        kStraightBeam = 163
-        kPlateBase = 30287
-    End Enum
-    Public Enum eEntity
-        eBeam = 163
     End Enum
 
     Public Class CreatedObjectInformation
@@ -68,10 +32,6 @@ Namespace Autodesk.AdvanceSteel.ConstructionTypes
     End Class
 
     Public MustInherit Class IUI
-        Enum eFilterType
-            kEditBeam = 163
-            kEditPlate = 30287
-        End Enum
         Public MustOverride Function SelectObjects(Filter As Integer, ByRef ErrorCode As eUIErrorCodes) As FilerObject()
     End Class
 
@@ -84,28 +44,11 @@ Namespace Autodesk.AdvanceSteel.ConstructionTypes
 
     Public MustInherit Class IRuleUIBuilder
         Enum eSheetDimension
-            Width120 = 0
-            kDefault = 0
-            SingleDimension = 0
             eSmall = 0
-            kRectangular = 0
-            eAuto = 0
-            kStandard = 0
-            kLarge = 0
-            smallest = 0
         End Enum
-        ''' <summary>The profile selector, under each name the rules use.</summary>
+        ''' <summary>The profile selector.</summary>
         Enum eSelectorType
-            eDbSechsKant = 0
-            eProfile = 0
-            eShapeDialog = 0
-            kCombo = 0
-            kEditText = 0
-            kProfileNameSort = 0
-            kProfileSelectorList = 0
-            kProfileSelectorWithTablePromptOrigin = 0
             selectorProfile = 0
-            ST_AllowProfGroupAndShape = 0
         End Enum
         Public Property SheetPromptId As Integer
         Public Property FirstPageBitmapIdx As Integer

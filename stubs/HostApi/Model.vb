@@ -67,12 +67,7 @@ End Namespace
 Namespace Autodesk.AdvanceSteel.Modeler
     Public Class BodyContext
         Public Enum eBodyContext
-            NormalBody = 0
             kNormal = 0
-            eAllModels = 0
-            kGraphicBody = 0
-            eTheModel = 0
-            kBasic = 0
         End Enum
     End Class
 
@@ -127,8 +122,6 @@ Namespace Autodesk.AdvanceSteel.Contours
     Public Class Hole
         Public Enum eHoleType
             kRound = 1
-            kCylindric = 1
-            kCircular = 1
         End Enum
         Public ReadOnly Property Diameter As Double
         Public Sub New(Diameter As Double)
@@ -142,10 +135,8 @@ Namespace Autodesk.AdvanceSteel.Modelling
         Inherits ConstructionTypes.AtomicElement
         Public Enum eEnd
             kStart = 1
-            kBegin = 1
             kEnd = 2
             kBoth = 3
-            kNoEnd = 3
         End Enum
         Public Enum eRefAxis
             kContourCenter = 9

@@ -51,14 +51,7 @@ Namespace Autodesk.AdvanceSteel.DotNetRoots.Units
     Public Class Unit
         Public Enum eUnitType
             kDistance = 0
-            kLength = 0
-            kLinear = 0
-            kUTSmallLength = 0
-            kAuto = 0
             kAngle = 1
-            kAngleUnit = 1
-            kUTAngle = 1
-            kUT_Pol_Angle = 1
         End Enum
         ''' <summary>Values are millimetres, written and read as plain numbers.</summary>
         Public Function IsValid(Text As String) As Boolean
