@@ -65,11 +65,11 @@ Public Module Common
     ''' class part must not contain those characters. "UNI#@§@#HEA200" gives "UNI". Text without a
     ''' marker comes back whole.
     ''' </summary>
-    Function GetProfileClass(passedPoint As String) As String
+    Function GetProfileClass(FullProfileName As String) As String
         Dim seperator As String = "#@§@#"
-        Dim LicenceSet() As String
-        LicenceSet = passedPoint.Split(seperator.ToCharArray)
-        Return LicenceSet.First
+        Dim NameParts() As String
+        NameParts = FullProfileName.Split(seperator.ToCharArray)
+        Return NameParts.First
     End Function
 
 
@@ -77,11 +77,11 @@ Public Module Common
     ''' Takes the text after the last '#', '@' or '§', so the name must not contain them.
     ''' "UNI#@§@#HEA200" gives "HEA200". Text without a marker comes back whole.
     ''' </summary>
-    Function GetProfileName(passedPoint As String) As String
+    Function GetProfileName(FullProfileName As String) As String
         Dim seperator As String = "#@§@#"
-        Dim LicenceSet() As String
-        LicenceSet = passedPoint.Split(seperator.ToCharArray)
-        Return LicenceSet.Last
+        Dim NameParts() As String
+        NameParts = FullProfileName.Split(seperator.ToCharArray)
+        Return NameParts.Last
     End Function
     Public Function GetAcadPointFromASPoint(passedPoint As INTERNAL.Point3d) As ASM.Point3d
         Dim MyPoint As New ASM.Point3d(passedPoint.x, passedPoint.y, passedPoint.z)
@@ -206,8 +206,6 @@ Public Module Common
                                CreateAsStriaghts As Boolean, EdgeOffset As Double,
                                ByRef arrCOI As List(Of IJ.CreatedObjectInformation), ByRef TieCOunt As Integer,
                                Optional ForceCirclePoly As Boolean = False, Optional CentrePoint As INTERNAL.Point3d = Nothing) As List(Of CAD.FilerObject)
-        ' Slant is always True, so each Case Slant below means "when the flag is True".
-        Dim Slant As Boolean = True
         Dim returnlist As New List(Of CAD.FilerObject)
         Dim CurTie As TieBeamsByCorners = New TieBeamsByCorners(TieBarProfile)
 
@@ -221,7 +219,7 @@ Public Module Common
         If CurTie.PointCount >= 2 Then
             CurTie.BendRadius = BendRadius
             Select Case ForceCirclePoly
-                Case Slant
+                Case True
                     ' The circular path sets OffSetCirclcular rather than OffSet and builds the
                     ' geometry around CentrePoint.
                     CurTie.OffSetCirclcular = Offset
@@ -231,7 +229,7 @@ Public Module Common
                     CurTie.InitialiseGeometry()
             End Select
             Select Case CreateAsStriaghts
-                Case Slant
+                Case True
                     ' Straight bars are added to returnlist, and only this path receives
                     ' EdgeOffset.
                     CurTie.Create(arrCOI, returnlist, c_Role_Ties, TieCOunt, EdgeOffset)
@@ -253,21 +251,20 @@ Public Module Common
     Public Function SelectQueryForBasePlate(ByRef UI As IJ.IUI) As IEnumerable(Of CAD.FilerObject)
 
         Dim result As IEnumerable(Of CAD.FilerObject) = {}
-        Dim o2 As New INTERNAL.Point3d
         Dim error1 As IJ.eUIErrorCodes = Nothing
-        Dim arrSelectedObjectsBaseplate = UI.SelectObjects(163, error1)
+        Dim arrSelectedColumns = UI.SelectObjects(163, error1)
         ' Cancelling either selection throws rather than returning a partial result.
         If error1 = IJ.eUIErrorCodes.eCancel OrElse error1 = IJ.eUIErrorCodes.eRTCancel Then _
            Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(SteelErections.L.Index("IDS_GUI_Direct_Selection")))
 
         Dim error2 As IJ.eUIErrorCodes = Nothing
-        Dim arrSelectedObjects = UI.SelectObjects(30287, error2)
+        Dim arrSelectedBasePlates = UI.SelectObjects(30287, error2)
         If error2 = IJ.eUIErrorCodes.eCancel OrElse error2 = IJ.eUIErrorCodes.eRTCancel Then _
            Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(SteelErections.L.Index("IDS_GUI_Direct_Selection")))
 
-        ' The base plate is always at index 0 and the second object at index 1. An empty selection
-        ' that was not cancelled makes First throw.
-        result = {arrSelectedObjectsBaseplate.First, arrSelectedObjects.First}
+        ' The column is at index 0 and the base plate at index 1. An empty selection that was not
+        ' cancelled makes First throw.
+        result = {arrSelectedColumns.First, arrSelectedBasePlates.First}
 
         Return result
     End Function

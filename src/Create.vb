@@ -123,15 +123,15 @@ Module Create
                     ' hole direction follows the plate normal.
                     Dim mAt3 As Matrix3d = New Matrix3d(Geometry.SetMatrixOrigin(shpPlate.GetDefinitionPlaneCS(), P1))
 
-                    Dim chamfer As New ConnectionHolePlate(shpPlate, mAt3)
-                    chamfer.Arranger = HoleDrillingData.HoleArranger
-                    chamfer.SetHoleType(HoleDrillingData.HoleType)
+                    Dim holePlate As New ConnectionHolePlate(shpPlate, mAt3)
+                    holePlate.Arranger = HoleDrillingData.HoleArranger
+                    holePlate.SetHoleType(HoleDrillingData.HoleType)
                     Dim shpHole As New Hole(HoleDrillingData.Diameter)
-                    chamfer.Hole = shpHole
+                    holePlate.Hole = shpHole
 
-                    chamfer.ReprMode = 1
-                    FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(chamfer, arrCOI, "Hole", iCount)
-                    shpPlate.AddFeature(chamfer)
+                    holePlate.ReprMode = 1
+                    FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(holePlate, arrCOI, "Hole", iCount)
+                    shpPlate.AddFeature(holePlate)
                     iCount = iCount + 1
                 Next
                 shpPlate.ReprMode = 1
@@ -177,14 +177,14 @@ Module Create
                 For Each P1 As Point3d In HoleDrillingData.DrillPoints
                     Dim mAt3 As Matrix3d = New Matrix3d(Geometry.SetMatrixOrigin(shpPlate.GetDefinitionPlaneCS(), P1))
 
-                    Dim chamfer As New ConnectionHolePlate(shpPlate, mAt3)
-                    chamfer.Arranger = HoleDrillingData.HoleArranger
-                    chamfer.SetHoleType(HoleDrillingData.HoleType)
+                    Dim holePlate As New ConnectionHolePlate(shpPlate, mAt3)
+                    holePlate.Arranger = HoleDrillingData.HoleArranger
+                    holePlate.SetHoleType(HoleDrillingData.HoleType)
                     Dim shpHole As New Hole(HoleDrillingData.Diameter)
-                    chamfer.Hole = shpHole
+                    holePlate.Hole = shpHole
 
-                    FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(chamfer, arrCOI, "Hole", iCount)
-                    shpPlate.AddFeature(chamfer)
+                    FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(holePlate, arrCOI, "Hole", iCount)
+                    shpPlate.AddFeature(holePlate)
                 Next
 
             End If
@@ -196,32 +196,32 @@ Module Create
                          ByRef arrCOI As List(Of Autodesk.AdvanceSteel.ConstructionTypes.CreatedObjectInformation), _
                          ByRef CreateIndex As Int32, ByRef SpecWeldedParts As List(Of FilerObject))
 
-        Dim nutType As List(Of Integer)
+        Dim FixtureKeys As List(Of Integer)
         Dim myRows = From myRow In PlateFixings.AsEnumerable() _
                  Where myRow.Field(Of Int32)("Key") = PlateFixture Select myRow
         ' SubKeys holds comma-separated integer keys, and their order is the stacking order. First
         ' throws when no row has this Key, and Integer.Parse throws on a blank or non-numeric
         ' entry.
-        nutType = myRows.First()("SubKeys").ToString.Split(","c).Select(Function(s) Integer.Parse(s)).ToList
+        FixtureKeys = myRows.First()("SubKeys").ToString.Split(","c).Select(Function(s) Integer.Parse(s)).ToList
 
         Dim LoadedLength As Double = 0
 
-        For Each NType As Int32 In nutType
+        For Each FixtureKey As Int32 In FixtureKeys
             Dim ProfileName As String = ""
             Dim OffsetLength As Double = 0
 
             ' Keys of 500 and above are looked up in the nut table; lower keys are looked up in
             ' the washer table.
-            If NType >= 500 Then
+            If FixtureKey >= 500 Then
                 Dim myNuts = From myRowN In NutData.AsEnumerable() _
-                     Where myRowN.Field(Of Int32)("Key") = NType Select myRowN
+                     Where myRowN.Field(Of Int32)("Key") = FixtureKey Select myRowN
                 Dim foundRow1 As DataRow = myNuts.First()
                 ProfileName = Strings.GetDiameterFromToken(foundRow1("SymbolsBlockName").ToString, BoltProfile)
                 OffsetLength = Convert.ToDouble(foundRow1("Offset"))
             Else
-                Dim myNuts = From myRowN In WasherData.AsEnumerable() _
-                     Where myRowN.Field(Of Int32)("Key") = NType Select myRowN
-                Dim foundRow1 As DataRow = myNuts.First()
+                Dim myWashers = From myRowN In WasherData.AsEnumerable() _
+                     Where myRowN.Field(Of Int32)("Key") = FixtureKey Select myRowN
+                Dim foundRow1 As DataRow = myWashers.First()
                 ProfileName = Strings.GetDiameterFromToken(foundRow1("SymbolsBlockName").ToString, BoltProfile)
                 OffsetLength = Convert.ToDouble(foundRow1("Offset"))
 
@@ -259,11 +259,11 @@ Module Create
                                  ByRef arrCOI As List(Of Autodesk.AdvanceSteel.ConstructionTypes.CreatedObjectInformation), ByVal CreateRole As String, _
                                         ByRef CreateIndex As Int32, ByRef SpecWeldedParts As List(Of FilerObject))
 
-        Dim sbStiffner As New StraightBeam(BeamProfile, StartPoint, EndPoint, Direction)
-        If Not IsNothing(sbStiffner) Then
-            sbStiffner.Role = CreateRole
-            If FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(sbStiffner, arrCOI, CreateRole, CreateIndex) = True Then
-                SpecWeldedParts.Add(sbStiffner)
+        Dim sbBeam As New StraightBeam(BeamProfile, StartPoint, EndPoint, Direction)
+        If Not IsNothing(sbBeam) Then
+            sbBeam.Role = CreateRole
+            If FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(sbBeam, arrCOI, CreateRole, CreateIndex) = True Then
+                SpecWeldedParts.Add(sbBeam)
             End If
         End If
 

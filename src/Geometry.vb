@@ -28,13 +28,12 @@ Module Geometry
         Dim NewPoint As New Point3d
         NewPoint.Set(OriginPoint.X, OriginPoint.Y, OriginPoint.Z)
 
-        Dim DirCopy As Vector3d = Direction
-        DirCopy.Normalize()
+        Direction.Normalize()
 
         ' Direction is normalized, so the result is exactly Distance from the origin whatever
         ' Direction's length, and a negative Distance goes the opposite way. For example, origin
         ' (0,0,0), Direction (0,0,5) and Distance 10 give (0,0,10).
-        Return NewPoint + DirCopy * Distance
+        Return NewPoint + Direction * Distance
 
     End Function
 
@@ -256,7 +255,7 @@ Module Geometry
     ''' <para>If no vector or angle then returns original matrix.</para></returns>
     ''' <remarks></remarks>
     Function RotateAroundAxisByValue(ByVal CurrentMatrix As Matrix3d, ByVal RotationVec As Vector3d, ByVal RotateValueRad As Double) As Matrix3d
-        Dim newWebMatrix As New Matrix3d
+        Dim RotatedMatrix As New Matrix3d
         Dim pntOriginal As New Point3d
 
         Dim outputVecAxisX As New Vector3d
@@ -271,9 +270,9 @@ Module Geometry
         vecYY = vecYY.RotateBy(RotateValueRad, RotationVec)
         vecZZ = vecZZ.RotateBy(RotateValueRad, RotationVec)
 
-        newWebMatrix.SetCoordSystem(pntOriginal, outputVecAxisX, vecYY, vecZZ)
+        RotatedMatrix.SetCoordSystem(pntOriginal, outputVecAxisX, vecYY, vecZZ)
 
-        Return newWebMatrix
+        Return RotatedMatrix
     End Function
 
 

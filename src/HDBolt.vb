@@ -156,8 +156,8 @@ Public Class HDBolt
         oBeam = New PolyBeam(m_sProfileName, pLine, Vector3d.kZAxis)
         If Not IsNothing(oBeam) Then
             oBeam.Role = Role
-            oBeam.RefAxis = CType(9, Autodesk.AdvanceSteel.Modelling.Beam.eRefAxis)
-            oBeam.StructuralMember = CType(0, AtomicElement.eStructuralMember)
+            oBeam.RefAxis = Autodesk.AdvanceSteel.Modelling.Beam.eRefAxis.kContourCenter
+            oBeam.StructuralMember = AtomicElement.eStructuralMember.kNoStructuralMember
             FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(oBeam, arrCOI, Role, RoleNo)
         End If
 

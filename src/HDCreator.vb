@@ -331,10 +331,10 @@ Public Class HDCreator
 
                     ' A circular cage ignores the chosen arranger. Bolt ii faces X rotated about Z
                     ' by ii * 360 / count, so 6 bolts step by 60° (0, 60, ..., 300).
-                    Dim deg45 As Double = DegreesToRadians(360 / m_iXCount)
+                    Dim StepAngle As Double = DegreesToRadians(360 / m_iXCount)
                     For ii = 0 To (m_iXCount - 1)
-                        Dim AngleBetween As New Vector3d(New Vector3d(m_vXvector).RotateBy((ii * deg45), m_vZvector))
-                        m_ArrangerAngles.Item(0).Item(ii) = AngleBetween
+                        Dim BoltDirection As Vector3d = New Vector3d(m_vXvector).RotateBy(ii * StepAngle, m_vZvector)
+                        m_ArrangerAngles.Item(0).Item(ii) = BoltDirection
 
                     Next
 
@@ -429,7 +429,7 @@ Public Class HDCreator
                 For iif As Integer = 0 To m_ArrangerAngles.Count - 1
                     Dim IFcount = m_ArrangerAngles.Item(iif).Count
                     For jj = 0 To IFcount - 1
-                        Select Case CDbl(iif)
+                        Select Case iif
                             Case 0
                                 ' Case 0 is tested before IFcount - 1, so a column with a single
                                 ' entry takes Direction1.
@@ -485,7 +485,7 @@ Public Class HDCreator
                             Case m_ArrangerAngles.Count - 1
                                 m_ArrangerAngles.Item(iif).Item(jj) = Direction2
                             Case Else
-                                If CDbl(jj) < IFcount / 2 Then
+                                If jj < IFcount / 2 Then
                                     m_ArrangerAngles.Item(iif).Item(jj) = Direction1
                                 Else
                                     m_ArrangerAngles.Item(iif).Item(jj) = GetVectorInverse(Direction1, False)
@@ -516,7 +516,7 @@ Public Class HDCreator
         For iif As Integer = 0 To m_ArrangerAngles.Count - 1
             Dim IFcount = m_ArrangerAngles.Item(iif).Count
             For jj = 0 To IFcount - 1
-                Select Case CDbl(iif)
+                Select Case iif
                     Case 0
                         Select Case jj
                             Case 0
@@ -788,7 +788,6 @@ Public Class HDCreator
     ''' </summary>
     Private Function CreateUCage(ByRef CreatedBolts As List(Of Autodesk.AdvanceSteel.Modelling.PolyBeam)) As Boolean
         Dim QuantityOfBolts As Double = 0.0
-        Dim OddBolts As Boolean = False
         Select Case m_eCreateType
             Case eHDCreateType.U_Type
                 ' An odd product gives a fractional count. CInt below rounds half to even, so 3
@@ -803,11 +802,9 @@ Public Class HDCreator
                                 QuantityOfBolts = (m_iXCount * m_iYCount) / 2
                             Case Is > 2
                                 QuantityOfBolts = (m_iXCount * (m_iYCount - (m_iYCount - 2))) / 2
-                                OddBolts = True
                         End Select
                     Case Is > 2
                         QuantityOfBolts = (m_iYCount * (m_iXCount - (m_iXCount - 2))) / 2
-                        OddBolts = True
                 End Select
 
 
@@ -841,14 +838,14 @@ Public Class HDCreator
         Dim ignoreY As Boolean = False
         ' This is the corner at -X and -Y. Column ii steps +X and row jj steps +Y from it.
         ' Example: 3 x 2 at 100/200 spacing gives X at -100, 0, 100 and Y at -100, 100.
-        Dim TopRightBoltOrigin As Point3d = GetPointInDirection(GetPointInDirection(m_ptOrigin, GetVectorInverse(m_vXvector, False), XOff), GetVectorInverse(m_vYvector, False), YOff)
+        Dim GridStartPoint As Point3d = GetPointInDirection(GetPointInDirection(m_ptOrigin, GetVectorInverse(m_vXvector, False), XOff), GetVectorInverse(m_vYvector, False), YOff)
         For ii = 0 To (m_iXCount - 1)
             ignoreX = (ii > 0 And ii < m_iXCount - 1)
-            Dim BoltVector As Double = ii * m_dXSpace
+            Dim XDistance As Double = ii * m_dXSpace
             For jj = 0 To (m_iYCount - 1)
                 ignoreY = (jj > 0 And jj < m_iYCount - 1)
-                Dim VecLen As Double = jj * m_dYSpace
-                Dim FinalPoint As Point3d = GetPointInDirection(GetPointInDirection(TopRightBoltOrigin, m_vXvector, BoltVector), m_vYvector, VecLen)
+                Dim YDistance As Double = jj * m_dYSpace
+                Dim FinalPoint As Point3d = GetPointInDirection(GetPointInDirection(GridStartPoint, m_vXvector, XDistance), m_vYvector, YDistance)
                 ' A position is skipped only when it is interior in both directions and
                 ' IgnoreInnerBolts is set. A 3 x 3 grid then builds the 8 outer bars.
                 If Not (ignoreX And ignoreY) Or Not m_bIgnoreInnerBolts Then
@@ -860,13 +857,13 @@ Public Class HDCreator
                         Case eHDCreateType.J_Type
                             ' The [ii][jj] lookup requires the arranger list to have been built
                             ' for the same counts.
-                            Bolt = CreateJBolt(FinalPoint, Curves, If(m_eCageArranger > -1, m_ArrangerAngles.Item(ii).Item(jj), Nothing))
+                            Bolt = CreateJBolt(FinalPoint, Curves, If(m_eCageArranger > eCageBoltArranger.None, m_ArrangerAngles.Item(ii).Item(jj), Nothing))
 
                         Case eHDCreateType.J_FlatType
-                            Bolt = CreateJFlatBolt(FinalPoint, Curves, If(m_eCageArranger > -1, m_ArrangerAngles.Item(ii).Item(jj), Nothing))
+                            Bolt = CreateJFlatBolt(FinalPoint, Curves, If(m_eCageArranger > eCageBoltArranger.None, m_ArrangerAngles.Item(ii).Item(jj), Nothing))
 
                         Case eHDCreateType.J_RoundType
-                            Bolt = CreateJRoundBolt(FinalPoint, Curves, If(m_eCageArranger > -1, m_ArrangerAngles.Item(ii).Item(jj), Nothing))
+                            Bolt = CreateJRoundBolt(FinalPoint, Curves, If(m_eCageArranger > eCageBoltArranger.None, m_ArrangerAngles.Item(ii).Item(jj), Nothing))
                     End Select
                     p_CreatedBolts.Add(New BoltGroup(Bolt, FinalPoint, Curves.ToList))
                     CreatedBolts.Add(Bolt)
@@ -880,12 +877,12 @@ Public Class HDCreator
 
         Dim XOff As Double = 0.0
         Dim YOff As Double = 0.0
-        Dim TopRightBoltOrigin As Point3d = GetPointInDirection(GetPointInDirection(m_ptOrigin, GetVectorInverse(m_vXvector, False), XOff), GetVectorInverse(m_vYvector, False), YOff)
+        Dim CageCentre As Point3d = GetPointInDirection(GetPointInDirection(m_ptOrigin, GetVectorInverse(m_vXvector, False), XOff), GetVectorInverse(m_vYvector, False), YOff)
         For ii = 0 To (m_iXCount - 1)
             Dim ArrowRotationVector As Vector3d = m_ArrangerAngles.Item(0).Item(ii)
             ' The cage centre is the origin, and each bolt sits XSpace out along its own direction
             ' vector.
-            Dim FinalPoint As Point3d = GetPointInDirection(TopRightBoltOrigin, ArrowRotationVector, m_dXSpace)
+            Dim FinalPoint As Point3d = GetPointInDirection(CageCentre, ArrowRotationVector, m_dXSpace)
             m_lstRotationVectors.Add(ArrowRotationVector)
 
             Dim Bolt As Autodesk.AdvanceSteel.Modelling.PolyBeam = Nothing
@@ -915,11 +912,11 @@ Public Class HDCreator
 
         Dim XOff As Double = ((m_iXCount - 1) * m_dXSpace) / 2
         Dim YOff As Double = ((m_iYCount - 1) * m_dYSpace) / 2
-        Dim TopRightBoltOrigin As Point3d = m_ptOrigin
+        Dim CageCentre As Point3d = m_ptOrigin
 
         ' Apex at x = 0, YOff along +Y. Example: counts 2 and 2 with spacing 400/300 give the apex
         ' at (0, 150) and the base bolts at (200, -150) and (-200, -150).
-        Dim FinalPoint As Point3d = GetPointInDirection(GetPointInDirection(TopRightBoltOrigin, m_vXvector, 0), m_vYvector, YOff)
+        Dim FinalPoint As Point3d = GetPointInDirection(GetPointInDirection(CageCentre, m_vXvector, 0), m_vYvector, YOff)
 
         Dim ArrowRotationVector As Vector3d = m_ArrangerAngles.Item(0).Item(0)
         Dim Bolt As Autodesk.AdvanceSteel.Modelling.PolyBeam = Nothing
@@ -942,7 +939,7 @@ Public Class HDCreator
         Bolt = Nothing
 
         ' Base bolt on the +X side, paired with arranger entry [1][0].
-        FinalPoint = GetPointInDirection(GetPointInDirection(TopRightBoltOrigin, m_vXvector, XOff), m_vYvector, -YOff)
+        FinalPoint = GetPointInDirection(GetPointInDirection(CageCentre, m_vXvector, XOff), m_vYvector, -YOff)
         ArrowRotationVector = m_ArrangerAngles.Item(1).Item(0)
         Curves = Nothing
         Select Case m_eCreateType
@@ -963,7 +960,7 @@ Public Class HDCreator
         Bolt = Nothing
 
         ' Base bolt on the -X side, paired with arranger entry [1][1].
-        FinalPoint = GetPointInDirection(GetPointInDirection(TopRightBoltOrigin, m_vXvector, -XOff), m_vYvector, -YOff)
+        FinalPoint = GetPointInDirection(GetPointInDirection(CageCentre, m_vXvector, -XOff), m_vYvector, -YOff)
         ArrowRotationVector = m_ArrangerAngles.Item(1).Item(1)
         Curves = Nothing
         Select Case m_eCreateType

@@ -26,7 +26,7 @@ Public Class IntersectionRay
     ''' <param name="MaxVectorDistance">How far forward of the start point the intersection line will go</param>
     Public Sub New(IntBody As AtomicElement, MinVectorDistance As Double, MaxVectorDistance As Double)
         IntersectionBody = IntBody
-        SetTolerance(MinVectorDistance, MaxVectorDistance)
+        SetRayExtents(MinVectorDistance, MaxVectorDistance)
     End Sub
     ''' <summary>
     ''' This overload keeps the default back and forward distances of 100.
@@ -38,8 +38,7 @@ Public Class IntersectionRay
     Public Sub New(IntBody As AtomicElement, Res As BodyContext.eBodyContext, MinVectorDistance As Double, MaxVectorDistance As Double)
         IntersectionBody = IntBody
         BodyResolution = Res
-        IntersectionBody = IntBody
-        SetTolerance(MinVectorDistance, MaxVectorDistance)
+        SetRayExtents(MinVectorDistance, MaxVectorDistance)
     End Sub
     ''' <summary>
     ''' The atomic object to check for intersections
@@ -61,7 +60,7 @@ Public Class IntersectionRay
     ''' </summary>
     ''' <param name="MinVectorDistance">How far Back</param>
     ''' <param name="MaxVectorDistance">How far Forward</param>
-    Public Sub SetTolerance(MinVectorDistance As Double, MaxVectorDistance As Double)
+    Public Sub SetRayExtents(MinVectorDistance As Double, MaxVectorDistance As Double)
         ' Both distances are multiplied by the ray direction, so they are true lengths only for a
         ' unit direction.
         m_Min = MinVectorDistance

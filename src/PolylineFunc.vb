@@ -42,7 +42,6 @@ Module PolylineFunc
 
         Dim PointsArray() As Point3d = Enumerable.Repeat(New Point3d, PointCount).ToArray
         Dim BulgeArray() As VertexInfo = Enumerable.Repeat(New VertexInfo, PointCount).ToArray
-        Dim Increment As Double = 5.0
         Select Case IndexVert
             Case 0
                 ' The first leg sits half the width along Xvec, so the U is centered on USBP.
@@ -72,7 +71,6 @@ Module PolylineFunc
                         Case 5
                             PointsArray(i) = GetPointInDirection(PointsArray(i - 1), YVec, BoltDets.Depth - BoltDets.Radius)
                     End Select
-                    Increment += 5.0
                 Next
             Case 1
                 Dim StartPoint As Point3d = Geometry.GetPointInDirection(USBP, Xvec, BoltDets.Width_Extension / 2)
@@ -90,7 +88,6 @@ Module PolylineFunc
                         Case 3
                             PointsArray(i) = GetPointInDirection(PointsArray(i - 1), YVec, BoltDets.Depth - BoltDets.Radius)
                     End Select
-                    Increment += 5.0
                 Next
         End Select
 
@@ -113,7 +110,6 @@ Module PolylineFunc
         Dim BulgeArray() As VertexInfo = Enumerable.Repeat(New VertexInfo, PointCount).ToArray
         ' FlatOption only flips the side the hook points to.
         If FlatOption Then Xvec = Geometry.GetVectorInverse(Xvec)
-        Dim Increment As Double = 5.0
         For i = 0 To PointCount - 1
             Select Case i
                 Case 0
@@ -127,7 +123,6 @@ Module PolylineFunc
                     ' The hook leg is the width less two radii, measured like the U bottom.
                     PointsArray(i) = GetPointInDirection(PointsArray(i - 1), GetVectorInverse(Xvec), BoltDets.Width_Extension - (BoltDets.Radius * 2))
             End Select
-            Increment += 5.0
         Next
         Return New Polyline3d(PointsArray, BulgeArray, False, True)
     End Function
@@ -136,7 +131,6 @@ Module PolylineFunc
         Dim PointsArray() As Point3d = Enumerable.Repeat(New Point3d, PointCount).ToArray
         Dim BulgeArray() As VertexInfo = Enumerable.Repeat(New VertexInfo, PointCount).ToArray
         If FlatOption Then Xvec = Geometry.GetVectorInverse(Xvec)
-        Dim Increment As Double = 5.0
         For i = 0 To PointCount - 1
             Select Case i
                 Case 0
@@ -152,7 +146,6 @@ Module PolylineFunc
                     ' Width_Extension.
                     PointsArray(i) = GetPointInDirection(PointsArray(i - 1), YVec, BoltDets.Width_Extension - BoltDets.Radius)
             End Select
-            Increment += 5.0
         Next
         Return New Polyline3d(PointsArray, BulgeArray, False, True)
     End Function
@@ -161,7 +154,6 @@ Module PolylineFunc
         Dim PointsArray() As Point3d = Enumerable.Repeat(New Point3d, PointCount).ToArray
         Dim BulgeArray() As VertexInfo = Enumerable.Repeat(New VertexInfo, PointCount).ToArray
         If FlatOption Then Xvec = Geometry.GetVectorInverse(Xvec)
-        Dim Increment As Double = 5.0
         For i = 0 To PointCount - 1
             Select Case i
                 Case 0
@@ -183,7 +175,6 @@ Module PolylineFunc
                     ' gives a straight of 100.
                     PointsArray(i) = GetPointInDirection(PointsArray(i - 1), YVec, BoltDets.JReturn - BoltDets.Radius)
             End Select
-            Increment += 5.0
         Next
         Return New Polyline3d(PointsArray, BulgeArray, False, True)
     End Function

@@ -81,7 +81,7 @@ Public Class TieBeamsByCorners
             ' This moves the stored corner points in place. Add all points before setting it,
             ' because setting it again offsets points that are already offset.
             m_dOffSet = Value
-            Dim dtest As Double = 5
+            Dim dMarkerRadius As Double = 5
             Dim lns As New List(Of LineSeg3d)
             For x As Integer = 0 To m_lstOffsetCornerPoints.Count - 2
                 'This is for the line segement. 
@@ -113,10 +113,10 @@ Public Class TieBeamsByCorners
                 'Offset and advance the offset line in the direction of the line
                 Dim Psta1 As Point3d = GetPointInDirection(GetPointInDirection(m_lstOffsetCornerPoints.Item(x), voffset, m_dOffSet), v1, -1000)
                 Dim pEnd1 As Point3d = GetPointInDirection(GetPointInDirection(m_lstOffsetCornerPoints.Item(x + 1), voffset, m_dOffSet), v1, 1000)
-                AddCircle(GetAcadPointFromASPoint(Psta1), dtest, False)
-                dtest += 5
-                AddCircle(GetAcadPointFromASPoint(pEnd1), dtest, False)
-                dtest += 5
+                AddCircle(GetAcadPointFromASPoint(Psta1), dMarkerRadius, False)
+                dMarkerRadius += 5
+                AddCircle(GetAcadPointFromASPoint(pEnd1), dMarkerRadius, False)
+                dMarkerRadius += 5
                 lns.Add(New LineSeg3d(Psta1, pEnd1))
                 Select Case x
                     Case 0 'First corner
@@ -129,7 +129,7 @@ Public Class TieBeamsByCorners
                         End If
                     Case m_lstOffsetCornerPoints.Count - 2 'Last corner
                         Dim v2 As Point3d() = Nothing
-                        Dim q = CType(lns(lns.Count - 2), LineSeg3d).IntersectWith(CType(lns(lns.Count - 1), LineSeg3d), v2, New Tol(0.001, 0.001))
+                        Dim q = lns(lns.Count - 2).IntersectWith(lns(lns.Count - 1), v2, New Tol(0.001, 0.001))
                         ' If the lines do not meet in exactly one point, the corner keeps its
                         ' un-offset position.
                         If q Then
@@ -144,7 +144,7 @@ Public Class TieBeamsByCorners
                         Dim v2 As Point3d() = Nothing
                         ' The corner becomes the crossing point of the previous and current
                         ' offset lines.
-                        Dim q = CType(lns(lns.Count - 2), LineSeg3d).IntersectWith(CType(lns(lns.Count - 1), LineSeg3d), v2, New Tol(0.0001, 0.0001))
+                        Dim q = lns(lns.Count - 2).IntersectWith(lns(lns.Count - 1), v2, New Tol(0.0001, 0.0001))
                         If q Then
                             If v2.Count = 1 Then
                                 m_lstOffsetCornerPoints.Item(x) = v2(0)
@@ -189,7 +189,7 @@ Public Class TieBeamsByCorners
                         End If
                     Case m_lstOffsetCornerPoints.Count - 2 'Last corner
                         Dim v2 As Point3d() = Nothing
-                        Dim q = CType(lns(lns.Count - 2), LineSeg3d).IntersectWith(CType(lns(lns.Count - 1), LineSeg3d), v2, New Tol(0.0001, 0.0001))
+                        Dim q = lns(lns.Count - 2).IntersectWith(lns(lns.Count - 1), v2, New Tol(0.0001, 0.0001))
                         If q Then
                             If v2.Count = 1 Then
                                 m_lstOffsetCornerPoints.Item(x) = v2(0)
@@ -198,7 +198,7 @@ Public Class TieBeamsByCorners
                         m_lstOffsetCornerPoints.Item(x + 1) = GetPointInDirection(m_lstOffsetCornerPoints.Item(x + 1), voffset, m_dOffSet)
                     Case Else 'Middle corners
                         Dim v2 As Point3d() = Nothing
-                        Dim q = CType(lns(lns.Count - 2), LineSeg3d).IntersectWith(CType(lns(lns.Count - 1), LineSeg3d), v2, New Tol(0.0001, 0.0001))
+                        Dim q = lns(lns.Count - 2).IntersectWith(lns(lns.Count - 1), v2, New Tol(0.0001, 0.0001))
                         If q Then
                             If v2.Count = 1 Then
                                 m_lstOffsetCornerPoints.Item(x) = v2(0)
@@ -352,11 +352,11 @@ Public Class TieBeamsByCorners
     ''' </summary>
     Public Function Create(ByRef arrCOI As List(Of CreatedObjectInformation), ByRef CreatedElements As List(Of FilerObject), ByVal Role As String, ByRef RoleNo As Integer, WeldType As Integer, WeldSize As Double, ByVal WeldNo As Integer) As Boolean
 
-        Dim arrShortenedBeams As New List(Of FilerObject)
+        Dim arrBentLegs As New List(Of FilerObject)
         ' Starts as the bend count implied by the array size (6 points give 2). It keeps that
         ' value when corner shortening suppresses the bends, and is otherwise replaced by the
         ' number of bends actually made.
-        Dim iWeldOffset As Integer = Convert.ToInt32((Me.m_arrMyPoints.Count / 2) - 1)
+        Dim iBendCount As Integer = Convert.ToInt32((Me.m_arrMyPoints.Count / 2) - 1)
         If Me.m_dBendRadius > 0 Then
             ' Each pass takes one even/odd pair from InitialiseGeometry as a straight leg.
             ' This relies on the even point count of the bend-radius layout.
@@ -378,13 +378,13 @@ Public Class TieBeamsByCorners
                             Dim myBend As New BentBeam(Me.m_sProfileName, Me.m_arrMyVerts(iCounter - 1).Normal, Me.m_arrMyPoints(iCounter), pLeadCenterWeldPoint, Me.m_arrMyPoints(iCounter - 1))
                             myBend.RefAxis = Beam.eRefAxis.kContourCenter
                             If FinalizeObjectAsCreatedObjectInformaiton(myBend, arrCOI, Role, RoleNo) Then
-                                arrShortenedBeams.Add(MyBeam1)
+                                arrBentLegs.Add(MyBeam1)
                                 ' MyBeam1 was added just above, so Count − 1 is the current
                                 ' leg and Count − 2 the previous one. The bend is welded to
                                 ' each at its own tangent point.
                                 CreateWeldAt(arrCOI, WeldType, WeldSize, CreatedElements(CreatedElements.Count - 2), myBend, Me.m_arrMyPoints(iCounter - 1), Vector3d.kXAxis, Vector3d.kYAxis, WeldNo)
                                 CreateWeldAt(arrCOI, WeldType, WeldSize, CreatedElements(CreatedElements.Count - 1), myBend, Me.m_arrMyPoints(iCounter), Vector3d.kXAxis, Vector3d.kYAxis, WeldNo)
-                                iWeldOffset = arrShortenedBeams.Count
+                                iBendCount = arrBentLegs.Count
                             End If
                         End If
                     End If
@@ -392,7 +392,7 @@ Public Class TieBeamsByCorners
             Next
         Else
             'All straight beams.
-            iWeldOffset = 0
+            iBendCount = 0
             For iCounter As Integer = 0 To Me.m_arrMyPoints.Count - 2
                 Dim MyBeam1 As New StraightBeam(Me.m_sProfileName, Me.m_arrMyPoints(iCounter), Me.m_arrMyPoints(iCounter + 1), Vector3d.kZAxis)
                 MyBeam1.Role = Role
@@ -440,7 +440,7 @@ Public Class TieBeamsByCorners
         ' Succeeds when legs plus bends equal points − 1. With a bend radius, 4 corners give 6
         ' points, 3 legs and 2 bends: 3 + 2 = 5. All straight, 4 points give 3 beams: 3 + 0 =
         ' 3. Everything in CreatedElements is counted, so the list must be empty on entry.
-        If CreatedElements.Count + iWeldOffset = Me.m_arrMyPoints.Count - 1 Then
+        If CreatedElements.Count + iBendCount = Me.m_arrMyPoints.Count - 1 Then
             Create = True
         End If
     End Function
@@ -450,8 +450,7 @@ Public Class TieBeamsByCorners
     ''' </summary>
     Public Function Create(ByRef arrCOI As List(Of CreatedObjectInformation), ByRef CreatedElements As List(Of FilerObject), ByVal Role As String, ByRef RoleNo As Integer, Optional ByVal EndExtension As Double = 0) As Boolean
 
-        Dim arrShortenedBeams As New List(Of FilerObject)
-        Dim iWeldOffset As Integer = Convert.ToInt32((Me.m_arrMyPoints.Count / 2) - 1)
+        Dim iBendCount As Integer = Convert.ToInt32((Me.m_arrMyPoints.Count / 2) - 1)
         ' Only the bend-radius layout is handled here. With a zero radius no beams are made.
         If Me.m_dBendRadius > 0 Then
             For iCounter = 0 To Me.m_arrMyPoints.Count - 1 Step 2
@@ -471,7 +470,7 @@ Public Class TieBeamsByCorners
         End If
         ' No bends are made here, so the bend count from the array size makes up the
         ' difference: 6 points give 3 legs + 2 = 5.
-        If CreatedElements.Count + iWeldOffset = Me.m_arrMyPoints.Count - 1 Then
+        If CreatedElements.Count + iBendCount = Me.m_arrMyPoints.Count - 1 Then
             Create = True
         End If
     End Function
