@@ -108,7 +108,6 @@ Public Class HDBoltCageIJ
 
         'Two inputs are needed together; one beam and one plate
         'coming here after the plate has been picked and the beam has been picked 
-        Dim pnt As New Point3d
         Dim iJointError As eUIErrorCodes
         Dim objectBeam() As FilerObject = UI.SelectObjects(eFilterType.kBeam, iJointError)
         ' Only the cancel codes abort here. Other error codes fall through to the next step.
@@ -161,53 +160,53 @@ Public Class HDBoltCageIJ
         ' "ProjectionOrigin"), and renaming one loses the value in saved models.
         Filer.WriteVersion(1) 'Must be first calling
 
-        Filer.WriteItem(CObj(m_sColumnName), "ColumnName")
-        Filer.WriteItem(CObj(m_dBasePlateThickness), "BaseThick")
-        Filer.WriteItem(CObj(m_iInsertPlane), "InsertPlane")
-        Filer.WriteItem(CObj(m_iBoltConfig), "BoltConfig")
-        Filer.WriteItem(CObj(m_iProjectOrigin), "ProjectionOrigin")
-        Filer.WriteItem(CObj(m_iBoltShapeType), "BoltShapeType")
-        Filer.WriteItem(CObj(m_iBoltArranger), "BoltArranger")
-        Filer.WriteItem(CObj(m_dProjection1), "Projection1")
-        Filer.WriteItem(CObj(m_dProjection2), "Projection2")
-        Filer.WriteItem(CObj(m_dProjection3), "Projection3")
-        Filer.WriteItem(CObj(m_dGrout), "GroutThickness")
-        Filer.WriteItem(CObj(m_dEmbedment), "Embedment")
-        Filer.WriteItem(CObj(m_sThreadNote), "ThreadLength1")
-        Filer.WriteItem(CObj(m_dRotation), "Rotation")
-        Filer.WriteItem(CObj(m_dXOffset), "XOffset")
-        Filer.WriteItem(CObj(m_dYOffset), "YOffset")
+        Filer.WriteItem(m_sColumnName, "ColumnName")
+        Filer.WriteItem(m_dBasePlateThickness, "BaseThick")
+        Filer.WriteItem(m_iInsertPlane, "InsertPlane")
+        Filer.WriteItem(m_iBoltConfig, "BoltConfig")
+        Filer.WriteItem(m_iProjectOrigin, "ProjectionOrigin")
+        Filer.WriteItem(m_iBoltShapeType, "BoltShapeType")
+        Filer.WriteItem(m_iBoltArranger, "BoltArranger")
+        Filer.WriteItem(m_dProjection1, "Projection1")
+        Filer.WriteItem(m_dProjection2, "Projection2")
+        Filer.WriteItem(m_dProjection3, "Projection3")
+        Filer.WriteItem(m_dGrout, "GroutThickness")
+        Filer.WriteItem(m_dEmbedment, "Embedment")
+        Filer.WriteItem(m_sThreadNote, "ThreadLength1")
+        Filer.WriteItem(m_dRotation, "Rotation")
+        Filer.WriteItem(m_dXOffset, "XOffset")
+        Filer.WriteItem(m_dYOffset, "YOffset")
 
-        Filer.WriteItem(CObj(m_sBoltProfile), "BoltProfile")
+        Filer.WriteItem(m_sBoltProfile, "BoltProfile")
 
-        Filer.WriteItem(CObj(m_dCentersDX), "CentersDX")
-        Filer.WriteItem(CObj(m_dCentersDY), "CentersDY")
-        Filer.WriteItem(CObj(m_iCentersNX), "CentersNX")
-        Filer.WriteItem(CObj(m_iCentersNY), "CentersNY")
+        Filer.WriteItem(m_dCentersDX, "CentersDX")
+        Filer.WriteItem(m_dCentersDY, "CentersDY")
+        Filer.WriteItem(m_iCentersNX, "CentersNX")
+        Filer.WriteItem(m_iCentersNY, "CentersNY")
 
-        Filer.WriteItem(CObj(m_iIgnoreInner), "IgnoreInner")
+        Filer.WriteItem(m_iIgnoreInner, "IgnoreInner")
 
-        Filer.WriteItem(CObj(m_sTieBarProfile), "TieBarProfile")
-        Filer.WriteItem(CObj(m_sTieBarCenters), "TieBarCenters")
-        Filer.WriteItem(CObj(m_iTieBarType), "TieBarType")
+        Filer.WriteItem(m_sTieBarProfile, "TieBarProfile")
+        Filer.WriteItem(m_sTieBarCenters, "TieBarCenters")
+        Filer.WriteItem(m_iTieBarType, "TieBarType")
 
-        Filer.WriteItem(CObj(m_iWasherPlates), "WasherPlates")
-        Filer.WriteItem(CObj(m_dWasherThickness), "WasherThickness")
-        Filer.WriteItem(CObj(m_dWasherWidth), "WasherWidth")
-        Filer.WriteItem(CObj(m_sWasherPlateCenters), "WasherPlateCenters")
-        Filer.WriteItem(CObj(m_iWasherPlateFixtureAbove), "WasherPlateFixAbove")
-        Filer.WriteItem(CObj(m_iWasherPlateFixtureBelow), "WasherPlateFixBelow")
+        Filer.WriteItem(m_iWasherPlates, "WasherPlates")
+        Filer.WriteItem(m_dWasherThickness, "WasherThickness")
+        Filer.WriteItem(m_dWasherWidth, "WasherWidth")
+        Filer.WriteItem(m_sWasherPlateCenters, "WasherPlateCenters")
+        Filer.WriteItem(m_iWasherPlateFixtureAbove, "WasherPlateFixAbove")
+        Filer.WriteItem(m_iWasherPlateFixtureBelow, "WasherPlateFixBelow")
 
-        Filer.WriteItem(CObj(m_sCasingProfile), "BarCasing")
-        Filer.WriteItem(CObj(m_iBarCase), "BarCase")
+        Filer.WriteItem(m_sCasingProfile, "BarCasing")
+        Filer.WriteItem(m_iBarCase, "BarCase")
 
-        Filer.WriteItem(CObj(m_iPlateFixtureAbove), "PlateFixAbove")
-        Filer.WriteItem(CObj(m_iPlateFixtureBelow), "PlateFixBelow")
+        Filer.WriteItem(m_iPlateFixtureAbove, "PlateFixAbove")
+        Filer.WriteItem(m_iPlateFixtureBelow, "PlateFixBelow")
 
-        Filer.WriteItem(CObj(m_iLowPlateType), "LowPlateType")
-        Filer.WriteItem(CObj(m_iLowPlateFixtureAbove), "LowPlateFixAbove")
-        Filer.WriteItem(CObj(m_iLowPlateFixtureBelow), "LowPlateFixBelow")
-        Filer.WriteItem(CObj(m_sLowPlateFixCenters), "LowPlateCenters")
+        Filer.WriteItem(m_iLowPlateType, "LowPlateType")
+        Filer.WriteItem(m_iLowPlateFixtureAbove, "LowPlateFixAbove")
+        Filer.WriteItem(m_iLowPlateFixtureBelow, "LowPlateFixBelow")
+        Filer.WriteItem(m_sLowPlateFixCenters, "LowPlateCenters")
 
 
     End Sub
@@ -889,9 +888,8 @@ Public Class HDBoltCageIJ
                 '   Valid line is found in "IsOKTable"
                 If (defaultValuesLoadedOK) Then
                     ' Valid data found 
-                    Dim ResultRow As DataRow = IsOKTable
                     ' Update New data to Joint
-                    LoadValuesFromRow(ResultRow)
+                    LoadValuesFromRow(IsOKTable)
                     ' Show Information to User
                     AcadToolFunctions.PrintMessage(AstCrtlDb.Instance.readGUI_PRP(190069) + " - " + myComment, True)
                 Else

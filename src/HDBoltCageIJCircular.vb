@@ -88,7 +88,6 @@ Public Class HDBoltCageIJCircular
 #Region "rule members"
     Public Sub Query(ByVal UI As ConstructionTypes.IUI) Implements ConstructionTypes.IRule.Query
 
-        Dim Start As New Point3d
 
         Dim errorCode As eUIErrorCodes = Nothing
         ' The column is picked first and the base plate second. CreateObjects reads the inputs in
@@ -568,7 +567,7 @@ Public Class HDBoltCageIJCircular
 
                     'Fields
                     m_sColumnName = Column.ProfName.ToString
-                    m_dBasePlateThickness = CType(baseplate, PlateBase).Thickness
+                    m_dBasePlateThickness = baseplate.Thickness
 
 
                     Dim ColumnPoint As Point3d
@@ -590,8 +589,6 @@ Public Class HDBoltCageIJCircular
                     '-----------------------------------------------------------------------------------------
                     'Define Insert point and Direction
                     '-----------------------------------------------------------------------------------------
-                    Dim plateX As Double
-                    Dim plateY As Double
 
                     Dim intersectRay As New IntersectionRay(baseplate, BodyContext.eBodyContext.kNormal, 500, 500)
 
@@ -642,7 +639,7 @@ Public Class HDBoltCageIJCircular
                         '------------------------------------------------------------
                         'Hook up HD to base plate must be first
                         '-----------------------------------------------------------
-                        HDAnchorbolt.BasePlateThickness = CType(baseplate, PlateBase).Thickness
+                        HDAnchorbolt.BasePlateThickness = baseplate.Thickness
 
                         ' Rotation is stored and entered in degrees; the creator takes radians.
                         HDAnchorbolt.Rotation_Rad = DegreesToRadians(m_dRotation)
@@ -665,7 +662,7 @@ Public Class HDBoltCageIJCircular
                         HDAnchorbolt.SetItemNote = m_sThreadNote
                         ' Only for origin 3 does the thickness passed include the nut and washer
                         ' height above the plate.
-                        HDAnchorbolt.ProjectionFromUBP = GetProjectionFromUBP(m_iProjectOrigin, m_dProjection1, CType(baseplate, PlateBase).Thickness + If(m_iProjectOrigin = 3, dNutsWasherAddZabove, 0), m_dGrout)
+                        HDAnchorbolt.ProjectionFromUBP = GetProjectionFromUBP(m_iProjectOrigin, m_dProjection1, baseplate.Thickness + If(m_iProjectOrigin = 3, dNutsWasherAddZabove, 0), m_dGrout)
                         ' Embedment is measured below the grout, so the length from the plate
                         ' underside adds both, e.g. 300 + 30 = 330.
                         HDAnchorbolt.EmbedmentFromUBP = m_dEmbedment + m_dGrout

@@ -77,7 +77,6 @@ Public Class HDBoltCageIJTri
     ''' </summary>
     Public Sub Query(ByVal UI As IUI) Implements IRule.Query
 
-        Dim insertPoint As New Point3d
         Dim selectError As eUIErrorCodes = Nothing
         'asks for a column/beam
         Dim colBeams() As FilerObject

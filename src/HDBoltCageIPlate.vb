@@ -69,7 +69,6 @@ Public Class HDBoltCageIPlate
 	''' </summary>
 	''' <param name="UI"></param>
 	Public Sub Query(UI As IUI) Implements IRule.Query
-		Dim vecDir As New Autodesk.AdvanceSteel.Geometry.Point3d
 
 		Dim seResult As eUIErrorCodes
 		Dim aoSelect As Autodesk.AdvanceSteel.CADAccess.FilerObject() = UI.SelectObjects(eFilterType.kBeam, seResult)
@@ -551,7 +550,7 @@ Public Class HDBoltCageIPlate
                 ' A single plate covers the cage plus the row's margins. For example, a 200 x 300
                 ' cage with SizeX = SizeY = 100 gives a 300 x 400 plate, drilled at every bolt
                 ' point.
-                Create.CreateRefPlateAtPoint(allObjectsCoverXInfoList, DistanceCageNewNornX + plateSizeX, DistanceCageNewNornY + plateSizeY, Convert.ToDouble(Convert.ToDouble(SecondaryDrilldata("Thickness"))), FirstPointLP, Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector), Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), 0.0, 0.0, HoleData, objectCoverX2DRef, iPlateCnt, Enums.eCageShape.CageRectangular)
+                Create.CreateRefPlateAtPoint(allObjectsCoverXInfoList, DistanceCageNewNornX + plateSizeX, DistanceCageNewNornY + plateSizeY, Convert.ToDouble(SecondaryDrilldata("Thickness")), FirstPointLP, Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector), Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), 0.0, 0.0, HoleData, objectCoverX2DRef, iPlateCnt, Enums.eCageShape.CageRectangular)
                 _AlowPlateThickness = Convert.ToDouble(SecondaryDrilldata("Thickness"))
               Case 1
 
@@ -765,8 +764,7 @@ Public Class HDBoltCageIPlate
 					End If
 				Next
 				If bResult Then
-					Dim myLocalDataRow As DataRow = MyDataRow
-					LoadValuesFromRow(myLocalDataRow)
+					LoadValuesFromRow(MyDataRow)
 					AcadToolFunctions.PrintMessage(DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190069) & " - " & comment, True)
 				Else
 					' Only these three exact spellings of Default are matched, and the first such

@@ -67,8 +67,6 @@ Public Class HDBoltCageIPlateCircular
     ''' loaded last because row matching needs the column name and plate thickness set above.
     ''' </summary>
     Public Sub Query(ByVal UI As Autodesk.AdvanceSteel.ConstructionTypes.IUI) Implements Autodesk.AdvanceSteel.ConstructionTypes.IRule.Query
-        Dim initialPoint As Point3d
-        initialPoint = New Point3d
         Dim result As eUIErrorCodes
         Dim resultBeam As eUIErrorCodes
         ' The first pick is cast to StraightBeam and the second to Plate, and only element 0 of
@@ -455,31 +453,30 @@ Public Class HDBoltCageIPlateCircular
                                 ' Levels where no bolt points are found are skipped without any
                                 ' message.
                                 If oPntsAtcOfset.Count > 0 Then
-                                    Dim oPoints As List(Of Point3d) = oPntsAtcOfset
                                     Select Case m_iTieBarType
 
                                         Case Is = 0
                                         ' do nothing
                                         Case Is = 1
                                             ' Tie bar type 1 = Two per bolt
-                                            Dim StudsList1 = Common.CreateTieBars(m_sTieBarProfile, oPoints, dHalftieBarHDistance, dHalftieBarHDistance, True, True, dStudWidth / 2, ObjectsToAdd, iTieBarIndex, False, Nothing)
+                                            Dim StudsList1 = Common.CreateTieBars(m_sTieBarProfile, oPntsAtcOfset, dHalftieBarHDistance, dHalftieBarHDistance, True, True, dStudWidth / 2, ObjectsToAdd, iTieBarIndex, False, Nothing)
                                             ' Type 1 differs from type 2 only by passing half the
                                             ' stud width instead of 0.
                                             oPartsList.AddRange(StudsList1)
                                             bIsWeldingRequired = False
                                         Case Is = 2
                                             ' Tie bar type 2 = Internal ring
-                                            Dim StudsList2 = Common.CreateTieBars(m_sTieBarProfile, oPoints, dHalftieBarHDistance, dHalftieBarHDistance, True, True, 0, ObjectsToAdd, iTieBarIndex, False, Nothing)
+                                            Dim StudsList2 = Common.CreateTieBars(m_sTieBarProfile, oPntsAtcOfset, dHalftieBarHDistance, dHalftieBarHDistance, True, True, 0, ObjectsToAdd, iTieBarIndex, False, Nothing)
                                             oPartsList.AddRange(StudsList2)
                                             bIsWeldingRequired = False
                                         Case Is = 3
                                             ' Tie bar type 3 = External ring
-                                            Dim StudsList3 = Common.CreateTieBars(m_sTieBarProfile, oPoints, dHalftieBarHDistance, dHalftieBarHDistance, True, False, 0, ObjectsToAdd, iTieBarIndex, False, Nothing)
+                                            Dim StudsList3 = Common.CreateTieBars(m_sTieBarProfile, oPntsAtcOfset, dHalftieBarHDistance, dHalftieBarHDistance, True, False, 0, ObjectsToAdd, iTieBarIndex, False, Nothing)
                                             oPartsList.AddRange(StudsList3)
                                             bIsWeldingRequired = False
                                         Case Is = 4
                                             ' Tie bar type 4 = Both
-                                            Dim StudsList4 = Common.CreateTieBars(m_sTieBarProfile, oPoints, dHalftieBarHDistance, dHalftieBarHDistance, True, False, 0, ObjectsToAdd, iTieBarIndex, True, DummyVector)
+                                            Dim StudsList4 = Common.CreateTieBars(m_sTieBarProfile, oPntsAtcOfset, dHalftieBarHDistance, dHalftieBarHDistance, True, False, 0, ObjectsToAdd, iTieBarIndex, True, DummyVector)
                                             oPartsList.AddRange(StudsList4)
                                             bIsWeldingRequired = False
 

@@ -65,7 +65,6 @@ Public Class HDBoltCageIPlateTri
     ''' </summary>
     Public Sub Query(UI As IUI) Implements IRule.Query
 
-        Dim oSelectedPoint As New Point3d
 
         Dim status_column As eUIErrorCodes
         Dim obColumn() As FilerObject = UI.SelectObjects(eFilterType.kBeam, status_column)
@@ -455,7 +454,6 @@ Public Class HDBoltCageIPlateTri
                             Dim offsetZ As Double = 0
                             Dim iNewBoltCount As Integer = 0
                             Dim dTieBarDiameter As Double = ProfilesManager.GetProfileType(New ProfileName(m_sTieBarProfile)).GetDSTVValues().H1
-                            Dim dTieBarPosition As Double = 0.0
                             Dim dCasingPosition As Double = 0.0
 
 

@@ -64,7 +64,6 @@ Public Class HDBoltCageJFlat
     Public m_sLowPlateFixCenters As String
 
     Public Sub Query(ByVal UI As IUI) Implements IRule.Query
-        Dim dWeldPoint As New Point3d
         Dim eError As eUIErrorCodes = 0
         Dim oColObject() As FilerObject = UI.SelectObjects(eFilterType.kBeam, eError)
 
@@ -324,8 +323,8 @@ Public Class HDBoltCageJFlat
 
                     ' These are refreshed from the current inputs so Save stores what the cage was
                     ' built against.
-                    m_sColumnName = CType(mHDBranchBeam, StraightBeam).ProfName.ToString
-                    m_dBasePlateThickness = CType(mHDBasePlate, PlateBase).Thickness
+                    m_sColumnName = mHDBranchBeam.ProfName.ToString
+                    m_dBasePlateThickness = mHDBasePlate.Thickness
 
 
                     Dim HoleData As Common.HoleData
@@ -351,7 +350,7 @@ Public Class HDBoltCageJFlat
                         Dim EndPoint As Beam.eEnd = Beam.eEnd.kBoth
                         ' Only kStart and kEnd pick a coordinate system. Any other result leaves
                         ' MatrixToSetInsert as Nothing.
-                        Geometry.GetCloesetEndPoint(CType(mHDBranchBeam, StraightBeam), insertOrigin, EndPoint)
+                        Geometry.GetCloesetEndPoint(mHDBranchBeam, insertOrigin, EndPoint)
                         Dim MatrixToSetInsert As Matrix3d = Nothing
                         Select Case EndPoint
                             Case Beam.eEnd.kStart
@@ -727,8 +726,7 @@ Public Class HDBoltCageJFlat
                 Next
 
                 If foundData Then
-                    Dim MittelRow As DataRow = foundRow
-                    LoadValuesFromRow(MittelRow)
+                    LoadValuesFromRow(foundRow)
                     AcadToolFunctions.PrintMessage(DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190069) & " - " & dataComment, True)
                 Else
 

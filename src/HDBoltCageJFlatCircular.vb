@@ -83,7 +83,6 @@ Public Class HDBoltCageJFlatCircular
     Public m_sLowPlateFixCenters As String
 
     Public Sub Query(UI As ConstructionTypes.IUI) Implements ConstructionTypes.IRule.Query
-        Dim oPoint As New Point3d
 
         ' Column
         Dim eUIError As eUIErrorCodes = eUIErrorCodes.eNoError
@@ -470,7 +469,6 @@ Public Class HDBoltCageJFlatCircular
                                     Dim oRefPnt As Point3d = Nothing
                                     Dim oPoints As List(Of Point3d) = oHDCreator.GetPointsAtOffset(dBoltCenterOffset, oRefPnt)
                                     If oPoints.Count > 0 Then
-                                        Dim oOffsetPnts As List(Of Point3d) = oPoints
                                         Select Case m_iTieBarType
                                             Case Enums.TieBarStyle.NoTieBar
                                             Case Enums.TieBarStyle.OutterStraight
@@ -478,19 +476,19 @@ Public Class HDBoltCageJFlatCircular
                                                 ' radius from the bolt centre. For example, a 20
                                                 ' bolt and 10 tie give 10 + 5 = 15. LH also passes
                                                 ' the bolt radius.
-                                                Dim ocreated = Common.CreateTieBars(m_sTieBarProfile, oOffsetPnts, dDiamBolt / 2 + dDiamTieBar / 2, dDiamBolt / 2 + dDiamTieBar / 2, True, True, dDiamBolt / 2, nCreated, nTieBar, False)
+                                                Dim ocreated = Common.CreateTieBars(m_sTieBarProfile, oPoints, dDiamBolt / 2 + dDiamTieBar / 2, dDiamBolt / 2 + dDiamTieBar / 2, True, True, dDiamBolt / 2, nCreated, nTieBar, False)
                                                 oCreationParts.AddRange(ocreated)
                                                 bNoTies = False
                                             Case Enums.TieBarStyle.FullGird
-                                                Dim ocreated = Common.CreateTieBars(m_sTieBarProfile, oOffsetPnts, dDiamBolt / 2 + dDiamTieBar / 2, dDiamBolt / 2 + dDiamTieBar / 2, True, True, 0, nCreated, nTieBar, False)
+                                                Dim ocreated = Common.CreateTieBars(m_sTieBarProfile, oPoints, dDiamBolt / 2 + dDiamTieBar / 2, dDiamBolt / 2 + dDiamTieBar / 2, True, True, 0, nCreated, nTieBar, False)
                                                 oCreationParts.AddRange(ocreated)
                                                 bNoTies = False
                                             Case Enums.TieBarStyle.NoTieBar_Single
-                                                Dim ocreated = Common.CreateTieBars(m_sTieBarProfile, oOffsetPnts, dDiamBolt / 2 + dDiamTieBar / 2, dDiamBolt / 2 + dDiamTieBar / 2, True, False, 0, nCreated, nTieBar, False)
+                                                Dim ocreated = Common.CreateTieBars(m_sTieBarProfile, oPoints, dDiamBolt / 2 + dDiamTieBar / 2, dDiamBolt / 2 + dDiamTieBar / 2, True, False, 0, nCreated, nTieBar, False)
                                                 oCreationParts.AddRange(ocreated)
                                                 bNoTies = False
                                             Case Enums.TieBarStyle.StraightRod
-                                                Dim ocreated = Common.CreateTieBars(m_sTieBarProfile, oOffsetPnts, dDiamBolt / 2 + dDiamTieBar / 2, dDiamBolt / 2 + dDiamTieBar / 2, True, False, 0, nCreated, nTieBar, True, oRefPnt)
+                                                Dim ocreated = Common.CreateTieBars(m_sTieBarProfile, oPoints, dDiamBolt / 2 + dDiamTieBar / 2, dDiamBolt / 2 + dDiamTieBar / 2, True, False, 0, nCreated, nTieBar, True, oRefPnt)
                                                 oCreationParts.AddRange(ocreated)
                                                 bNoTies = False
                                         End Select

@@ -72,7 +72,6 @@ Public Class HDBoltCageJFlatTri
 #Region "Query"
     Public Sub Query(ByVal UI As IUI) Implements IRule.Query
 
-        Dim pkt1 As New Point3d
 
         Dim err As eUIErrorCodes
 
@@ -91,16 +90,12 @@ Public Class HDBoltCageJFlatTri
 
         If mySelectedObjs.Count = 2 Then
             ' get beam name
-            Dim ColSectName As String
             Dim myColumnBeam As Modelling.StraightBeam = TryCast(pcols(0), Modelling.StraightBeam)
-            ColSectName = myColumnBeam.ProfName.ToString()
-            m_sColumnName = ColSectName
+            m_sColumnName = myColumnBeam.ProfName.ToString()
 
             ' plate thickness
-            Dim thickString As Double
             Dim myBaseplate As Modelling.PlateBase = TryCast(pamplPlates(0), Modelling.PlateBase)
-            thickString = myBaseplate.Thickness
-            m_dBasePlateThickness = thickString
+            m_dBasePlateThickness = myBaseplate.Thickness
 
             ' set input objects based on users selection
             Dim myJoint As IJoint
@@ -697,7 +692,6 @@ Public Class HDBoltCageJFlatTri
 
         'set created objects to host joint -- used to erase objects when rule joint is erased
         myJoint.SetCreatedObjects(myCreatedObjects, True)
-        Return
     End Sub
 #End Region
 
@@ -767,8 +761,7 @@ Public Class HDBoltCageJFlatTri
                 Next
 
                 If dataLoaded Then
-                    Dim foundRow As DataRow = rowFound
-                    LoadValuesFromRow(foundRow)
+                    LoadValuesFromRow(rowFound)
                     Call AcadToolFunctions.PrintMessage(AstCrtlDb.Instance.readGUI_PRP(190069) & " - " & boltcommentString, True)
                 Else 'found rule but not corresponding data
                     ' Fallback when no row matches: the first row whose Comment is "Default"

@@ -39,7 +39,6 @@ Public Class HDBoltCageU
 
     Public Sub Query(ByVal UI As Autodesk.AdvanceSteel.ConstructionTypes.IUI) Implements Autodesk.AdvanceSteel.ConstructionTypes.IRule.Query
 
-        Dim norm As New Autodesk.AdvanceSteel.Geometry.Point3d()
 
         Dim column() As Autodesk.AdvanceSteel.CADAccess.FilerObject
         Dim plate() As Autodesk.AdvanceSteel.CADAccess.FilerObject
@@ -303,12 +302,12 @@ Public Class HDBoltCageU
 
                     ' Refreshed from the model on each run, so Save stores the current column
                     ' section and plate thickness.
-                    m_sColumnName = CType(oColumn, Beam).ProfName.ToString
-                    m_dBasePlateThickness = CType(oPlate, PlateBase).Thickness()
+                    m_sColumnName = oColumn.ProfName.ToString
+                    m_dBasePlateThickness = oPlate.Thickness
 
 
                     'with baseplate, find the lowest point on the column
-                    Dim oPlateSubRay As New IntersectionRay(CType(oPlate, AtomicElement), eBodyContext.kNormal, 500, 500)
+                    Dim oPlateSubRay As New IntersectionRay(oPlate, eBodyContext.kNormal, 500, 500)
 
                     ' The ray runs from the column start toward its end; with no hit on the plate,
                     ' nothing is created.
@@ -337,7 +336,7 @@ Public Class HDBoltCageU
                         End Select
 
                         HDCage.SetInsertVectors(CageVectors)
-                        HDCage.BasePlateThickness = CType(oPlate, PlateBase).Thickness()
+                        HDCage.BasePlateThickness = oPlate.Thickness
                         ' Rotation is kept in degrees: 90 becomes about 1.5708 radians.
                         HDCage.Rotation_Rad = DegreesToRadians(m_dRotation)
                         HDCage.SetOffset(m_dXOffset, m_dYOffset)
@@ -357,7 +356,7 @@ Public Class HDBoltCageU
 
                         ' With projection origin 3 the nut and washer stack above the plate is
                         ' added to the plate thickness: a 20 plate with a 35 stack passes 55.
-                        HDCage.ProjectionFromUBP = Common.GetProjectionFromUBP(CType(m_iProjectOrigin, Enums.eHDProjectionType), m_dProjection1, CType(oPlate, PlateBase).Thickness() + If(m_iProjectOrigin = 3, dAdjustProjectionUBP, 0), m_dGrout)
+                        HDCage.ProjectionFromUBP = Common.GetProjectionFromUBP(CType(m_iProjectOrigin, Enums.eHDProjectionType), m_dProjection1, oPlate.Thickness + If(m_iProjectOrigin = 3, dAdjustProjectionUBP, 0), m_dGrout)
                         ' The grout is added to the embedment: defaults give 300 + 30 = 330.
                         HDCage.EmbedmentFromUBP = m_dEmbedment + m_dGrout
                         HDCage.BarProfile = m_sBoltProfile

@@ -73,7 +73,6 @@ Public Class HDBoltCageUCircular
     Public Sub Query(ByVal UI As Autodesk.AdvanceSteel.ConstructionTypes.IUI) Implements Autodesk.AdvanceSteel.ConstructionTypes.IRule.Query
         'auto start the first function then convert to code and manually add part and base points
 
-        Dim ptMiddle As New Autodesk.AdvanceSteel.Geometry.Point3d
         ' Select elements
         Dim eReturnState As eUIErrorCodes
         ' Selection order fixes input order. CreateObjects reads element 0 as the column and
