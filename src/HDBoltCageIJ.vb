@@ -228,7 +228,7 @@ Public Class HDBoltCageIJ
         ' Only shape types 1, 2 and 4 are kept. Any other saved value falls back to 1.
         Dim boltTypeAllowedValues As New List(Of Integer) From {1, 2, 4}
         If Not boltTypeAllowedValues.Contains(m_iBoltShapeType) Then
-            m_iBoltShapeType = 1 '1=Screw
+            m_iBoltShapeType = eHDCreateType.I_Type
         End If
 
         m_iBoltArranger = Convert.ToInt32(Filer.ReadItem("BoltArranger"))
@@ -448,9 +448,9 @@ Public Class HDBoltCageIJ
                         ' RadiusType 0 reads Radius as a number; 1 evaluates it as a formula for
                         ' the bolt profile. Other values leave the radius unset.
                         Select Case iRadius_type
-                            Case 0 'standart
+                            Case HDCreator.eRadiusType.Constant
                                 myBolts.Radius = Convert.ToDouble(myDataConnectionRow.Item("Radius"))
-                            Case 1
+                            Case HDCreator.eRadiusType.FromFormula
                                 myBolts.Radius = GetDiameterFromFormula(myDataConnectionRow.Item("Radius").ToString(), m_sBoltProfile)
                         End Select
 
@@ -497,7 +497,7 @@ Public Class HDBoltCageIJ
                                     Dim tmplstGroupCageParts As New List(Of FilerObject)
                                     Create.CreateNutsWasher(m_sBoltProfile,
                                                         m_iPlateFixtureAbove,
-                                                        0,
+                                                        eHDCageSide.Above,
                                                         boltgroup.GetUpperPoints,
                                                         myBolts.InsertMatrix,
                                                         dtPlFixtures,
@@ -518,7 +518,7 @@ Public Class HDBoltCageIJ
                                     Dim tmplstGroupCageParts As New List(Of FilerObject)
                                     Create.CreateNutsWasher(m_sBoltProfile,
                                                     m_iPlateFixtureBelow,
-                                                    1,
+                                                    eHDCageSide.Below,
                                                     boltgroup.GetLowerPoints,
                                                     myBolts.InsertMatrix,
                                                     dtPlFixtures,
@@ -666,7 +666,7 @@ Public Class HDBoltCageIJ
 
                             ' A PlateType of -1 in the row means no low plates at any level,
                             ' whatever the spacings.
-                            If iLowPlateType <> -1 Then
+                            If iLowPlateType <> LowPlateType.LowerPlateNone Then
                                 ' SizeX and SizeY are token expressions evaluated against the bolt
                                 ' profile. They are added to the cage inner box: a box of 200 with
                                 ' SizeX 100 gives a plate 300 wide.
@@ -742,7 +742,7 @@ Public Class HDBoltCageIJ
                                         If m_iLowPlateFixtureAbove > 0 Then
                                             Create.CreateNutsWasher(m_sBoltProfile,
                                                     m_iLowPlateFixtureAbove,
-                                                    0,
+                                                    eHDCageSide.Above,
                                                     GetPointsAdjustedByVector(lstPointsEnvelope, GetMatrixComponent(myBolts.InsertMatrix, norvalin_eMatrixVectors.norvalin_ZVector), dZPlateOffset), myBolts.InsertMatrix, dtPlFixtures, dtNuts, dtWashers, lstNewCreatedParts, iCurrentIndex, lstGroupCageParts
                                                     )
 
@@ -750,7 +750,7 @@ Public Class HDBoltCageIJ
                                         If m_iLowPlateFixtureBelow > 0 Then
                                             Create.CreateNutsWasher(m_sBoltProfile,
                                                    m_iLowPlateFixtureBelow,
-                                                   1,
+                                                   eHDCageSide.Below,
                                                    GetPointsAdjustedByVector(lstPointsEnvelope, GetVectorInverse(GetMatrixComponent(myBolts.InsertMatrix, norvalin_eMatrixVectors.norvalin_ZVector), False), dZPlateAdjustLPBases), myBolts.InsertMatrix, dtPlFixtures, dtNuts, dtWashers, lstNewCreatedParts, iCurrentIndex, lstGroupCageParts
                                                    )
                                         End If
@@ -921,8 +921,8 @@ Public Class HDBoltCageIJ
             'load factory values into the joint fields
             m_iInsertPlane = 0
             m_iBoltConfig = 1 ' Center Shape Only (1*3)
-            m_iProjectOrigin = 0 ' original
-            m_iBoltShapeType = 1 'Screw
+            m_iProjectOrigin = eHDProjectionType.Proj_USBP ' original
+            m_iBoltShapeType = eHDCreateType.I_Type
             m_iBoltArranger = 0
             m_dProjection1 = 50
             m_dProjection2 = 150

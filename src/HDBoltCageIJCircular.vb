@@ -269,8 +269,8 @@ Public Class HDBoltCageIJCircular
             'tab1 bracket
             m_iInsertPlane = 0
             m_iBoltConfig = 1
-            m_iProjectOrigin = 0
-            m_iBoltShapeType = 1
+            m_iProjectOrigin = eHDProjectionType.Proj_USBP
+            m_iBoltShapeType = eHDCreateType.I_Type
             m_iBoltArranger = 0
 
             m_dProjection1 = 50
@@ -388,7 +388,7 @@ Public Class HDBoltCageIJCircular
         ' back to 1.
         Dim ShapeList As New List(Of Integer)({1, 2, 4})
         If Not ShapeList.Contains(m_iBoltShapeType) Then
-            m_iBoltShapeType = 1
+            m_iBoltShapeType = eHDCreateType.I_Type
         End If
 
         m_iBoltArranger = Convert.ToInt32(Filer.ReadItem("BoltArranger"))
@@ -652,9 +652,9 @@ Public Class HDBoltCageIJCircular
                         ' Radius type 0 reads Radius as a number. Type 1 evaluates it as a formula
                         ' against the bolt profile; other types leave the radius unset.
                         Select Case iRadius_Type
-                            Case 0
+                            Case HDCreator.eRadiusType.Constant
                                 HDAnchorbolt.Radius = Convert.ToDouble(bData("Radius"))
-                            Case 1
+                            Case HDCreator.eRadiusType.FromFormula
                                 HDAnchorbolt.Radius = GetDiameterFromFormula(bData("Radius").ToString, m_sBoltProfile)
                         End Select
 
@@ -662,7 +662,7 @@ Public Class HDBoltCageIJCircular
                         HDAnchorbolt.SetItemNote = m_sThreadNote
                         ' Only for origin 3 does the thickness passed include the nut and washer
                         ' height above the plate.
-                        HDAnchorbolt.ProjectionFromUBP = GetProjectionFromUBP(m_iProjectOrigin, m_dProjection1, baseplate.Thickness + If(m_iProjectOrigin = 3, dNutsWasherAddZabove, 0), m_dGrout)
+                        HDAnchorbolt.ProjectionFromUBP = GetProjectionFromUBP(m_iProjectOrigin, m_dProjection1, baseplate.Thickness + If(m_iProjectOrigin = eHDProjectionType.Proj_TON, dNutsWasherAddZabove, 0), m_dGrout)
                         ' Embedment is measured below the grout, so the length from the plate
                         ' underside adds both, e.g. 300 + 30 = 330.
                         HDAnchorbolt.EmbedmentFromUBP = m_dEmbedment + m_dGrout
@@ -703,7 +703,7 @@ Public Class HDBoltCageIJCircular
                                 'Nut at top
                                 If m_iPlateFixtureAbove > 0 Then
                                     Dim m_hPartList As New List(Of FilerObject)
-                                    CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, 0, cBolt.GetUpperPoints, HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, CreatedParts, m_hPartList)
+                                    CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, cBolt.GetUpperPoints, HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, CreatedParts, m_hPartList)
                                     If m_hPartList.Count > 0 Then
                                         HDpartssolids.AddRange(m_hPartList)
                                         cBolt.AddParts = m_hPartList
@@ -713,7 +713,7 @@ Public Class HDBoltCageIJCircular
                                 'Nut at bottom
                                 If m_iPlateFixtureBelow > 0 Then
                                     Dim m_hPartList As New List(Of FilerObject)
-                                    CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, 1, cBolt.GetLowerPoints, HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, CreatedParts, m_hPartList)
+                                    CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, cBolt.GetLowerPoints, HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, CreatedParts, m_hPartList)
                                     If m_hPartList.Count > 0 Then
                                         HDpartssolids.AddRange(m_hPartList)
                                         cBolt.AddParts = m_hPartList
@@ -828,7 +828,7 @@ Public Class HDBoltCageIJCircular
 
                             ' A PlateType of -1 skips low plates and their nuts entirely. Type 3
                             ' still places nuts, with no plate offset.
-                            If iPlateType <> -1 Then
+                            If iPlateType <> LowPlateType.LowerPlateNone Then
 
 
                                 ' Plate size is the cage extent plus the SizeX and SizeY token
@@ -958,12 +958,12 @@ Public Class HDBoltCageIJCircular
                                             ' the circular variant is used only when the closing
                                             ' curved plate was dropped twice.
                                             If isCurvedPlate AndAlso isCurvedPlatefoptionC Then
-                                                CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, 0, GetPointsAdjustedByVectorCircUp(CollectPoints, GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), uZ),
+                                                CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, GetPointsAdjustedByVectorCircUp(CollectPoints, GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), uZ),
                                             HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, CreatedParts, HDpartssolids)
 
                                             Else
 
-                                                CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, 0, GetPointsAdjustedByVector(CollectPoints, GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), uZ),
+                                                CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, GetPointsAdjustedByVector(CollectPoints, GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), uZ),
                                             HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, CreatedParts, HDpartssolids)
                                             End If
 
@@ -973,10 +973,10 @@ Public Class HDBoltCageIJCircular
                                             If isCurvedPlate AndAlso isCurvedPlatefoptionC Then
                                                 ' Lower nuts move down by lZ, which is zero except
                                                 ' for curved plates, where it is one thickness.
-                                                CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, 1, GetPointsAdjustedByVectorCircDn(CollectPoints, GetVectorInverse(GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), lZ),
+                                                CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, GetPointsAdjustedByVectorCircDn(CollectPoints, GetVectorInverse(GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), lZ),
                                             HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, CreatedParts, HDpartssolids)
                                             Else
-                                                CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, 1, GetPointsAdjustedByVector(CollectPoints, GetVectorInverse(GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), lZ),
+                                                CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, GetPointsAdjustedByVector(CollectPoints, GetVectorInverse(GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), lZ),
                                             HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, CreatedParts, HDpartssolids)
                                             End If
 

@@ -183,7 +183,7 @@ Public Class HDBoltCageIJTri
         ' Only shape types 1, 2 and 4 are accepted here. Any other stored value, including 0,
         ' falls back to 1.
         Dim TripleCheckShapeTypeList As List(Of Integer) = New List(Of Integer)(New Integer() {1, 2, 4})
-        If Not TripleCheckShapeTypeList.Contains(m_iBoltShapeType) Then m_iBoltShapeType = 1
+        If Not TripleCheckShapeTypeList.Contains(m_iBoltShapeType) Then m_iBoltShapeType = eHDCreateType.I_Type
         m_iBoltArranger = Convert.ToInt32(Filer.ReadItem("BoltArranger"))
         m_dProjection1 = Convert.ToDouble(Filer.ReadItem("Projection1"))
         m_dProjection2 = Convert.ToDouble(Filer.ReadItem("Projection2"))
@@ -231,7 +231,7 @@ Public Class HDBoltCageIJTri
             m_iCentersNY = 2
             If m_iTieBarType = 4 Then m_iTieBarType = 3
 
-            If m_iBoltArranger = -1 Then m_iBoltArranger = 0
+            If m_iBoltArranger = eCageBoltArranger.None Then m_iBoltArranger = eCageBoltArranger.Left
 
         End If
 
@@ -316,7 +316,7 @@ Public Class HDBoltCageIJTri
                     Dim abovePlateFixtureHeight As Double = 0
                     ' With projection origin 4 the height stays 0. It is only added to the
                     ' projection when the origin is 3.
-                    If Not m_iProjectOrigin = 4 Then abovePlateFixtureHeight = Common.GetNutsWasherHeight(m_iPlateFixtureAbove, PlateFixData, NutData, WasherData)
+                    If Not m_iProjectOrigin = eHDProjectionType.eNoBasePlateLowerNutFixing Then abovePlateFixtureHeight = Common.GetNutsWasherHeight(m_iPlateFixtureAbove, PlateFixData, NutData, WasherData)
 
                     Dim tieBarXDim As List(Of Double) = Strings.GetSpacings(m_sTieBarCenters)
                     Dim lowerPlateYDim As List(Of Double) = Strings.GetSpacings(m_sLowPlateFixCenters)
@@ -378,16 +378,16 @@ Public Class HDBoltCageIJTri
                         ' RadiusType 0 reads Radius as a number. 1 evaluates it as a formula
                         ' against the bolt profile. Any other value leaves Radius unset.
                         Select Case RadiusType
-                            Case 0
+                            Case HDCreator.eRadiusType.Constant
                                 myHDCreator.Radius = Convert.ToDouble(MyRowBolts("Radius"))
-                            Case 1
+                            Case HDCreator.eRadiusType.FromFormula
                                 myHDCreator.Radius = Strings.GetDiameterFromFormula(MyRowBolts("Radius").ToString, m_sBoltProfile)
                         End Select
                         myHDCreator.SetSpacing(m_dCentersDX, m_dCentersDY, m_iCentersNX, m_iCentersNY)
                         myHDCreator.SetItemNote = m_sThreadNote
                         ' For origin 3 the base plate thickness passed in includes the nut and
                         ' washer stack above the plate.
-                        myHDCreator.ProjectionFromUBP = Common.GetProjectionFromUBP(CType(m_iProjectOrigin, Enums.eHDProjectionType), m_dProjection1, BasePlate.Thickness + If(m_iProjectOrigin = 3, abovePlateFixtureHeight, 0.0), m_dGrout)
+                        myHDCreator.ProjectionFromUBP = Common.GetProjectionFromUBP(CType(m_iProjectOrigin, Enums.eHDProjectionType), m_dProjection1, BasePlate.Thickness + If(m_iProjectOrigin = eHDProjectionType.Proj_TON, abovePlateFixtureHeight, 0.0), m_dGrout)
                         ' Embedment is measured from the underside of the base plate, so grout
                         ' is added, e.g. 300 + 30 = 330.
                         myHDCreator.EmbedmentFromUBP = m_dEmbedment + m_dGrout
@@ -418,7 +418,7 @@ Public Class HDBoltCageIJTri
                                     ' Fixture side 0 goes with the upper bolt points and side
                                     ' 1 with the lower ones. The same pairing is used for the
                                     ' lower plates.
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, 0, iBoltGroup.GetUpperPoints, myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjectsInner)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, iBoltGroup.GetUpperPoints, myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjectsInner)
                                     If CreatedObjectsInner.Count > 0 Then
                                         CreatedObjects.AddRange(CreatedObjectsInner)
                                         iBoltGroup.AddParts = CreatedObjectsInner
@@ -430,7 +430,7 @@ Public Class HDBoltCageIJTri
                                 If m_iPlateFixtureBelow > 0 Then
                                     'these should be generic penetrations, holes and refplates...based upon the Rule data
                                     Dim CreatedObjectsInner As New List(Of FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, 1, iBoltGroup.GetLowerPoints, myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjectsInner)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, iBoltGroup.GetLowerPoints, myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjectsInner)
                                     If CreatedObjectsInner.Count > 0 Then
                                         CreatedObjects.AddRange(CreatedObjectsInner)
                                         iBoltGroup.AddParts = CreatedObjectsInner
@@ -493,7 +493,7 @@ Public Class HDBoltCageIJTri
                             ' each row.
                             Dim justRing As Integer = Convert.ToInt32(MyRowLowPlate("PlateType"))
                             'Low Plate Section.....Plates
-                            If Not justRing = -1 Then
+                            If Not justRing = LowPlateType.LowerPlateNone Then
                                 Dim ringSpacingX As Double = Strings.EvaluateTokenValues(MyRowLowPlate("SizeX").ToString, m_sBoltProfile)
                                 Dim ringSpacingY As Double = Strings.EvaluateTokenValues(MyRowLowPlate("SizeY").ToString, m_sBoltProfile)
                                 ' Plate sizes are the cage extent in X and Y plus the ring
@@ -550,18 +550,18 @@ Public Class HDBoltCageIJTri
                                         ' 0 except in the three-plate case.
                                         If m_iLowPlateFixtureAbove > 0 Then
                                             If triBeamDirection Then
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, 0, Geometry.GetPointsAdjustedByVectorTriUp(pts, Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), pLineThick), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjects)
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVectorTriUp(pts, Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), pLineThick), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjects)
                                             Else
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, 0, Geometry.GetPointsAdjustedByVector(pts, Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), pLineThick), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjects)
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(pts, Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), pLineThick), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjects)
 
                                             End If
                                         End If
 
                                         If m_iLowPlateFixtureBelow > 0 Then
                                             If triBeamDirection Then
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, 1, Geometry.GetPointsAdjustedByVectorTriDn(pts, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), pLineThickDown), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjects)
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVectorTriDn(pts, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), pLineThickDown), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjects)
                                             Else
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, 1, Geometry.GetPointsAdjustedByVector(pts, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), pLineThickDown), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjects)
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(pts, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), pLineThickDown), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjects)
 
                                             End If
                                         End If
@@ -573,7 +573,7 @@ Public Class HDBoltCageIJTri
 
                         ' Origin 4 welds the base plate together with every created part at
                         ' the cage origin in a single weld.
-                        If m_iProjectOrigin = 4 Then
+                        If m_iProjectOrigin = eHDProjectionType.eNoBasePlateLowerNutFixing Then
 
                             CreatedObjects.Add(filerObjPL)
                             'add weld parts
@@ -692,8 +692,8 @@ Public Class HDBoltCageIJTri
             ' set default values
             m_iInsertPlane = 0
             m_iBoltConfig = 1
-            m_iProjectOrigin = 0
-            m_iBoltShapeType = 1
+            m_iProjectOrigin = eHDProjectionType.Proj_USBP
+            m_iBoltShapeType = eHDCreateType.I_Type
             m_iBoltArranger = 0
             m_dProjection1 = 50
             m_dProjection2 = 150

@@ -222,7 +222,7 @@ Public Class HDBoltCageIPlate
     ' overrides the values just read from the filer: shape 1, arranger 0, low plate 0, and tie bar
     ' type 4 becomes 3.
     If bVersionChanged = True Then
-			m_iBoltShapeType = 1  'default -> Rectangular Cage
+			m_iBoltShapeType = eHDCreateType.I_Type
 			m_iBoltArranger = 0   'default -> Regular Arrangement
 			m_iLowPlateType = 0   'default -> None
 			If m_iTieBarType = 4 Then 'default -> both casing and bar
@@ -332,7 +332,7 @@ Public Class HDBoltCageIPlate
           ' Nwhele is the nut and washer height above the base plate for the chosen fixture. It is
           ' 0 when the projection origin is 4, and it is only added to the projection when the
           ' origin is 3.
-          Nwhele = If(m_iProjectOrigin <> 4, Common.GetNutsWasherHeight(m_iPlateFixtureAbove, PlateFixturesData, NutData, WasherData), 0.0) ' Washers/nuts top UBP
+          Nwhele = If(m_iProjectOrigin <> eHDProjectionType.eNoBasePlateLowerNutFixing, Common.GetNutsWasherHeight(m_iPlateFixtureAbove, PlateFixturesData, NutData, WasherData), 0.0) ' Washers/nuts top UBP
 
           Dim tieBarSpacings As List(Of Double) = Strings.GetSpacings(m_sTieBarCenters)
           Dim lowPlateSpacings As List(Of Double) = Strings.GetSpacings(m_sLowPlateFixCenters)
@@ -386,9 +386,9 @@ Public Class HDBoltCageIPlate
             ' RadiusType 0 reads Radius as a number and 1 evaluates it as a formula against the
             ' bolt profile. Any other value leaves Radius as HDCreator has it.
             Select Case Convert.ToInt32(PrimaryDrilldata("RadiusType"))
-              Case 0  ' its double
+              Case HDCreator.eRadiusType.Constant
                 HDCreatorObj.Radius = Convert.ToDouble(PrimaryDrilldata("Radius"))
-              Case 1  ' its formula
+              Case HDCreator.eRadiusType.FromFormula
                 HDCreatorObj.Radius = Strings.GetDiameterFromFormula(PrimaryDrilldata("Radius").ToString, m_sBoltProfile)
               Case Else
 
@@ -398,7 +398,7 @@ Public Class HDBoltCageIPlate
             ' With origin 3, the reference height is plate thickness plus fixture height. For
             ' example, a 20 plate with a 25 nut and washer stack passes 45. Other origins pass the
             ' plate thickness alone.
-            HDCreatorObj.ProjectionFromUBP = Common.GetProjectionFromUBP(CType(m_iProjectOrigin, Enums.eHDProjectionType), m_dProjection1, basJAstPlate.Thickness + If(m_iProjectOrigin = 3, Nwhele, 0), m_dGrout)
+            HDCreatorObj.ProjectionFromUBP = Common.GetProjectionFromUBP(CType(m_iProjectOrigin, Enums.eHDProjectionType), m_dProjection1, basJAstPlate.Thickness + If(m_iProjectOrigin = eHDProjectionType.Proj_TON, Nwhele, 0), m_dGrout)
             HDCreatorObj.ProjectionOnFlatJ = m_dProjection3
             ' Embedment is measured from the underside of the base plate and includes the grout.
             ' For example, 300 embedment plus 30 grout gives 330.
@@ -433,7 +433,7 @@ Public Class HDBoltCageIPlate
             Dim nwObj As New List(Of FilerObject)
             ' The side flag 0 places the fixture above using the group's upper points; 1 places it
             ' below using the lower points.
-            Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, 0, boltG.GetUpperPoints, HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, nwObj)
+            Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, boltG.GetUpperPoints, HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, nwObj)
             If nwObj.Count > 0 Then
               objectCoverX2DRef.AddRange(nwObj)
               boltG.AddParts = nwObj
@@ -442,7 +442,7 @@ Public Class HDBoltCageIPlate
 					'Create nuts/washer below base plate
 					If m_iPlateFixtureBelow > 0 Then
             Dim nwObj2 As New List(Of FilerObject)
-            Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, 1, boltG.GetLowerPoints, HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, nwObj2)
+            Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, boltG.GetLowerPoints, HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, nwObj2)
             If nwObj2.Count > 0 Then
               objectCoverX2DRef.AddRange(nwObj2)
               boltG.AddParts = nwObj2
@@ -526,7 +526,7 @@ Public Class HDBoltCageIPlate
         OffsetYUnderRef = 0
 				'PlateType = -1 -> none, otherwise the type of the lower plate
         Dim plateType As Integer = Convert.ToInt32(SecondaryDrilldata("PlateType"))
-        If plateType <> -1 Then
+        If plateType <> LowPlateType.LowerPlateNone Then
 
           Dim plateSizeX As Double = Strings.EvaluateTokenValues(SecondaryDrilldata.Item("SizeX").ToString, m_sBoltProfile)
           Dim plateSizeY As Double = Strings.EvaluateTokenValues(SecondaryDrilldata.Item("SizeY").ToString, m_sBoltProfile)
@@ -598,11 +598,11 @@ Public Class HDBoltCageIPlate
             If m_iLowPlateFixtureAbove > 0 Then
               ' Fixtures above are moved up along the insert Z axis by the plate thickness so they
               ' sit on top of it.
-              Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, 0, Geometry.GetPointsAdjustedByVector(LowPlatePointCollection, Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), _AlowPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, objectCoverX2DRef)
+              Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(LowPlatePointCollection, Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), _AlowPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, objectCoverX2DRef)
             End If
             If m_iLowPlateFixtureBelow > 0 Then
               ' Fixtures below are moved along the reversed insert Z axis.
-              Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, 1, Geometry.GetPointsAdjustedByVector(LowPlatePointCollection, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), _BlowPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, objectCoverX2DRef)
+              Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(LowPlatePointCollection, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), _BlowPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, objectCoverX2DRef)
             End If
           End If
 
@@ -634,11 +634,11 @@ Public Class HDBoltCageIPlate
 
               'Above
               If m_iWasherPlateFixtureAbove > 0 Then
-                Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureAbove, 0, Geometry.GetPointsAdjustedByVector(WasherPointCollection, Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), topPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, objectCoverX2DRef)
+                Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(WasherPointCollection, Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), topPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, objectCoverX2DRef)
               End If
               'Below
               If m_iWasherPlateFixtureBelow > 0 Then
-                Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureBelow, 1, Geometry.GetPointsAdjustedByVector(WasherPointCollection, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), bottomPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, objectCoverX2DRef)
+                Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(WasherPointCollection, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), bottomPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, objectCoverX2DRef)
               End If
             End If
           Next
@@ -664,7 +664,7 @@ Public Class HDBoltCageIPlate
 
 			End If
 			'Create Welds
-			If m_iProjectOrigin = 4 Then
+			If m_iProjectOrigin = eHDProjectionType.eNoBasePlateLowerNutFixing Then
 				objectCoverX2DRef.Add(BasePlate) 'add Plate in 2D bent object otherwise does not weld the whole object
 				Create.CreateWeldAt(allObjectsCoverXInfoList, 9, 6.0, objectCoverX2DRef.ToArray, HDCreatorObj.HDCageOrigin, Autodesk.AdvanceSteel.Geometry.Vector3d.kXAxis, Autodesk.AdvanceSteel.Geometry.Vector3d.kYAxis, iWeldNr)
 			Else
@@ -790,8 +790,8 @@ Public Class HDBoltCageIPlate
 			'instead of creating a table here, simply assign the values
 			m_iInsertPlane = 0  'Insert perpendicular to flange
 			m_iBoltConfig = 1   ' For PlateConfig -> left column
-			m_iProjectOrigin = 0 ' default -> From UBP
-			m_iBoltShapeType = 1  'default -> Rectangular Cage
+			m_iProjectOrigin = eHDProjectionType.Proj_USBP ' default -> From UBP
+			m_iBoltShapeType = eHDCreateType.I_Type
 			m_iBoltArranger = 0   'default -> Regular Arrangement
 			m_dProjection1 = 50.0 'e.g. + means above UBP
 			m_dProjection2 = 150.0 ' leg extension, normally + should be above the part base plate

@@ -208,7 +208,7 @@ Public Class HDBoltCageIPlateCircular
         If iForceInitiateBecauseNotStoredinJobFile Then
 
             ' These setting are to identify the correct parameters to display on UI
-            m_iBoltShapeType = 1
+            m_iBoltShapeType = eHDCreateType.I_Type
             m_iBoltArranger = 0
             m_iLowPlateType = 0
             ' Counts of 2 or less become 3; larger counts are kept.
@@ -295,7 +295,7 @@ Public Class HDBoltCageIPlateCircular
                     Dim drowLowPlate As System.Data.DataRow = (From myRow In Common.GetDatabaseData("RULE_HDBoltCage_PlateConfig") Where myRow.Field(Of Integer)("Key") = m_iLowPlateType Select myRow).First
                     Dim dNutWasherTotalHeight As Double = 0.0
 
-                    If m_iProjectOrigin <> 4 Then
+                    If m_iProjectOrigin <> eHDProjectionType.eNoBasePlateLowerNutFixing Then
                         dNutWasherTotalHeight = Common.GetNutsWasherHeight(m_iPlateFixtureAbove, tblFixture, tblNut, tblWasher)
                     End If
                     ' Spacing strings that give an empty list simply skip their loops.
@@ -357,9 +357,9 @@ Public Class HDBoltCageIPlateCircular
                         ' untouched.
                         Dim iRadiusType As Integer = Convert.ToInt32(drowBoltConfig("RadiusType"))
                         Select Case iRadiusType
-                            Case 0
+                            Case HDCreator.eRadiusType.Constant
                                 oHD.Radius = Convert.ToDouble(drowBoltConfig("Radius"))
-                            Case 1
+                            Case HDCreator.eRadiusType.FromFormula
                                 'use formula
                                 oHD.Radius = Strings.GetDiameterFromFormula(drowBoltConfig("Radius").ToString, m_sBoltProfile)
                         End Select
@@ -368,7 +368,7 @@ Public Class HDBoltCageIPlateCircular
                         ' When ProjectionOrigin is 3, the thickness passed in includes the nut and
                         ' washer stack above the plate. For example, a 20 plate with a 25 stack
                         ' passes 45; all other origins pass the plate thickness alone.
-                        oHD.ProjectionFromUBP = Common.GetProjectionFromUBP(m_iProjectOrigin, m_dProjection1, PlateBaseObj.Thickness + If(m_iProjectOrigin = 3, dNutWasherTotalHeight, 0.0), m_dGrout)
+                        oHD.ProjectionFromUBP = Common.GetProjectionFromUBP(m_iProjectOrigin, m_dProjection1, PlateBaseObj.Thickness + If(m_iProjectOrigin = eHDProjectionType.Proj_TON, dNutWasherTotalHeight, 0.0), m_dGrout)
                         oHD.ProjectionOnFlatJ = m_dProjection3
                         ' Embedment is measured from under the base plate and so includes the
                         ' grout, e.g. 300 + 30 = 330.
@@ -400,7 +400,7 @@ Public Class HDBoltCageIPlateCircular
                                     Dim oListFollowers As New List(Of FilerObject)
                                     ' The 0/1 argument pairs with upper/lower points: 0 above the
                                     ' plate, 1 below.
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, 0, oBg.GetUpperPoints, oHD.InsertMatrix, tblFixture, tblNut, tblWasher, ObjectsToAdd, iPlateIndex, oListFollowers)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, oBg.GetUpperPoints, oHD.InsertMatrix, tblFixture, tblNut, tblWasher, ObjectsToAdd, iPlateIndex, oListFollowers)
                                     If oListFollowers.Count > 0 Then
                                         oPartsList.AddRange(oListFollowers)
                                         oBg.AddParts = oListFollowers
@@ -408,7 +408,7 @@ Public Class HDBoltCageIPlateCircular
                                 End If
                                 If m_iPlateFixtureBelow > 0 Then
                                     Dim oListFollowers As New List(Of FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, 1, oBg.GetLowerPoints, oHD.InsertMatrix, tblFixture, tblNut, tblWasher, ObjectsToAdd, iPlateIndex, oListFollowers)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, oBg.GetLowerPoints, oHD.InsertMatrix, tblFixture, tblNut, tblWasher, ObjectsToAdd, iPlateIndex, oListFollowers)
                                     If oListFollowers.Count > 0 Then
                                         oPartsList.AddRange(oListFollowers)
                                         oBg.AddParts = oListFollowers
@@ -536,14 +536,14 @@ Public Class HDBoltCageIPlateCircular
                                             ' follower list. They are therefore included in the
                                             ' weld over oPartsList but not attached to any bolt
                                             ' group.
-                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureAbove, 0, Geometry.GetPointsAdjustedByVector(oPntsAtcOfset, vWeldingPoint1, dWasherUpperHeight),
+                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(oPntsAtcOfset, vWeldingPoint1, dWasherUpperHeight),
                                                                     oHD.InsertMatrix, tblFixture, tblNut, tblWasher, ObjectsToAdd, iPlateIndex, oPartsList)
 
                                         End If
                                         If m_iWasherPlateFixtureBelow > 0 Then
                                             'means that normal vector will be inversed
                                             Dim vWeldingPoint2 As Vector3d = Geometry.GetVectorInverse(Geometry.GetMatrixComponent(oHD.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False)
-                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureBelow, 1, Geometry.GetPointsAdjustedByVector(oPntsAtcOfset, vWeldingPoint2, dWasherLowerHeight),
+                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(oPntsAtcOfset, vWeldingPoint2, dWasherLowerHeight),
                                                                     oHD.InsertMatrix, tblFixture, tblNut, tblWasher, ObjectsToAdd, iPlateIndex, oPartsList)
 
                                         End If
@@ -579,7 +579,7 @@ Public Class HDBoltCageIPlateCircular
                         '####################################
                         '#### WELDING
                         '####################################
-                        If m_iProjectOrigin = 4 Then
+                        If m_iProjectOrigin = eHDProjectionType.eNoBasePlateLowerNutFixing Then
                             ' Add PlateBaseObj to the List of previously created anchors, added into the weld
                             oPartsList.Add(PlateBaseObj)
                             ' Create the peripheral weld for the studs under the base
@@ -704,8 +704,8 @@ Public Class HDBoltCageIPlateCircular
             m_iInsertPlane = 0 'xy
 
             m_iBoltConfig = 1
-            m_iProjectOrigin = 0
-            m_iBoltShapeType = 1
+            m_iProjectOrigin = eHDProjectionType.Proj_USBP
+            m_iBoltShapeType = eHDCreateType.I_Type
             m_iBoltArranger = 0
             m_dProjection1 = 50
             m_dProjection2 = 150

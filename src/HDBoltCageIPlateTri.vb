@@ -201,7 +201,7 @@ Public Class HDBoltCageIPlateTri
 
         'Upgrade
         If ver < 1 Then
-            m_iBoltShapeType = 1 'Gap Cage
+            m_iBoltShapeType = eHDCreateType.I_Type
             m_iBarCase = 0
             m_iWasherPlates = 1
             m_iCentersNX = 2
@@ -212,8 +212,8 @@ Public Class HDBoltCageIPlateTri
                 m_iTieBarType = 3
             End If
             ' A -1 arranger from older data is reset to 0.
-            If m_iBoltArranger = -1 Then
-                m_iBoltArranger = 0
+            If m_iBoltArranger = eCageBoltArranger.None Then
+                m_iBoltArranger = eCageBoltArranger.Left
             End If
         End If
 
@@ -322,7 +322,7 @@ Public Class HDBoltCageIPlateTri
                     Dim FixtureHeight As Double = 0
                     ' FixtureHeight stays 0 for origin 4. It is only used below when the
                     ' origin is 3.
-                    If m_iProjectOrigin <> 4 Then 'if not from Baseplate
+                    If m_iProjectOrigin <> eHDProjectionType.eNoBasePlateLowerNutFixing Then 'if not from Baseplate
                         FixtureHeight = Common.GetNutsWasherHeight(m_iPlateFixtureAbove, PDT, NDT, WDT)
                     End If
                     Dim dTieBarCentersG As List(Of Double) = Strings.GetSpacings(m_sTieBarCenters)
@@ -392,7 +392,7 @@ Public Class HDBoltCageIPlateTri
                         ' When the projection origin is 3, the nut and washer stack height is
                         ' added to the plate thickness. For example, a 20 plate with a 35
                         ' stack passes 55.
-                        MyBolts.ProjectionFromUBP = Common.GetProjectionFromUBP(m_iProjectOrigin, m_dProjection1, CType(oPlate, Plate).Thickness + If(m_iProjectOrigin = 3, FixtureHeight, 0), m_dGrout)
+                        MyBolts.ProjectionFromUBP = Common.GetProjectionFromUBP(m_iProjectOrigin, m_dProjection1, CType(oPlate, Plate).Thickness + If(m_iProjectOrigin = eHDProjectionType.Proj_TON, FixtureHeight, 0), m_dGrout)
                         ' Embedment is measured from the plate underside through the grout.
                         ' With the defaults, 300 + 30 gives 330.
                         MyBolts.EmbedmentFromUBP = m_dEmbedment + m_dGrout
@@ -432,7 +432,7 @@ Public Class HDBoltCageIPlateTri
                                     ' The third argument is 0 for the stack above the points
                                     ' and 1 for the stack below, as in every call in this
                                     ' method.
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, 0, cBoltGroup.GetUpperPoints, MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, oNWAbove)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, cBoltGroup.GetUpperPoints, MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, oNWAbove)
                                     If oNWAbove.Count > 0 Then
                                         FinalOutput.AddRange(oNWAbove)
                                         cBoltGroup.AddParts = oNWAbove
@@ -442,7 +442,7 @@ Public Class HDBoltCageIPlateTri
                                 'Fix Below (Tension)
                                 If m_iPlateFixtureBelow > 0 Then
                                     Dim oNWBelow As New List(Of FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, 1, cBoltGroup.GetLowerPoints, MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, oNWBelow)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, cBoltGroup.GetLowerPoints, MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, oNWBelow)
                                     If oNWBelow.Count > 0 Then
                                         FinalOutput.AddRange(oNWBelow)
                                         cBoltGroup.AddParts = oNWBelow
@@ -508,7 +508,7 @@ Public Class HDBoltCageIPlateTri
                             ' PlateType -1 skips every low plate and the nuts that go with
                             ' them.
                             Dim iLowPlateType As Integer = Convert.ToInt32(LowPlatePropertiesRow.Item("PlateType"))
-                            If iLowPlateType <> -1 Then
+                            If iLowPlateType <> LowPlateType.LowerPlateNone Then
                                 ' SizeX and SizeY are evaluated against the bolt profile and
                                 ' added to the cage size. For example, a cage 200 wide with
                                 ' SizeX 100 gives a 300 plate.
@@ -574,13 +574,13 @@ Public Class HDBoltCageIPlateTri
                                         If m_iLowPlateFixtureAbove > 0 Then
 
                                             If bIsAddApex = True Then
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, 0, Geometry.GetPointsAdjustedByVectorTriUp(oPBPoints, Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), dLPThickness),
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVectorTriUp(oPBPoints, Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), dLPThickness),
                                                         MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, FinalOutput)
                                             Else
                                                 ' The upper nuts are pushed up along Z by the low
                                                 ' plate thickness so the stack starts on the plate's
                                                 ' top face.
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, 0, Geometry.GetPointsAdjustedByVector(oPBPoints, Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), dLPThickness),
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(oPBPoints, Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), dLPThickness),
                                                         MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, FinalOutput)
                                             End If
                                         End If
@@ -591,11 +591,11 @@ Public Class HDBoltCageIPlateTri
                                                 ' dLPOffset is only set in the triangular case. For
                                                 ' plate and diamond types it stays 0, so the lower
                                                 ' nuts start at the bolt points themselves.
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, 1, Geometry.GetPointsAdjustedByVectorTriDn(oPBPoints, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), dLPOffset),
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVectorTriDn(oPBPoints, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), dLPOffset),
                                                         MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, FinalOutput)
 
                                             Else
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, 1, Geometry.GetPointsAdjustedByVector(oPBPoints, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), dLPOffset),
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(oPBPoints, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), dLPOffset),
                                                         MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, FinalOutput)
                                             End If
 
@@ -629,7 +629,7 @@ Public Class HDBoltCageIPlateTri
                                         Next
                                         'Nut Heights Above (Washer Plate Tension)
                                         If m_iWasherPlateFixtureAbove > 0 Then
-                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureAbove, 0, Geometry.GetPointsAdjustedByVector(oACPoints, Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), dTieBarSepUnder),
+                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(oACPoints, Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), dTieBarSepUnder),
                                                             MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, FinalOutput)
                                         End If
                                         'Nut Heights Below (Washer Plate Tension)
@@ -638,7 +638,7 @@ Public Class HDBoltCageIPlateTri
                                             ' lower washer plate nuts start at the bolt points,
                                             ' while the upper ones start one washer thickness
                                             ' up.
-                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureBelow, 1, Geometry.GetPointsAdjustedByVector(oACPoints, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), dTieBarSepAbove),
+                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(oACPoints, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), dTieBarSepAbove),
                                                             MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, FinalOutput)
                                         End If
                                     End If
@@ -665,7 +665,7 @@ Public Class HDBoltCageIPlateTri
                             End If
                         End If
                         '#######################  Attempt to Create Welds
-                        If m_iProjectOrigin = 4 Then
+                        If m_iProjectOrigin = eHDProjectionType.eNoBasePlateLowerNutFixing Then
                             FinalOutput.Add(oPB)
                             Create.CreateWeldAt(CreatedObjects, Enums.eWeldType.weldTypeFilletBevel, 6, FinalOutput.ToArray, MyBolts.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iNewWeldIndex)
                         ElseIf bIsWeldAtStitch = True Then
@@ -780,8 +780,8 @@ Public Class HDBoltCageIPlateTri
 
             m_iInsertPlane = 0
             m_iBoltConfig = 1
-            m_iProjectOrigin = 0
-            m_iBoltShapeType = 1
+            m_iProjectOrigin = eHDProjectionType.Proj_USBP
+            m_iBoltShapeType = eHDCreateType.I_Type
             m_iBoltArranger = 0
             m_dProjection1 = 50
             m_dProjection2 = 150 'Stand Pipe Height

@@ -162,7 +162,7 @@ Public Class HDBoltCageJFlat
         m_iBoltShapeType = Convert.ToInt32(Filer.ReadItem("BoltShapeType"))
         ' After loading, the shape type is always 3, whatever was stored. This matches the
         ' hard-coded default in loadDefaultValues.
-        If Not m_iBoltShapeType = 3 Then m_iBoltShapeType = 3 'Backward compatibility to fix bad data
+        If Not m_iBoltShapeType = eHDCreateType.J_FlatType Then m_iBoltShapeType = eHDCreateType.J_FlatType 'Backward compatibility to fix bad data
         m_iBoltArranger = Convert.ToInt32(Filer.ReadItem("BoltArranger"))
         m_dProjection1 = Convert.ToDouble(Filer.ReadItem("Projection1"))
         m_dProjection2 = Convert.ToDouble(Filer.ReadItem("Projection2"))
@@ -306,7 +306,7 @@ Public Class HDBoltCageJFlat
 
                     ' Nut and washer height of the upper plate fixture. It is only added to the
                     ' projection when the origin is 3 and is forced to zero when it is 4.
-                    nutsWasherHeight = If(Not m_iProjectOrigin = 4, Common.GetNutsWasherHeight(m_iPlateFixtureAbove, AttachmentFixtureTable, NutsTable, WashersTable), 0.0)
+                    nutsWasherHeight = If(Not m_iProjectOrigin = eHDProjectionType.eNoBasePlateLowerNutFixing, Common.GetNutsWasherHeight(m_iPlateFixtureAbove, AttachmentFixtureTable, NutsTable, WashersTable), 0.0)
 
                     Dim TieBarSpacings As List(Of Double) = Strings.GetSpacings(m_sTieBarCenters)
                     Dim RefPlateFixtureSpacings As List(Of Double) = Strings.GetSpacings(m_sLowPlateFixCenters)
@@ -369,9 +369,9 @@ Public Class HDBoltCageJFlat
                         ' against the bolt profile. Other values leave Radius unset.
                         Dim radiusType As Integer = Convert.ToInt32(BoltRow("RadiusType"))
                         Select Case radiusType
-                            Case 0
+                            Case HDCreator.eRadiusType.Constant
                                 CageInstance.Radius = Convert.ToDouble(BoltRow("Radius"))
-                            Case 1
+                            Case HDCreator.eRadiusType.FromFormula
                                 CageInstance.Radius = Strings.GetDiameterFromFormula(BoltRow("Radius").ToString, m_sBoltProfile)
                         End Select
 
@@ -380,7 +380,7 @@ Public Class HDBoltCageJFlat
                         ' The projection reference adds nut and washer height only for origin 3.
                         ' With a 25 plate and 30 of nuts, 55 is passed for origin 3 and 25
                         ' otherwise.
-                        CageInstance.ProjectionFromUBP = Common.GetProjectionFromUBP(m_iProjectOrigin, m_dProjection1, mHDBasePlate.Thickness + If(m_iProjectOrigin = 3, nutsWasherHeight, 0.0), m_dGrout)
+                        CageInstance.ProjectionFromUBP = Common.GetProjectionFromUBP(m_iProjectOrigin, m_dProjection1, mHDBasePlate.Thickness + If(m_iProjectOrigin = eHDProjectionType.Proj_TON, nutsWasherHeight, 0.0), m_dGrout)
                         CageInstance.ProjectionOnFlatJ = m_dProjection3
                         ' Embedment is measured from the plate underside and includes grout. With
                         ' the defaults, 300 + 30 gives 330.
@@ -418,7 +418,7 @@ Public Class HDBoltCageJFlat
                                 ' upper bolt points and 1 for the lower ones.
                                 If m_iPlateFixtureAbove > 0 Then
                                     Dim EndBoltNutsAndWashers As New List(Of FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, 0, _HDCageBoltGroup.GetUpperPoints(),
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, _HDCageBoltGroup.GetUpperPoints(),
                                                             CageInstance.InsertMatrix, AttachmentFixtureTable, NutsTable, WashersTable, createdObjectsInfo, plateCounter, EndBoltNutsAndWashers)
                                     If EndBoltNutsAndWashers.Count > 0 Then
                                         ToolsArray.AddRange(EndBoltNutsAndWashers)
@@ -427,7 +427,7 @@ Public Class HDBoltCageJFlat
                                 End If
                                 If m_iPlateFixtureBelow > 0 Then
                                     Dim EndBoltNutsAndWashers As New List(Of FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, 1, _HDCageBoltGroup.GetLowerPoints(),
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, _HDCageBoltGroup.GetLowerPoints(),
                                                             CageInstance.InsertMatrix, AttachmentFixtureTable, NutsTable, WashersTable, createdObjectsInfo, plateCounter, EndBoltNutsAndWashers)
                                     If EndBoltNutsAndWashers.Count > 0 Then
                                         ToolsArray.AddRange(EndBoltNutsAndWashers)
@@ -512,7 +512,7 @@ Public Class HDBoltCageJFlat
                             tieZPosition = 0.0
                             Dim refPlateType As Integer = Convert.ToInt32(RefPlateRow("PlateType"))
                             ' PlateType -1 skips reference plates and their fixtures entirely.
-                            If Not refPlateType = -1 Then
+                            If Not refPlateType = LowPlateType.LowerPlateNone Then
 
                                 m_bCheckForWeld = False
 
@@ -603,7 +603,7 @@ Public Class HDBoltCageJFlat
 
                                             ' Upper fixtures are shifted along the insert Z axis
                                             ' by ZPlate to sit on the plate.
-                                            Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, 0,
+                                            Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above,
                                                                     Geometry.GetPointsAdjustedByVector(RefPlatePointsList,
                                                                                                        Geometry.GetMatrixComponent(CageInstance.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector),
                                                                                                        ZPlate),
@@ -615,7 +615,7 @@ Public Class HDBoltCageJFlat
                                         If m_iLowPlateFixtureBelow > 0 Then
                                             ' Lower fixtures are shifted against the insert Z axis
                                             ' by TopZPlate.
-                                            Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, 1,
+                                            Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below,
                                                                     Geometry.GetPointsAdjustedByVector(RefPlatePointsList, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(CageInstance.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), TopZPlate),
                                                                                               CageInstance.InsertMatrix, AttachmentFixtureTable, NutsTable, WashersTable,
                                                                                               createdObjectsInfo, plateCounter, ToolsArray)
@@ -628,7 +628,7 @@ Public Class HDBoltCageJFlat
                         End If
 
                         'Create Welds
-                        If m_iProjectOrigin = 4 Then
+                        If m_iProjectOrigin = eHDProjectionType.eNoBasePlateLowerNutFixing Then
                             ' For origin 4 the base plate joins the weld objects, and one weld is
                             ' placed at the cage origin.
                             ToolsArray.Add(mHDBasePlate)
@@ -755,9 +755,9 @@ Public Class HDBoltCageJFlat
             ' BoltConfig 1 must exist in the bolt config table. CreateObjects replaces the bolt
             ' profile below with that row's profile.
             m_iBoltConfig = 1
-            m_iProjectOrigin = 0
+            m_iProjectOrigin = eHDProjectionType.Proj_USBP
             ' Shape type 3 matches the value Load always forces.
-            m_iBoltShapeType = 3
+            m_iBoltShapeType = eHDCreateType.J_FlatType
             m_iBoltArranger = 0
             m_dProjection1 = 50
             m_dProjection2 = 150

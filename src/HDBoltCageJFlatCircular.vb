@@ -432,7 +432,7 @@ Public Class HDBoltCageJFlatCircular
                                 'Create Nuts/Washers/Fixture All 
                                 If m_iPlateFixtureAbove > 0 Then
                                     Dim oNutsCreated As New List(Of CADAccess.FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, 0, bg.GetUpperPoints, oHDCreator.InsertMatrix,
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, bg.GetUpperPoints, oHDCreator.InsertMatrix,
                                                             oFixTable, oNutTable, oWasherTable, nCreated, nPos, oNutsCreated)
                                     If oNutsCreated.Count > 0 Then
                                         oCreationParts.AddRange(oNutsCreated)
@@ -441,7 +441,7 @@ Public Class HDBoltCageJFlatCircular
                                 End If
                                 If m_iPlateFixtureBelow > 0 Then
                                     Dim oNutsCreated As New List(Of CADAccess.FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, 1, bg.GetLowerPoints, oHDCreator.InsertMatrix,
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, bg.GetLowerPoints, oHDCreator.InsertMatrix,
                                                             oFixTable, oNutTable, oWasherTable, nCreated, nPos, oNutsCreated)
                                     If oNutsCreated.Count > 0 Then
                                         oCreationParts.AddRange(oNutsCreated)
@@ -578,13 +578,13 @@ Public Class HDBoltCageJFlatCircular
                                         ' for tower plates. These go straight into oCreationParts
                                         ' so the weld includes them.
                                         If m_iLowPlateFixtureAbove > 0 Then
-                                            Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, 0, Geometry.GetPointsAdjustedByVector(points,
+                                            Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(points,
                                                                                                Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector),
                                                                                                dHAbovePlate), oHDCreator.InsertMatrix, oFixTable, oNutTable, oWasherTable, nCreated, nPos, oCreationParts)
                                         End If
                                         If m_iLowPlateFixtureBelow > 0 Then
 
-                                            Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, 1, Geometry.GetPointsAdjustedByVector(points,
+                                            Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(points,
                                                                                                    Geometry.GetVectorInverse(Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False),
                                                                                                    dHBelowPlate), oHDCreator.InsertMatrix, oFixTable, oNutTable, oWasherTable, nCreated, nPos, oCreationParts)
 
@@ -733,7 +733,7 @@ Public Class HDBoltCageJFlatCircular
             ' Hard-coded values used when no table row could be applied.
             m_iInsertPlane = 0
             m_iBoltConfig = 1
-            m_iProjectOrigin = 0
+            m_iProjectOrigin = eHDProjectionType.Proj_USBP
             m_iBoltShapeType = Enums.eHDCreateType.J_FlatType
             m_iBoltArranger = Enums.eCageBoltArranger.Left
             m_dProjection1 = 50

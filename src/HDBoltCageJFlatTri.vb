@@ -185,8 +185,8 @@ Public Class HDBoltCageJFlatTri
         m_iBoltShapeType = Convert.ToInt32(Filer.ReadItem("BoltShapeType"))
         ' The triangular cage only uses shape type 3, so any stored value is replaced on every
         ' load.
-        If m_iBoltShapeType <> 3 Then
-            m_iBoltShapeType = 3
+        If m_iBoltShapeType <> eHDCreateType.J_FlatType Then
+            m_iBoltShapeType = eHDCreateType.J_FlatType
         End If
         m_iBoltArranger = Convert.ToInt32(Filer.ReadItem("BoltArranger"))
 
@@ -239,8 +239,8 @@ Public Class HDBoltCageJFlatTri
             If m_iTieBarType = 4 Then
                 m_iTieBarType = 3
             End If
-            If m_iBoltArranger = -1 Then
-                m_iBoltArranger = 0
+            If m_iBoltArranger = eCageBoltArranger.None Then
+                m_iBoltArranger = eCageBoltArranger.Left
             End If
         End If
     End Sub
@@ -376,7 +376,7 @@ Public Class HDBoltCageJFlatTri
                     ' Nut and washer height is only measured when the projection origin is not
                     ' 4. It is only added to the plate thickness for origin 3, in the
                     ' projection below.
-                    nutWasherHeight = If(m_iProjectOrigin <> 4, Common.GetNutsWasherHeight(m_iPlateFixtureAbove, PlateFixData, NutData, WasherData), 0.0)
+                    nutWasherHeight = If(m_iProjectOrigin <> eHDProjectionType.eNoBasePlateLowerNutFixing, Common.GetNutsWasherHeight(m_iPlateFixtureAbove, PlateFixData, NutData, WasherData), 0.0)
 
                     Dim tiebarCentersVector As List(Of Double) = Strings.GetSpacings(m_sTieBarCenters)
                     Dim lowplateCentersVector As List(Of Double) = Strings.GetSpacings(m_sLowPlateFixCenters)
@@ -456,9 +456,9 @@ Public Class HDBoltCageJFlatTri
                         ' formula against the bolt profile. Any other value leaves Radius
                         ' unset.
                         Select Case m_dRadiusType
-                            Case 0
+                            Case HDCreator.eRadiusType.Constant
                                 myBoltCageAdv.Radius = Convert.ToDouble(CageConfigRow.Item("Radius"))
-                            Case 1
+                            Case HDCreator.eRadiusType.FromFormula
                                 myBoltCageAdv.Radius = Strings.GetDiameterFromFormula(CageConfigRow.Item("Radius").ToString(), m_sBoltProfile)
                         End Select
 
@@ -468,7 +468,7 @@ Public Class HDBoltCageJFlatTri
                         myBoltCageAdv.SetItemNote = m_sThreadNote
 
                         ' set projections
-                        myBoltCageAdv.ProjectionFromUBP = Common.GetProjectionFromUBP(m_iProjectOrigin, m_dProjection1, basePlateBeam.Thickness + If(m_iProjectOrigin = 3, nutWasherHeight, 0.0), m_dGrout)
+                        myBoltCageAdv.ProjectionFromUBP = Common.GetProjectionFromUBP(m_iProjectOrigin, m_dProjection1, basePlateBeam.Thickness + If(m_iProjectOrigin = eHDProjectionType.Proj_TON, nutWasherHeight, 0.0), m_dGrout)
                         myBoltCageAdv.ProjectionOnFlatJ = m_dProjection3
                         ' Embedment is measured from the underside of the base plate, so grout
                         ' is added, e.g. 300 embedment + 30 grout = 330.
@@ -509,7 +509,7 @@ Public Class HDBoltCageJFlatTri
                                 ' flag 1.
                                 If m_iPlateFixtureAbove > 0 Then
                                     Dim createdstructuralNuts As List(Of FilerObject) = New List(Of FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, 0, Bolt.GetUpperPoints(), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralNuts)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, Bolt.GetUpperPoints(), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralNuts)
                                     If createdstructuralNuts.Count > 0 Then
                                         createdstructuralObjects.AddRange(createdstructuralNuts)
                                         Bolt.AddParts = createdstructuralNuts
@@ -518,7 +518,7 @@ Public Class HDBoltCageJFlatTri
 
                                 If m_iPlateFixtureBelow > 0 Then
                                     Dim createdstructuralNuts As List(Of FilerObject) = New List(Of FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, 1, Bolt.GetLowerPoints(), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralNuts)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, Bolt.GetLowerPoints(), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralNuts)
                                     If createdstructuralNuts.Count > 0 Then
                                         createdstructuralObjects.AddRange(createdstructuralNuts)
                                         Bolt.AddParts = createdstructuralNuts
@@ -582,7 +582,7 @@ Public Class HDBoltCageJFlatTri
                             Dim LowerPlateType As Integer = Convert.ToInt32(tempBasePlateRow.Item("PlateType"))
                             ' A PlateType of -1 in the plate config row means no lower plates
                             ' are made.
-                            If LowerPlateType <> -1 Then
+                            If LowerPlateType <> LowPlateType.LowerPlateNone Then
                                 Dim lowplateSizeX As Double = Strings.EvaluateTokenValues(tempBasePlateRow.Item("SizeX").ToString, m_sBoltProfile)
                                 Dim lowplateSizeY As Double = Strings.EvaluateTokenValues(tempBasePlateRow.Item("SizeY").ToString, m_sBoltProfile)
                                 'retrieve boltcage Lengths from custom rule output
@@ -642,9 +642,9 @@ Public Class HDBoltCageJFlatTri
                                         'create plate fixtures for above and below connection plate
                                         If m_iLowPlateFixtureAbove > 0 Then
                                             If createBeamInVector Then
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, 0, Geometry.GetPointsAdjustedByVectorTriUp(locations, Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), beambuttDistance), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVectorTriUp(locations, Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), beambuttDistance), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
                                             Else
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, 0, Geometry.GetPointsAdjustedByVector(locations, Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), beambuttDistance), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(locations, Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), beambuttDistance), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
                                             End If
                                         End If
 
@@ -653,9 +653,9 @@ Public Class HDBoltCageJFlatTri
                                         ' plates they sit at the location points.
                                         If m_iLowPlateFixtureBelow > 0 Then
                                             If createBeamInVector Then
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, 1, Geometry.GetPointsAdjustedByVectorTriDn(locations, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), beamLength), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVectorTriDn(locations, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), beamLength), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
                                             Else
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, 1, Geometry.GetPointsAdjustedByVector(locations, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), beamLength), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(locations, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), beamLength), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
                                             End If
                                         End If
                                     End If
@@ -665,7 +665,7 @@ Public Class HDBoltCageJFlatTri
                         End If
 
                         'create fillet welds
-                        If m_iProjectOrigin = 4 Then
+                        If m_iProjectOrigin = eHDProjectionType.eNoBasePlateLowerNutFixing Then
                             'create welds at baseplate
                             createdstructuralObjects.Add(basePlateBeam)
                             'create weld at insertorigin of cage
@@ -787,8 +787,8 @@ Public Class HDBoltCageJFlatTri
             'general defaults
             m_iInsertPlane = 0
             m_iBoltConfig = 1
-            m_iProjectOrigin = 0
-            m_iBoltShapeType = 3
+            m_iProjectOrigin = eHDProjectionType.Proj_USBP
+            m_iBoltShapeType = eHDCreateType.J_FlatType
             m_iBoltArranger = 0
 
             m_dProjection1 = 50

@@ -180,7 +180,7 @@ Public Class HDBoltCageU
         ' For data saved before version 1, the options that have no dialog control are
         ' forced off, and tie bar type 4, which CreateObjects has no case for, becomes 3.
         If bNewRule Then
-            m_iBoltShapeType = 0
+            m_iBoltShapeType = eHDCreateType.U_Type
             m_iIgnoreInner = 0
             m_iBoltArranger = 0
             m_iLowPlateType = 0
@@ -282,7 +282,7 @@ Public Class HDBoltCageU
                     Dim dAdjustProjectionUBP As Double = 0.0
 
                     'Get washer nuts height
-                    dAdjustProjectionUBP = If(m_iProjectOrigin <> 4, Common.GetNutsWasherHeight(m_iPlateFixtureAbove, MyPlateFixData, MyNutData, MyWasherData), 0.0)
+                    dAdjustProjectionUBP = If(m_iProjectOrigin <> eHDProjectionType.eNoBasePlateLowerNutFixing, Common.GetNutsWasherHeight(m_iPlateFixtureAbove, MyPlateFixData, MyNutData, MyWasherData), 0.0)
 
                     'Get spacings
 
@@ -356,7 +356,7 @@ Public Class HDBoltCageU
 
                         ' With projection origin 3 the nut and washer stack above the plate is
                         ' added to the plate thickness: a 20 plate with a 35 stack passes 55.
-                        HDCage.ProjectionFromUBP = Common.GetProjectionFromUBP(CType(m_iProjectOrigin, Enums.eHDProjectionType), m_dProjection1, oPlate.Thickness + If(m_iProjectOrigin = 3, dAdjustProjectionUBP, 0), m_dGrout)
+                        HDCage.ProjectionFromUBP = Common.GetProjectionFromUBP(CType(m_iProjectOrigin, Enums.eHDProjectionType), m_dProjection1, oPlate.Thickness + If(m_iProjectOrigin = eHDProjectionType.Proj_TON, dAdjustProjectionUBP, 0), m_dGrout)
                         ' The grout is added to the embedment: defaults give 300 + 30 = 330.
                         HDCage.EmbedmentFromUBP = m_dEmbedment + m_dGrout
                         HDCage.BarProfile = m_sBoltProfile
@@ -455,7 +455,7 @@ Public Class HDBoltCageU
 
                         ' Projection origin 4 adds the plate to the parts and joins everything
                         ' with one weld at the cage origin.
-                        If m_iProjectOrigin = 4 Then
+                        If m_iProjectOrigin = eHDProjectionType.eNoBasePlateLowerNutFixing Then
                             'Create the linking weld between the plate and anchor bolts.
                             MyParts.Add(oPlate)
                             CreateWeldAt(createdObjects, 9, 6, MyParts.ToArray, HDCage.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, nConstructionResult)
@@ -571,9 +571,9 @@ Public Class HDBoltCageU
         If Not sShapesettingsLoaded Then
             m_iInsertPlane = 0
             m_iBoltConfig = 1
-            m_iBoltShapeType = 0
+            m_iBoltShapeType = eHDCreateType.U_Type
             m_iBoltArranger = 0
-            m_iProjectOrigin = 0
+            m_iProjectOrigin = eHDProjectionType.Proj_USBP
             m_dProjection1 = 50
             m_dProjection2 = 150
             m_dProjection3 = 100

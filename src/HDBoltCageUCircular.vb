@@ -499,7 +499,7 @@ Public Class HDBoltCageUCircular
                             Dim iPlateType = Convert.ToInt32(rowPlateLow("PlateType"))
                             ' A PlateType of -1 in the row means no lower plates or lower fixtures
                             ' are made.
-                            If iPlateType <> -1 Then
+                            If iPlateType <> LowPlateType.LowerPlateNone Then
                                 ' Sizes are table expressions evaluated against the bolt profile.
                                 Dim dPlateSizeX As Double = Strings.EvaluateTokenValues(rowPlateLow("SizeX").ToString, m_sBoltProfile)
                                 Dim dPlateSizeY As Double = Strings.EvaluateTokenValues(rowPlateLow("SizeY").ToString, m_sBoltProfile)
