@@ -369,7 +369,7 @@ Public Class HDBoltCageIJ
         Dim objectJoint As IJoint = TryCast(DatabaseManager.Open(JointId), IJoint)
         Dim lstInputs As IEnumerable(Of FilerObject) = objectJoint.InputObjects ' All inputs
         Dim iCurrentIndex As Integer = 0
-        Dim iCurrentIndexRef As Integer = 0
+        Dim iCurrentIndexWeld As Integer = 0
         Dim iCurrentIndexFillerPlates As Integer = 0
         Dim lstNewCreatedParts As New List(Of CreatedObjectInformation)
 
@@ -406,7 +406,7 @@ Public Class HDBoltCageIJ
 
                     Dim objBeam As StraightBeam = TryCast(objBaseBeam, StraightBeam)
                     Dim objPlate As Plate = TryCast(objBasePlate, Plate)
-                    Dim iHoleError As Integer = 0
+                    Dim iHitCount As Integer = 0
                     m_sColumnName = objBeam.ProfName.ToString()
                     m_dBasePlateThickness = objPlate.Thickness
                     Dim cHoleAtPointData As New HoleData
@@ -418,7 +418,7 @@ Public Class HDBoltCageIJ
                     Dim rInterBottoRay As IntersectionRay = New IntersectionRay(objPlate, BodyContext.eBodyContext.kNormal, 500, 500)
                     ' The column axis from its start point is cast through the base plate. Without
                     ' an intersection, no bolts, fixtures, plates or welds are made.
-                    If rInterBottoRay.IntersectWith(objBeam.GetPointAtStart(), Geometry.GetVectorBetweenPoints(objBeam.GetPointAtStart(), objBeam.GetPointAtEnd()), iHoleError) Then
+                    If rInterBottoRay.IntersectWith(objBeam.GetPointAtStart(), Geometry.GetVectorBetweenPoints(objBeam.GetPointAtStart(), objBeam.GetPointAtEnd()), iHitCount) Then
 
                         ' The lowest Z point of the intersection is the reference point the whole
                         ' cage is built from.
@@ -476,7 +476,7 @@ Public Class HDBoltCageIJ
                         Dim lstPolyBeams As New List(Of PolyBeam)
                         ' This stays True only when no tie bar case ran. It selects one weld per
                         ' bolt group at 666, instead of one weld for the whole cage.
-                        Dim bNewShapeProcedure As Boolean = True
+                        Dim bNoTieBars As Boolean = True
                         If myBolts.Create(lstPolyBeams) Then
                             Dim iPositionCreatedObjectInfo As Integer = 0
 
@@ -557,7 +557,7 @@ Public Class HDBoltCageIJ
                                     Dim lstPointsEnvelope As List(Of Point3d) = myBolts.GetPointsAtOffset(dInitZTieBars, lastZTBPoint)
                                     ' This is False when there is a single row or column of bolts,
                                     ' and True for a full grid.
-                                    Dim bIsCageRectangularInRow As Boolean = (If((m_iCentersNX = 1 Or m_iCentersNY = 1), 0, 1))
+                                    Dim bCloseTieBarLoop As Boolean = (If((m_iCentersNX = 1 Or m_iCentersNY = 1), 0, 1))
                                     If lstPointsEnvelope.Count > 0 Then
                                         Dim lstSortedPointsEnvelope As List(Of Point3d) = GetPointsSortedForPerimeter(lstPointsEnvelope, m_iCentersNX, m_iCentersNY, m_iIgnoreInner)
                                         Select Case m_iTieBarType
@@ -571,7 +571,7 @@ Public Class HDBoltCageIJ
                                                                              lstSortedPointsEnvelope,
                                                                              dBarDia / 2 + dBarTieDia / 2,
                                                                              -(dBarDia / 2 + dBarTieDia / 2),
-                                                                             bIsCageRectangularInRow,
+                                                                             bCloseTieBarLoop,
                                                                              True,
                                                                              dBarDia / 2,
                                                                              lstNewCreatedParts,
@@ -579,13 +579,13 @@ Public Class HDBoltCageIJ
                                                                              False,
                                                                              Nothing)
                                                 lstGroupCageParts.AddRange(lstCreatedTBRods)
-                                                bNewShapeProcedure = False
+                                                bNoTieBars = False
                                             Case TieBarStyle.FullGird
                                                 lstCreatedTBRods = CreateTieBars(m_sTieBarProfile,
                                                                              lstSortedPointsEnvelope,
                                                                              dBarDia / 2 + dBarTieDia / 2,
                                                                              -(dBarDia / 2 + dBarTieDia / 2),
-                                                                             bIsCageRectangularInRow,
+                                                                             bCloseTieBarLoop,
                                                                              True,
                                                                              0,
                                                                              lstNewCreatedParts,
@@ -593,14 +593,14 @@ Public Class HDBoltCageIJ
                                                                              False,
                                                                              Nothing)
                                                 lstGroupCageParts.AddRange(lstCreatedTBRods)
-                                                bNewShapeProcedure = False
+                                                bNoTieBars = False
 
                                             Case TieBarStyle.NoTieBar_Single 'added from the 2011
                                                 lstCreatedTBRods = CreateTieBars(m_sTieBarProfile,
                                                                              lstSortedPointsEnvelope,
                                                                              dBarDia / 2 + dBarTieDia / 2,
                                                                              -(dBarDia / 2 + dBarTieDia / 2),
-                                                                             bIsCageRectangularInRow,
+                                                                             bCloseTieBarLoop,
                                                                              False,
                                                                              0,
                                                                              lstNewCreatedParts,
@@ -608,7 +608,7 @@ Public Class HDBoltCageIJ
                                                                              False,
                                                                              Nothing)
                                                 lstGroupCageParts.AddRange(lstCreatedTBRods)
-                                                bNewShapeProcedure = False
+                                                bNoTieBars = False
 
                                             Case TieBarStyle.NoTieBar
                                         End Select
@@ -765,18 +765,18 @@ Public Class HDBoltCageIJ
 
                         If m_iProjectOrigin = eHDProjectionType.eNoBasePlateLowerNutFixing Then
                             lstGroupCageParts.Add(objPlate)
-                            Create.CreateWeldAt(lstNewCreatedParts, eWeldType.weldTypeFilletBevel, 6.0, lstGroupCageParts.ToArray, myBolts.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iCurrentIndexRef)
+                            Create.CreateWeldAt(lstNewCreatedParts, eWeldType.weldTypeFilletBevel, 6.0, lstGroupCageParts.ToArray, myBolts.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iCurrentIndexWeld)
                         Else
-                            If bNewShapeProcedure Then
+                            If bNoTieBars Then
                                 ' bAllSegmentsCagedBolts is never changed from True, so this test
-                                ' holds whenever bNewShapeProcedure does.
-                                If bNewShapeProcedure = bAllSegmentsCagedBolts Then
+                                ' holds whenever bNoTieBars does.
+                                If bNoTieBars = bAllSegmentsCagedBolts Then
                                     For Each boltGroupWeld As BoltGroup In myBolts.p_CreatedBolts
-                                        Create.CreateWeldAt(lstNewCreatedParts, eWeldType.weldTypeSlotSquare, 3.0, boltGroupWeld.GetBoltGroupObjects.ToArray, boltGroupWeld.WeldPoint, Vector3d.kXAxis, Vector3d.kYAxis, iCurrentIndexRef)
+                                        Create.CreateWeldAt(lstNewCreatedParts, eWeldType.weldTypeSlotSquare, 3.0, boltGroupWeld.GetBoltGroupObjects.ToArray, boltGroupWeld.WeldPoint, Vector3d.kXAxis, Vector3d.kYAxis, iCurrentIndexWeld)
                                     Next
                                 End If
                             Else
-                                Create.CreateWeldAt(lstNewCreatedParts, eWeldType.weldTypeSlotSquare, 3.0, lstGroupCageParts.ToArray, myBolts.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iCurrentIndexRef)
+                                Create.CreateWeldAt(lstNewCreatedParts, eWeldType.weldTypeSlotSquare, 3.0, lstGroupCageParts.ToArray, myBolts.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iCurrentIndexWeld)
                             End If
 
                         End If
@@ -837,7 +837,7 @@ Public Class HDBoltCageIJ
                 ' Read Data from Database
                 Dim myDataTable As DataTable = AstorRules.Instance.ReadTable("RULE_HDBoltCage_2")
                 'initialize parameters
-                Dim IsOKTable As DataRow = Nothing
+                Dim IsOKRow As DataRow = Nothing
                 ' Filter 
                 Dim myComment As String = AstCrtlDb.Instance.readGUI_PRP(190072)
 
@@ -874,7 +874,7 @@ Public Class HDBoltCageIJ
                     '
                     If (m_sColumnName.Contains(tcolName) AndAlso tbaseThick = m_dBasePlateThickness.ToString) Then
                         ' data OK 
-                        IsOKTable = myRow
+                        IsOKRow = myRow
                         defaultValuesLoadedOK = True
                         ' finished in table
                         Exit For
@@ -885,11 +885,11 @@ Public Class HDBoltCageIJ
                 '   if NOK then load default values into the joint
 
                 ' All processed for this table
-                '   Valid line is found in "IsOKTable"
+                '   Valid line is found in "IsOKRow"
                 If (defaultValuesLoadedOK) Then
                     ' Valid data found 
                     ' Update New data to Joint
-                    LoadValuesFromRow(IsOKTable)
+                    LoadValuesFromRow(IsOKRow)
                     ' Show Information to User
                     AcadToolFunctions.PrintMessage(AstCrtlDb.Instance.readGUI_PRP(190069) + " - " + myComment, True)
                 Else

@@ -374,7 +374,7 @@ Public Class HDBoltCageIJCircular
 
         ' Data saved before version 1 is treated as seeding, and that run clears bar casing and
         ' washer plates and raises the bolt count.
-        Dim isSeeding As Boolean = Filer.ReadVersion() < 1
+        Dim bOldRule As Boolean = Filer.ReadVersion() < 1
 
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
         m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))
@@ -435,7 +435,7 @@ Public Class HDBoltCageIJCircular
         m_sLowPlateFixCenters = DirectCast(Filer.ReadItem("LowPlateCenters"), String)
 
 
-        If isSeeding Then
+        If bOldRule Then
             m_iBarCase = 0
             m_iWasherPlates = 0
             ' Seeding keeps at least three bolts around the circle; an NX of 0, 1 or 2 becomes 3.
@@ -452,55 +452,55 @@ Public Class HDBoltCageIJCircular
         Builder.SheetDimension = ConstructionTypes.IRuleUIBuilder.eSheetDimension.eSmall
 
         'Tab1 - checkpage yes
-        Dim p_Bolts As Integer = Builder.BuildRulePage(190000 + 460, -1, 190000 + 18)
+        Dim p_Bolts As Integer = Builder.BuildRulePage(190460, -1, 190018)
         ' Each control's item name matches a key written in Save and read in Load; renaming either
         ' side breaks the link.
-        Builder.AddSelectorCustom(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 10 + 400), "BoltConfig", "RULE_HDBoltCage_BoltConfig")
-        Builder.AddSelectorCustom(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 11 + 400), "BoltShapeType", "RULE_HDBoltCage_2_ShapeType")
-        Builder.AddTextBox(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 12 + 400), "CentersDX", GetType(Double), Unit.eUnitType.kDistance)
-        Builder.AddTextBox(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 13 + 400), "CentersNX", GetType(Integer))
-        Builder.AddTextBox(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 14 + 400), "Rotation", GetType(Double), Unit.eUnitType.kAngle)
+        Builder.AddSelectorCustom(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190470), "BoltConfig", "RULE_HDBoltCage_BoltConfig")
+        Builder.AddSelectorCustom(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190471), "BoltShapeType", "RULE_HDBoltCage_2_ShapeType")
+        Builder.AddTextBox(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190472), "CentersDX", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddTextBox(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190473), "CentersNX", GetType(Integer))
+        Builder.AddTextBox(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190474), "Rotation", GetType(Double), Unit.eUnitType.kAngle)
 
-        Builder.AddTextBox(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 15 + 400), "XOffset", GetType(Double), Unit.eUnitType.kDistance)
-        Builder.AddTextBox(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 16 + 400), "YOffset", GetType(Double), Unit.eUnitType.kDistance)
-        Builder.AddTextBox(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 17 + 400), "Projection2", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddTextBox(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190475), "XOffset", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddTextBox(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190476), "YOffset", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddTextBox(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190477), "Projection2", GetType(Double), Unit.eUnitType.kDistance)
 
-        Builder.AddCheckBox(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 18 + 400), "IgnoreInner")
+        Builder.AddCheckBox(p_Bolts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190478), "IgnoreInner")
 
         'Tab2
-        Dim p_BasePlate As Integer = Builder.BuildRulePage(190000 + 461, -1, 190000 + 12)
+        Dim p_BasePlate As Integer = Builder.BuildRulePage(190461, -1, 190012)
 
-        Builder.AddSelectorCustom(p_BasePlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 20 + 400), "ProjectionOrigin", "RULE_HDBoltCage_ProjectionOrigin")
-        Builder.AddTextBox(p_BasePlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 21 + 400), "Projection1", GetType(Double), Unit.eUnitType.kDistance)
-        Builder.AddTextBox(p_BasePlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 22 + 400), "GroutThickness", GetType(Double), Unit.eUnitType.kDistance)
-        Builder.AddTextBox(p_BasePlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 23 + 400), "Embedment", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddSelectorCustom(p_BasePlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190480), "ProjectionOrigin", "RULE_HDBoltCage_ProjectionOrigin")
+        Builder.AddTextBox(p_BasePlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190481), "Projection1", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddTextBox(p_BasePlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190482), "GroutThickness", GetType(Double), Unit.eUnitType.kDistance)
+        Builder.AddTextBox(p_BasePlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190483), "Embedment", GetType(Double), Unit.eUnitType.kDistance)
         ' The thread note is stored under the ThreadLength1 key but edited and kept as text.
-        Builder.AddTextBox(p_BasePlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 24 + 400), "ThreadLength1", GetType(String))
+        Builder.AddTextBox(p_BasePlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190484), "ThreadLength1", GetType(String))
 
         'Tab3
-        Dim p_Nuts As Integer = Builder.BuildRulePage(190000 + 462, -1, 190000 + 13)
+        Dim p_Nuts As Integer = Builder.BuildRulePage(190462, -1, 190013)
 
-        Builder.AddSelectorCustom(p_Nuts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 25 + 400), "PlateFixAbove", "RULE_HDBoltCage_PlateFixture")
-        Builder.AddSelectorCustom(p_Nuts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 26 + 400), "PlateFixBelow", "RULE_HDBoltCage_PlateFixture")
+        Builder.AddSelectorCustom(p_Nuts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190485), "PlateFixAbove", "RULE_HDBoltCage_PlateFixture")
+        Builder.AddSelectorCustom(p_Nuts, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190486), "PlateFixBelow", "RULE_HDBoltCage_PlateFixture")
 
         'tieBars
-        Dim p_Tiebar As Integer = Builder.BuildRulePage(190000 + 463, -1, 190000 + 14)
+        Dim p_Tiebar As Integer = Builder.BuildRulePage(190463, -1, 190014)
 
-        Dim m_sFlange As New List(Of String)()
-        m_sFlange.Add("D")
+        Dim lstsTypes As New List(Of String)()
+        lstsTypes.Add("D")
 
-        Builder.AddSelectorCustom(p_Tiebar, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 27 + 400), "TieBarType", "RULE_HDBoltCage_TieBarTypesCirc")
+        Builder.AddSelectorCustom(p_Tiebar, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190487), "TieBarType", "RULE_HDBoltCage_TieBarTypesCirc")
         ' The allowed shape list holds only "D", so the tie bar selector offers profiles of that
         ' class.
-        Builder.AddSelector(p_Tiebar, ConstructionTypes.IRuleUIBuilder.eSelectorType.selectorProfile, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 28 + 400), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", m_sFlange))
-        Builder.AddTextBox(p_Tiebar, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 29 + 400), "TieBarCenters", GetType(String))
+        Builder.AddSelector(p_Tiebar, ConstructionTypes.IRuleUIBuilder.eSelectorType.selectorProfile, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190488), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", lstsTypes))
+        Builder.AddTextBox(p_Tiebar, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190489), "TieBarCenters", GetType(String))
         'Tab4
-        Dim p_LowPlate As Integer = Builder.BuildRulePage(190000 + 464, -1, 190000 + 15)
+        Dim p_LowPlate As Integer = Builder.BuildRulePage(190464, -1, 190015)
 
-        Builder.AddSelectorCustom(p_LowPlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 30 + 400), "LowPlateType", "RULE_HDBoltCage_PlateConfig")
-        Builder.AddSelectorCustom(p_LowPlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 31 + 400), "LowPlateFixAbove", "RULE_HDBoltCage_PlateFixture")
-        Builder.AddSelectorCustom(p_LowPlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 32 + 400), "LowPlateFixBelow", "RULE_HDBoltCage_PlateFixture")
-        Builder.AddTextBox(p_LowPlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190060 + 33 + 400), "LowPlateCenters", GetType(String))
+        Builder.AddSelectorCustom(p_LowPlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190490), "LowPlateType", "RULE_HDBoltCage_PlateConfig")
+        Builder.AddSelectorCustom(p_LowPlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190491), "LowPlateFixAbove", "RULE_HDBoltCage_PlateFixture")
+        Builder.AddSelectorCustom(p_LowPlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190492), "LowPlateFixBelow", "RULE_HDBoltCage_PlateFixture")
+        Builder.AddTextBox(p_LowPlate, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190493), "LowPlateCenters", GetType(String))
 
     End Sub
 #End Region
@@ -508,15 +508,15 @@ Public Class HDBoltCageIJCircular
 
     Public Sub CreateObjects() Implements ConstructionTypes.IRule.CreateObjects
 
-        Dim astDebug As Boolean = True
+        Dim bAllSegmentsCagedBolts As Boolean = True
 
         Dim myJoint As IJoint = TryCast(DatabaseManager.Open(JointId), IJoint)
 
         ' Inputs are expected in Query order: the column first, the base plate second.
         Dim inputObjects As IEnumerable(Of FilerObject) = myJoint.InputObjects
-        Dim HDbyconnectiontypecombinations As Integer = 0
-        Dim GenNumber As Integer = 0
-        Dim CreatedParts As Integer = 0
+        Dim iWeldIndex As Integer = 0
+        Dim iPlateIndex As Integer = 0
+        Dim iNutWasherIndex As Integer = 0
 
         Dim CreatedObjectList As New List(Of CreatedObjectInformation)
 
@@ -679,7 +679,7 @@ Public Class HDBoltCageIJCircular
                         Dim CreatedMembers As New List(Of PolyBeam)
 
                         '---------------------------------------------------------------------
-                        Dim invalidcreatejag As Boolean = True
+                        Dim bNoTieBars As Boolean = True
                         '------------------------------------------------------------------------------
                         If HDAnchorbolt.Create(CreatedMembers) = True Then
                             '------------------------------------------------------------
@@ -687,10 +687,10 @@ Public Class HDBoltCageIJCircular
                             '------------------------------------------------------------
                             Dim GenNoMasterBolts As Integer = 0
                             'collect parts
-                            For Each hdcl_sl As PolyBeam In CreatedMembers
-                                HDpartssolids.Add(hdcl_sl)
+                            For Each boltBeam As PolyBeam In CreatedMembers
+                                HDpartssolids.Add(boltBeam)
                                 ' Master bolts are numbered from 0 in creation order.
-                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(hdcl_sl, CreatedObjectList, "Anchor_Bolt", GenNoMasterBolts)
+                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(boltBeam, CreatedObjectList, "Anchor_Bolt", GenNoMasterBolts)
                                 GenNoMasterBolts += 1
                             Next
 
@@ -703,7 +703,7 @@ Public Class HDBoltCageIJCircular
                                 'Nut at top
                                 If m_iPlateFixtureAbove > 0 Then
                                     Dim m_hPartList As New List(Of FilerObject)
-                                    CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, cBolt.GetUpperPoints, HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, CreatedParts, m_hPartList)
+                                    CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, cBolt.GetUpperPoints, HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, iNutWasherIndex, m_hPartList)
                                     If m_hPartList.Count > 0 Then
                                         HDpartssolids.AddRange(m_hPartList)
                                         cBolt.AddParts = m_hPartList
@@ -713,7 +713,7 @@ Public Class HDBoltCageIJCircular
                                 'Nut at bottom
                                 If m_iPlateFixtureBelow > 0 Then
                                     Dim m_hPartList As New List(Of FilerObject)
-                                    CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, cBolt.GetLowerPoints, HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, CreatedParts, m_hPartList)
+                                    CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, cBolt.GetLowerPoints, HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, iNutWasherIndex, m_hPartList)
                                     If m_hPartList.Count > 0 Then
                                         HDpartssolids.AddRange(m_hPartList)
                                         cBolt.AddParts = m_hPartList
@@ -766,7 +766,7 @@ Public Class HDBoltCageIJCircular
                                                 HDpartssolids.AddRange(TieBarsList)
                                                 ' Any tie bar ring made here clears this flag, which
                                                 ' selects the single weld over all parts below.
-                                                invalidcreatejag = False
+                                                bNoTieBars = False
                                             Case 2
                                                 'Create Tiebars Ring
                                                 Dim TieBarsList As List(Of FilerObject)
@@ -780,7 +780,7 @@ Public Class HDBoltCageIJCircular
                                                                          CreatedObjectList, GenTieBar, False, Nothing)
 
                                                 HDpartssolids.AddRange(TieBarsList)
-                                                invalidcreatejag = False
+                                                bNoTieBars = False
                                             Case 3
                                                 'Create Circular Tiebars Ring
                                                 Dim TieBarsList As List(Of FilerObject)
@@ -794,7 +794,7 @@ Public Class HDBoltCageIJCircular
                                                                          CreatedObjectList, GenTieBar, False, Nothing)
 
                                                 HDpartssolids.AddRange(TieBarsList)
-                                                invalidcreatejag = False
+                                                bNoTieBars = False
 
                                             Case 4
                                                 'Create Circular Tiebars - centered on bolts
@@ -809,7 +809,7 @@ Public Class HDBoltCageIJCircular
                                                                          CreatedObjectList, GenTieBar, True, movePoint)
 
                                                 HDpartssolids.AddRange(TieBarsList)
-                                                invalidcreatejag = False
+                                                bNoTieBars = False
                                             Case Else
                                                 'nothing
                                         End Select
@@ -833,8 +833,8 @@ Public Class HDBoltCageIJCircular
 
                                 ' Plate size is the cage extent plus the SizeX and SizeY token
                                 ' values, both evaluated against the bolt profile.
-                                Dim bWidth As Double = EvaluateTokenValues(baseData("SizeX").ToString, m_sBoltProfile)
-                                Dim bHeight As Double = EvaluateTokenValues(baseData("SizeY").ToString, m_sBoltProfile)
+                                Dim dSizeX As Double = EvaluateTokenValues(baseData("SizeX").ToString, m_sBoltProfile)
+                                Dim dSizeY As Double = EvaluateTokenValues(baseData("SizeY").ToString, m_sBoltProfile)
                                 Dim cageWidth As Double = HDAnchorbolt.GetCageSize(Enums.eCageDirection.CadgeDirection_X)
                                 Dim cageheight As Double = HDAnchorbolt.GetCageSize(Enums.eCageDirection.CadgeDirection_Y)
 
@@ -846,7 +846,7 @@ Public Class HDBoltCageIJCircular
                                     Dim uZ As Double = 0
                                     Dim lZ As Double = 0
                                     Dim isCurvedPlate As Boolean = False
-                                    Dim isCurvedPlatefoptionC As Boolean = False
+                                    Dim isClosingPlateDropped As Boolean = False
                                     If CollectPoints.Count > 0 Then
 
                                         ' Standard and horizontal plates drill in perimeter order;
@@ -858,13 +858,13 @@ Public Class HDBoltCageIJCircular
 
                                                 Hole.DrillPoints = DrillPoints
                                                 CreateRefPlateAtPoint(CreatedObjectList,
-                                                                      cageWidth + bWidth,
-                                                                      cageheight + bHeight,
+                                                                      cageWidth + dSizeX,
+                                                                      cageheight + dSizeY,
                                                                       Convert.ToDouble(baseData("Thickness")),
                                                                       movePoint,
                                                                       GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector),
                                                                       GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), 0, 0, Hole,
-                                                                      HDpartssolids, GenNumber,
+                                                                      HDpartssolids, iPlateIndex,
                                                                       Enums.eCageShape.CageCircular)
 
                                                 uZ = Convert.ToDouble(baseData("Thickness"))
@@ -906,7 +906,7 @@ Public Class HDBoltCageIJCircular
                                                                 Hole.DrillPoints = New List(Of Point3d) From
                                                             {GetPointInDirection(CollectPoints(iPoint), PlateDirection, -2 * uZ),
                                                              GetPointInDirection(CollectPoints(0), PlateDirection, -2 * uZ)}
-                                                                isCurvedPlatefoptionC = True
+                                                                isClosingPlateDropped = True
                                                             End If
 
                                                         Case Else
@@ -926,19 +926,19 @@ Public Class HDBoltCageIJCircular
                                                     End Select
 
 
-                                                    CreateRefPlateBetweenPoints(CreatedObjectList, Convert.ToDouble(baseData("Thickness")), PlateDirection, bWidth, bHeight, 0, Hole, HDpartssolids, GenNumber)
+                                                    CreateRefPlateBetweenPoints(CreatedObjectList, Convert.ToDouble(baseData("Thickness")), PlateDirection, dSizeX, dSizeY, 0, Hole, HDpartssolids, iPlateIndex)
                                                 Next
 
                                             Case 2 'horizontal
                                                 Hole.DrillPoints = DrillPoints
                                                 CreateRefPlateAtPoint(CreatedObjectList,
-                                                                        cageWidth + bWidth,
-                                                                        cageheight + bHeight,
+                                                                        cageWidth + dSizeX,
+                                                                        cageheight + dSizeY,
                                                                         Convert.ToDouble(baseData("Thickness")),
                                                                         movePoint,
                                                                         GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector),
-                                                                        GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), bWidth * 2, bHeight * 2, Hole,
-                                                                        HDpartssolids, GenNumber,
+                                                                        GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), dSizeX * 2, dSizeY * 2, Hole,
+                                                                        HDpartssolids, iPlateIndex,
                                                                         Enums.eCageShape.CageCircular)
 
                                                 uZ = Convert.ToDouble(baseData("Thickness"))
@@ -957,27 +957,27 @@ Public Class HDBoltCageIJCircular
                                             ' Upper nuts sit one plate thickness up the insert Z;
                                             ' the circular variant is used only when the closing
                                             ' curved plate was dropped twice.
-                                            If isCurvedPlate AndAlso isCurvedPlatefoptionC Then
+                                            If isCurvedPlate AndAlso isClosingPlateDropped Then
                                                 CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, GetPointsAdjustedByVectorCircUp(CollectPoints, GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), uZ),
-                                            HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, CreatedParts, HDpartssolids)
+                                            HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, iNutWasherIndex, HDpartssolids)
 
                                             Else
 
                                                 CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, GetPointsAdjustedByVector(CollectPoints, GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), uZ),
-                                            HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, CreatedParts, HDpartssolids)
+                                            HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, iNutWasherIndex, HDpartssolids)
                                             End If
 
                                         End If
 
                                         If m_iLowPlateFixtureBelow > 0 Then
-                                            If isCurvedPlate AndAlso isCurvedPlatefoptionC Then
+                                            If isCurvedPlate AndAlso isClosingPlateDropped Then
                                                 ' Lower nuts move down by lZ, which is zero except
                                                 ' for curved plates, where it is one thickness.
                                                 CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, GetPointsAdjustedByVectorCircDn(CollectPoints, GetVectorInverse(GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), lZ),
-                                            HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, CreatedParts, HDpartssolids)
+                                            HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, iNutWasherIndex, HDpartssolids)
                                             Else
                                                 CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, GetPointsAdjustedByVector(CollectPoints, GetVectorInverse(GetMatrixComponent(HDAnchorbolt.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), lZ),
-                                            HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, CreatedParts, HDpartssolids)
+                                            HDAnchorbolt.InsertMatrix, dbPlate, dbNuts, dbWasher, CreatedObjectList, iNutWasherIndex, HDpartssolids)
                                             End If
 
                                         End If
@@ -996,18 +996,18 @@ Public Class HDBoltCageIJCircular
                             ' With no base plate and lower nut fixing, the base plate joins the
                             ' parts and one weld ties them all at the cage origin.
                             CreateWeldAt(CreatedObjectList, eWeldType.weldTypeFilletBevel, 6,
-                                HDpartssolids.ToArray, HDAnchorbolt.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, HDbyconnectiontypecombinations)
+                                HDpartssolids.ToArray, HDAnchorbolt.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iWeldIndex)
 
-                        ElseIf invalidcreatejag = True Then
+                        ElseIf bNoTieBars = True Then
 
-                            If invalidcreatejag = astDebug Then
+                            If bNoTieBars = bAllSegmentsCagedBolts Then
 
                                 ' When no tie bar ring was made, each bolt group gets its own weld
                                 ' at its weld point.
                                 For Each boltGroup In HDAnchorbolt.p_CreatedBolts
 
                                     CreateWeldAt(CreatedObjectList, eWeldType.weldTypeSlotSquare, 3,
-                                                 boltGroup.GetBoltGroupObjects.ToArray, boltGroup.WeldPoint, Vector3d.kXAxis, Vector3d.kYAxis, HDbyconnectiontypecombinations)
+                                                 boltGroup.GetBoltGroupObjects.ToArray, boltGroup.WeldPoint, Vector3d.kXAxis, Vector3d.kYAxis, iWeldIndex)
 
                                 Next
                             End If
@@ -1015,7 +1015,7 @@ Public Class HDBoltCageIJCircular
                             ' When tie bars were made, one weld joins every created part at the
                             ' cage origin.
                             CreateWeldAt(CreatedObjectList, eWeldType.weldTypeSlotSquare, 3,
-                                        HDpartssolids.ToArray, HDAnchorbolt.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, HDbyconnectiontypecombinations)
+                                        HDpartssolids.ToArray, HDAnchorbolt.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iWeldIndex)
                         End If
 
                         '---------------------------------------------------------------------------------------------------------

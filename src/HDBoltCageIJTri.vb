@@ -173,7 +173,7 @@ Public Class HDBoltCageIJTri
     Public Sub Load(ByVal Filer As Autodesk.AdvanceSteel.ConstructionTypes.IFiler) Implements IRule.Load
         Common.JOINTNAME = "HDBoltCageIJTri"
         ' True only for data saved before version 1.
-        Dim zeroOutMissingDBTypes As Boolean = (Filer.ReadVersion() < 1)
+        Dim isOldRule As Boolean = (Filer.ReadVersion() < 1)
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
         m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))
         m_iInsertPlane = Convert.ToInt32(Filer.ReadItem("InsertPlane"))
@@ -224,7 +224,7 @@ Public Class HDBoltCageIJTri
         ' For data saved before version 1, these fields are forced back. Bar casing and washer
         ' plates are turned off, the grid is reset to 2 x 2, tie bar type 4 becomes 3 and
         ' arranger -1 becomes 0, whatever the joint had saved.
-        If zeroOutMissingDBTypes Then
+        If isOldRule Then
             m_iBarCase = 0
             m_iWasherPlates = 0
             m_iCentersNX = 2
@@ -293,9 +293,9 @@ Public Class HDBoltCageIJTri
         Dim success As Boolean = True
         Dim iJointBase As IJoint = TryCast(DatabaseManager.Open(JointId), IJoint)
         Dim GetObjects As IEnumerable(Of FilerObject) = iJointBase.InputObjects
-        Dim WebCreateCount As Integer = 0
+        Dim plateCount As Integer = 0
         Dim weldBoltCount As Integer = 0
-        Dim UbpGripCount As Integer = 0
+        Dim nutWasherCount As Integer = 0
         Dim listCreatedObjectInformation As New List(Of CreatedObjectInformation)()
         Try
             If GetObjects.Count() = 2 Then
@@ -325,7 +325,7 @@ Public Class HDBoltCageIJTri
                     m_sBoltProfile = MyRowBolts("BoltProfile").ToString
                     Dim sMatBolt As String = MyRowBolts("BoltMaterial").ToString
                     'get size of bolt head
-                    Dim BoltHeadX As Double = ProfilesManager.GetProfileType(New ProfileName(m_sBoltProfile)).GetDSTVValues().H1 ' this defines hex size
+                    Dim BoltDia As Double = ProfilesManager.GetProfileType(New ProfileName(m_sBoltProfile)).GetDSTVValues().H1
 
                     'updating data through linkages
                     Dim ColBeam As StraightBeam = TryCast(filerObjBM, StraightBeam)
@@ -339,7 +339,7 @@ Public Class HDBoltCageIJTri
                     Dim myHoleData As Common.HoleData
                     ' Hole diameter is head size plus the row's clearance, e.g. H1 = 20 and
                     ' HoleClear = 2 give a 22 hole.
-                    myHoleData.Diameter = BoltHeadX + Convert.ToDouble(MyRowBolts("HoleClear")) ' uses the Hex Small Dimension as the width
+                    myHoleData.Diameter = BoltDia + Convert.ToDouble(MyRowBolts("HoleClear"))
                     ' A 1 x 1 arranger puts exactly one hole at each drill point set later.
                     myHoleData.HoleArranger = New RectangularArranger(New Matrix2d(), 0.0, 0.0, 1, 1)
                     myHoleData.HoleType = Hole.eHoleType.kRound
@@ -360,15 +360,15 @@ Public Class HDBoltCageIJTri
                         ' The column end nearest the plate hit decides whether the start or
                         ' end physical coordinate system orients the cage.
                         Geometry.GetCloesetEndPoint(ColBeam, bottomPoint, MyColEnd)
-                        Dim MyBaseVector As Matrix3d = Nothing
+                        Dim MyBaseCS As Matrix3d = Nothing
                         Select Case MyColEnd
                             Case Is = Beam.eEnd.kStart
-                                MyBaseVector = ColBeam.PhysCSStart
+                                MyBaseCS = ColBeam.PhysCSStart
                             Case Is = Beam.eEnd.kEnd
-                                MyBaseVector = ColBeam.PhysCSEnd
+                                MyBaseCS = ColBeam.PhysCSEnd
                         End Select
 
-                        myHDCreator.SetInsertVectors(MyBaseVector)
+                        myHDCreator.SetInsertVectors(MyBaseCS)
 
                         myHDCreator.BasePlateThickness = BasePlate.Thickness
                         myHDCreator.Rotation_Rad = Geometry.DegreesToRadians(m_dRotation)
@@ -399,7 +399,7 @@ Public Class HDBoltCageIJTri
                         myHDCreator.CageBoltArranger = CType(m_iBoltArranger, Enums.eCageBoltArranger)
                         Dim CreatedObjects As New List(Of FilerObject)
                         Dim CreatedBolts As New List(Of PolyBeam)
-                        Dim CreateWeldAtColumn As Boolean = True
+                        Dim weldEachBoltGroup As Boolean = True
                         ' If Create returns False, only the weld step below still runs, on
                         ' whatever CreatedObjects holds.
                         If myHDCreator.Create(CreatedBolts) Then   'Bolt
@@ -418,7 +418,7 @@ Public Class HDBoltCageIJTri
                                     ' Fixture side 0 goes with the upper bolt points and side
                                     ' 1 with the lower ones. The same pairing is used for the
                                     ' lower plates.
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, iBoltGroup.GetUpperPoints, myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjectsInner)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, iBoltGroup.GetUpperPoints, myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, nutWasherCount, CreatedObjectsInner)
                                     If CreatedObjectsInner.Count > 0 Then
                                         CreatedObjects.AddRange(CreatedObjectsInner)
                                         iBoltGroup.AddParts = CreatedObjectsInner
@@ -430,7 +430,7 @@ Public Class HDBoltCageIJTri
                                 If m_iPlateFixtureBelow > 0 Then
                                     'these should be generic penetrations, holes and refplates...based upon the Rule data
                                     Dim CreatedObjectsInner As New List(Of FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, iBoltGroup.GetLowerPoints, myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjectsInner)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, iBoltGroup.GetLowerPoints, myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, nutWasherCount, CreatedObjectsInner)
                                     If CreatedObjectsInner.Count > 0 Then
                                         CreatedObjects.AddRange(CreatedObjectsInner)
                                         iBoltGroup.AddParts = CreatedObjectsInner
@@ -443,7 +443,7 @@ Public Class HDBoltCageIJTri
                             Dim iTieBarCount As Integer = 0
                             ' Read even when tie bars are off. An unresolvable tie bar profile
                             ' throws here and skips tie bars, lower plates and welds.
-                            Dim BoltShapeX As Double = ProfilesManager.GetProfileType(New ProfileName(m_sTieBarProfile)).GetDSTVValues().H1
+                            Dim TieBarDia As Double = ProfilesManager.GetProfileType(New ProfileName(m_sTieBarProfile)).GetDSTVValues().H1
 
                             'TieBar...
                             If m_iTieBarType > 0 Then
@@ -453,9 +453,9 @@ Public Class HDBoltCageIJTri
                                     iTieBarOffset -= iSpacing
                                     Dim rowPoint As Point3d = Nothing
                                     Dim pts As List(Of Point3d) = myHDCreator.GetPointsAtOffset(iTieBarOffset, rowPoint)
-                                    ' Grips are requested only when both NX and NY are above
+                                    ' The tie loop is closed only when both NX and NY are above
                                     ' 1.
-                                    Dim makeGrip As Boolean = CType(If(m_iCentersNX = 1 Or m_iCentersNY = 1, 0, 1), Boolean)
+                                    Dim closeTieLoop As Boolean = CType(If(m_iCentersNX = 1 Or m_iCentersNY = 1, 0, 1), Boolean)
                                     If pts.Count > 0 Then
                                         Dim sortedPoints As List(Of Point3d) = Geometry.GetPointsSortedForPerimeter(pts)
 
@@ -466,20 +466,20 @@ Public Class HDBoltCageIJTri
                                                 ' half the bar size, e.g. 20 and 10 give ±15. Types
                                                 ' 1, 2 and 3 differ only in the sixth and seventh
                                                 ' arguments.
-                                                Dim iobjects As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, sortedPoints, BoltHeadX / 2 + BoltShapeX / 2, -(BoltHeadX / 2 + BoltShapeX / 2), makeGrip, True, BoltHeadX / 2, listCreatedObjectInformation, iTieBarCount, False, Nothing)
+                                                Dim iobjects As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, sortedPoints, BoltDia / 2 + TieBarDia / 2, -(BoltDia / 2 + TieBarDia / 2), closeTieLoop, True, BoltDia / 2, listCreatedObjectInformation, iTieBarCount, False, Nothing)
                                                 CreatedObjects.AddRange(iobjects)
                                                 ' Once a tie bar row is built, the weld step uses
                                                 ' one weld over all created objects instead of one
                                                 ' weld per bolt group.
-                                                CreateWeldAtColumn = False
+                                                weldEachBoltGroup = False
                                             Case 2
-                                                Dim iobjects As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, sortedPoints, BoltHeadX / 2 + BoltShapeX / 2, -(BoltHeadX / 2 + BoltShapeX / 2), makeGrip, True, 0, listCreatedObjectInformation, iTieBarCount, False, Nothing)
+                                                Dim iobjects As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, sortedPoints, BoltDia / 2 + TieBarDia / 2, -(BoltDia / 2 + TieBarDia / 2), closeTieLoop, True, 0, listCreatedObjectInformation, iTieBarCount, False, Nothing)
                                                 CreatedObjects.AddRange(iobjects)
-                                                CreateWeldAtColumn = False
+                                                weldEachBoltGroup = False
                                             Case 3
-                                                Dim iobjects As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, sortedPoints, BoltHeadX / 2 + BoltShapeX / 2, -(BoltHeadX / 2 + BoltShapeX / 2), makeGrip, False, 0, listCreatedObjectInformation, iTieBarCount, False, Nothing)
+                                                Dim iobjects As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, sortedPoints, BoltDia / 2 + TieBarDia / 2, -(BoltDia / 2 + TieBarDia / 2), closeTieLoop, False, 0, listCreatedObjectInformation, iTieBarCount, False, Nothing)
                                                 CreatedObjects.AddRange(iobjects)
-                                                CreateWeldAtColumn = False
+                                                weldEachBoltGroup = False
                                         End Select
 
 
@@ -491,15 +491,15 @@ Public Class HDBoltCageIJTri
                             ' PlateType -1 skips lower plates and their fixtures entirely.
                             ' Type 3 builds no plate, but the fixtures are still placed at
                             ' each row.
-                            Dim justRing As Integer = Convert.ToInt32(MyRowLowPlate("PlateType"))
+                            Dim iPlateType As Integer = Convert.ToInt32(MyRowLowPlate("PlateType"))
                             'Low Plate Section.....Plates
-                            If Not justRing = LowPlateType.LowerPlateNone Then
-                                Dim ringSpacingX As Double = Strings.EvaluateTokenValues(MyRowLowPlate("SizeX").ToString, m_sBoltProfile)
-                                Dim ringSpacingY As Double = Strings.EvaluateTokenValues(MyRowLowPlate("SizeY").ToString, m_sBoltProfile)
+                            If Not iPlateType = LowPlateType.LowerPlateNone Then
+                                Dim plateMarginX As Double = Strings.EvaluateTokenValues(MyRowLowPlate("SizeX").ToString, m_sBoltProfile)
+                                Dim plateMarginY As Double = Strings.EvaluateTokenValues(MyRowLowPlate("SizeY").ToString, m_sBoltProfile)
                                 ' Plate sizes are the cage extent in X and Y plus the ring
                                 ' margins from the plate row.
-                                Dim XOffset As Double = myHDCreator.GetCageSize(Enums.eCageDirection.CadgeDirection_X)
-                                Dim YOffset As Double = myHDCreator.GetCageSize(Enums.eCageDirection.CadgeDirection_Y)
+                                Dim CageSizeX As Double = myHDCreator.GetCageSize(Enums.eCageDirection.CadgeDirection_X)
+                                Dim CageSizeY As Double = myHDCreator.GetCageSize(Enums.eCageDirection.CadgeDirection_Y)
 
                                 ' Same cumulative downward offsets as the tie bars, taken from
                                 ' the lower plate centers.
@@ -512,10 +512,10 @@ Public Class HDBoltCageIJTri
                                     Dim triBeamDirection As Boolean = False
                                     If pts.Count > 0 Then
                                         Dim sortedPoints As List(Of Point3d) = Geometry.GetPointsSortedForPerimeter(pts)
-                                        Select Case justRing
+                                        Select Case iPlateType
                                             Case 0
                                                 myHoleData.DrillPoints = sortedPoints
-                                                Create.CreateRefPlateAtPoint(listCreatedObjectInformation, XOffset + ringSpacingX, YOffset + ringSpacingY, Convert.ToDouble(MyRowLowPlate("Thickness")), rowPoint, Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector), Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), 0, 0, myHoleData, CreatedObjects, WebCreateCount, Enums.eCageShape.CageRectangular)
+                                                Create.CreateRefPlateAtPoint(listCreatedObjectInformation, CageSizeX + plateMarginX, CageSizeY + plateMarginY, Convert.ToDouble(MyRowLowPlate("Thickness")), rowPoint, Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector), Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), 0, 0, myHoleData, CreatedObjects, plateCount, Enums.eCageShape.CageRectangular)
                                                 pLineThick = Convert.ToDouble(MyRowLowPlate("Thickness"))
                                             Case 1
                                                 ' Marks the three-plate case so the fixtures use the
@@ -527,20 +527,20 @@ Public Class HDBoltCageIJTri
 
                                                 'Direction 1
                                                 myHoleData.DrillPoints = New List(Of Point3d)({pts(0), pts(1)})
-                                                Create.CreateRefPlateBetweenPoints(listCreatedObjectInformation, Convert.ToDouble(MyRowLowPlate("Thickness")), BeamDirection, ringSpacingX, ringSpacingY, 0, myHoleData, CreatedObjects, WebCreateCount)
+                                                Create.CreateRefPlateBetweenPoints(listCreatedObjectInformation, Convert.ToDouble(MyRowLowPlate("Thickness")), BeamDirection, plateMarginX, plateMarginY, 0, myHoleData, CreatedObjects, plateCount)
                                                 'Direction 2
                                                 myHoleData.DrillPoints = New List(Of Point3d)({Geometry.GetPointInDirection(pts(1), BeamDirection, pLineThick), Geometry.GetPointInDirection(pts(2), BeamDirection, pLineThick)})
-                                                Create.CreateRefPlateBetweenPoints(listCreatedObjectInformation, Convert.ToDouble(MyRowLowPlate("Thickness")), BeamDirection, ringSpacingX, ringSpacingY, 0, myHoleData, CreatedObjects, WebCreateCount)
+                                                Create.CreateRefPlateBetweenPoints(listCreatedObjectInformation, Convert.ToDouble(MyRowLowPlate("Thickness")), BeamDirection, plateMarginX, plateMarginY, 0, myHoleData, CreatedObjects, plateCount)
                                                 'Direction 3
                                                 myHoleData.DrillPoints = New List(Of Point3d)({Geometry.GetPointInDirection(pts(2), BeamDirection, (-pLineThickDown)), Geometry.GetPointInDirection(pts(0), BeamDirection, (-pLineThickDown))})
-                                                Create.CreateRefPlateBetweenPoints(listCreatedObjectInformation, Convert.ToDouble(MyRowLowPlate("Thickness")), BeamDirection, ringSpacingX, ringSpacingY, 0, myHoleData, CreatedObjects, WebCreateCount)
+                                                Create.CreateRefPlateBetweenPoints(listCreatedObjectInformation, Convert.ToDouble(MyRowLowPlate("Thickness")), BeamDirection, plateMarginX, plateMarginY, 0, myHoleData, CreatedObjects, plateCount)
 
                                             Case 2
                                                 myHoleData.DrillPoints = sortedPoints
                                                 ' Same as case 0 except the ring margins, doubled,
                                                 ' are also passed as the two trailing size
                                                 ' arguments.
-                                                Create.CreateRefPlateAtPoint(listCreatedObjectInformation, XOffset + ringSpacingX, YOffset + ringSpacingY, Convert.ToDouble(MyRowLowPlate("Thickness")), rowPoint, Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector), Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), ringSpacingX * 2, ringSpacingY * 2, myHoleData, CreatedObjects, WebCreateCount, Enums.eCageShape.CageRectangular)
+                                                Create.CreateRefPlateAtPoint(listCreatedObjectInformation, CageSizeX + plateMarginX, CageSizeY + plateMarginY, Convert.ToDouble(MyRowLowPlate("Thickness")), rowPoint, Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector), Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), plateMarginX * 2, plateMarginY * 2, myHoleData, CreatedObjects, plateCount, Enums.eCageShape.CageRectangular)
                                                 pLineThick = Convert.ToDouble(MyRowLowPlate("Thickness"))
                                             Case 3
                                         End Select
@@ -550,18 +550,18 @@ Public Class HDBoltCageIJTri
                                         ' 0 except in the three-plate case.
                                         If m_iLowPlateFixtureAbove > 0 Then
                                             If triBeamDirection Then
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVectorTriUp(pts, Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), pLineThick), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjects)
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVectorTriUp(pts, Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), pLineThick), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, nutWasherCount, CreatedObjects)
                                             Else
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(pts, Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), pLineThick), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjects)
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(pts, Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), pLineThick), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, nutWasherCount, CreatedObjects)
 
                                             End If
                                         End If
 
                                         If m_iLowPlateFixtureBelow > 0 Then
                                             If triBeamDirection Then
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVectorTriDn(pts, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), pLineThickDown), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjects)
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVectorTriDn(pts, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), pLineThickDown), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, nutWasherCount, CreatedObjects)
                                             Else
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(pts, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), pLineThickDown), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, UbpGripCount, CreatedObjects)
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(pts, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), pLineThickDown), myHDCreator.InsertMatrix, PlateFixData, NutData, WasherData, listCreatedObjectInformation, nutWasherCount, CreatedObjects)
 
                                             End If
                                         End If
@@ -578,12 +578,12 @@ Public Class HDBoltCageIJTri
                             CreatedObjects.Add(filerObjPL)
                             'add weld parts
                             Create.CreateWeldAt(listCreatedObjectInformation, 9, 6.0, CreatedObjects.ToArray, myHDCreator.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, weldBoltCount)
-                        ElseIf CreateWeldAtColumn Then
+                        ElseIf weldEachBoltGroup Then
 
                             ' With success always True, this test holds whenever the ElseIf is
                             ' reached. Each bolt group then gets its own weld at its weld
                             ' point.
-                            If CreateWeldAtColumn = success Then
+                            If weldEachBoltGroup = success Then
                                 For Each iBoltGroup As BoltGroup In myHDCreator.p_CreatedBolts
                                     Create.CreateWeldAt(listCreatedObjectInformation, 22, 3, iBoltGroup.GetBoltGroupObjects.ToArray, iBoltGroup.WeldPoint, Vector3d.kXAxis, Vector3d.kYAxis, weldBoltCount)
                                 Next

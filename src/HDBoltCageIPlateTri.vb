@@ -226,7 +226,7 @@ Public Class HDBoltCageIPlateTri
         Builder.SheetPromptId = 190260
         Builder.FirstPageBitmapIdx = 190036
         Builder.SheetDimension = ConstructionTypes.IRuleUIBuilder.eSheetDimension.eSmall
-        Dim g1 As Integer = Builder.BuildRulePage(190660, True, 190020)
+        Dim g1 As Integer = Builder.BuildRulePage(190660, -1, 190020)
         Builder.AddSelectorCustom(g1, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190670), "BoltConfig", "RULE_HDBoltCage_BoltConfig")
 
         Builder.AddTextBox(g1, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190671), "CentersDX", GetType(Double))
@@ -235,18 +235,18 @@ Public Class HDBoltCageIPlateTri
         Builder.AddTextBox(g1, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190674), "XOffset", GetType(Double))
         Builder.AddTextBox(g1, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190675), "YOffset", GetType(Double))
 
-        Dim g2 As Integer = Builder.BuildRulePage(190661, True, 190012)
+        Dim g2 As Integer = Builder.BuildRulePage(190661, -1, 190012)
         Builder.AddSelectorCustom(g2, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190680), "ProjectionOrigin", "RULE_HDBoltCage_ProjectionOrigin")
         Builder.AddTextBox(g2, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190681), "Projection1", GetType(Double))
         Builder.AddTextBox(g2, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190682), "GroutThickness", GetType(Double))
         Builder.AddTextBox(g2, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190683), "Embedment", GetType(Double))
         Builder.AddTextBox(g2, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190684), "ThreadLength1", GetType(String))
 
-        Dim g3 As Integer = Builder.BuildRulePage(190662, True, 190013)
+        Dim g3 As Integer = Builder.BuildRulePage(190662, -1, 190013)
         Builder.AddSelectorCustom(g3, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190685), "PlateFixAbove", "RULE_HDBoltCage_PlateFixture")
         Builder.AddSelectorCustom(g3, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190686), "PlateFixBelow", "RULE_HDBoltCage_PlateFixture")
 
-        Dim g4 As Integer = Builder.BuildRulePage(190663, True, 190014)
+        Dim g4 As Integer = Builder.BuildRulePage(190663, -1, 190014)
         Dim sList As New List(Of String)
         ' The tie bar selector is limited by the "D" restriction, and the casing selector
         ' below by "O".
@@ -259,7 +259,7 @@ Public Class HDBoltCageIPlateTri
                             Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", sList))
         Builder.AddTextBox(g4, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190689), "TieBarCenters", GetType(String))
 
-        Dim g5 As Integer = Builder.BuildRulePage(190664, True, 190016)
+        Dim g5 As Integer = Builder.BuildRulePage(190664, -1, 190016)
         Builder.AddCheckBox(g5, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190690), "WasherPlates")
         Builder.AddTextBox(g5, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190691), "WasherThickness", GetType(Double))
         Builder.AddTextBox(g5, DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190692), "WasherWidth", GetType(Double))

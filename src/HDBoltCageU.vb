@@ -135,8 +135,8 @@ Public Class HDBoltCageU
 
         Common.JOINTNAME = "HDBoltCageU"
 
-        ' bNewRule is True for data saved before version 1, which the block at the end upgrades.
-        Dim bNewRule As Boolean = (Filer.ReadVersion() < 1)
+        ' bOldVersion is True for data saved before version 1, which the block at the end upgrades.
+        Dim bOldVersion As Boolean = (Filer.ReadVersion() < 1)
 
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
         m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))
@@ -179,7 +179,7 @@ Public Class HDBoltCageU
         m_sLowPlateFixCenters = DirectCast(Filer.ReadItem("LowPlateCenters"), String)
         ' For data saved before version 1, the options that have no dialog control are
         ' forced off, and tie bar type 4, which CreateObjects has no case for, becomes 3.
-        If bNewRule Then
+        If bOldVersion Then
             m_iBoltShapeType = eHDCreateType.U_Type
             m_iIgnoreInner = 0
             m_iBoltArranger = 0
@@ -239,7 +239,7 @@ Public Class HDBoltCageU
     ''' fields.
     ''' </summary>
     Public Sub CreateObjects() Implements Autodesk.AdvanceSteel.ConstructionTypes.IRule.CreateObjects
-        Dim boResult = True
+        Dim bWeldPerGroup = True
         'Hier finden alle Anweisungen fuer die Erzeugung von Modell-Elementen statt 
 
         Dim joint As IJoint = TryCast(DatabaseManager.Open(JointId), IJoint)   'Zugriff auf die aktuellen Daten des Joints    
@@ -372,7 +372,7 @@ Public Class HDBoltCageU
 
                         ' Stays True only if no tie bars of type 1 to 3 were made; it picks the
                         ' weld layout below.
-                        Dim bClearExternals As Boolean = True
+                        Dim bNoTieBars As Boolean = True
                         ' When Create returns False no nuts, washers or tie bars are made, but the
                         ' weld step below still runs.
                         If HDCage.Create(allAnchorBolts) Then
@@ -420,10 +420,10 @@ Public Class HDBoltCageU
                                 ' Tie bar spacings are successive distances down from the plate:
                                 ' spacings 100 and 200 put bars at offsets -100 and -300.
                                 OffsetFromPlate = OffsetFromPlate - dSpacing
-                                Dim WeldPoint As Point3d = Nothing
-                                Dim BarPoints As List(Of Point3d) = HDCage.GetPointsAtOffset(OffsetFromPlate, WeldPoint)
+                                Dim LayerCentre As Point3d = Nothing
+                                Dim BarPoints As List(Of Point3d) = HDCage.GetPointsAtOffset(OffsetFromPlate, LayerCentre)
                                 ' False when either bolt count is 1, a single line of bolts.
-                                Dim bTieBars As Boolean = If(m_iCentersNX = 1 Or m_iCentersNY = 1, False, True)
+                                Dim bCloseLoop As Boolean = If(m_iCentersNX = 1 Or m_iCentersNY = 1, False, True)
                                 ' A level that meets no bolt returns no points and gets no bars.
                                 If BarPoints.Count > 0 Then
                                     ' Points are ordered around the perimeter so each bar joins
@@ -437,17 +437,17 @@ Public Class HDBoltCageU
                                             ' bar touches the bolt: a 20 bolt and a 10 bar give
                                             ' plus and minus 15. The three types differ only in
                                             ' the boolean and offset arguments passed.
-                                            Dim DiamondBars As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, sortedBP, dBoltH1 / 2 + dBarH1 / 2, -(dBoltH1 / 2 + dBarH1 / 2), bTieBars, True, dBoltH1 / 2, createdObjects, index2, False, Nothing)
+                                            Dim DiamondBars As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, sortedBP, dBoltH1 / 2 + dBarH1 / 2, -(dBoltH1 / 2 + dBarH1 / 2), bCloseLoop, True, dBoltH1 / 2, createdObjects, index2, False, Nothing)
                                             MyParts.AddRange(DiamondBars)
-                                            bClearExternals = False
+                                            bNoTieBars = False
                                         Case 2  'On bolts
-                                            Dim OnboltsBars As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, sortedBP, dBoltH1 / 2 + dBarH1 / 2, -(dBoltH1 / 2 + dBarH1 / 2), bTieBars, True, 0, createdObjects, index2, False, Nothing)
+                                            Dim OnboltsBars As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, sortedBP, dBoltH1 / 2 + dBarH1 / 2, -(dBoltH1 / 2 + dBarH1 / 2), bCloseLoop, True, 0, createdObjects, index2, False, Nothing)
                                             MyParts.AddRange(OnboltsBars)
-                                            bClearExternals = False
+                                            bNoTieBars = False
                                         Case 3  'Off bolts
-                                            Dim allTieBars As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, sortedBP, dBoltH1 / 2 + dBarH1 / 2, -(dBoltH1 / 2 + dBarH1 / 2), bTieBars, False, 0, createdObjects, index2, False, Nothing)
+                                            Dim allTieBars As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, sortedBP, dBoltH1 / 2 + dBarH1 / 2, -(dBoltH1 / 2 + dBarH1 / 2), bCloseLoop, False, 0, createdObjects, index2, False, Nothing)
                                             MyParts.AddRange(allTieBars)
-                                            bClearExternals = False
+                                            bNoTieBars = False
                                     End Select
                                 End If
                             Next
@@ -459,9 +459,9 @@ Public Class HDBoltCageU
                             'Create the linking weld between the plate and anchor bolts.
                             MyParts.Add(oPlate)
                             CreateWeldAt(createdObjects, 9, 6, MyParts.ToArray, HDCage.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, nConstructionResult)
-                        ElseIf bClearExternals Then
+                        ElseIf bNoTieBars Then
                             'Apply weld at bolt groups
-                            If bClearExternals = boResult Then
+                            If bNoTieBars = bWeldPerGroup Then
                                 For Each group As BoltGroup In HDCage.p_CreatedBolts
                                     ' Without tie bars, each bolt group gets its own weld over its
                                     ' own objects at its weld point.

@@ -175,7 +175,7 @@ Public Class HDBoltCageUCircular
         Common.JOINTNAME = "HDBoltCageUCircular"
 
         ' True only for data saved before version 1; the reset at the end of Load upgrades it.
-        Dim bSwitchActiveJoint As Boolean = If(Filer.ReadVersion() < 1, True, False)
+        Dim bOldVersion As Boolean = If(Filer.ReadVersion() < 1, True, False)
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
         m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))
         m_iInsertPlane = Convert.ToInt32(Filer.ReadItem("InsertPlane"))
@@ -227,7 +227,7 @@ Public Class HDBoltCageUCircular
         m_sLowPlateFixCenters = DirectCast(Filer.ReadItem("LowPlateCenters"), String)
 
         'if something was load from old versions, reset defaults
-        If bSwitchActiveJoint Then
+        If bOldVersion Then
             ' This reset runs only for old data, so in that case the values just read for these
             ' fields are thrown away.
             m_iBoltShapeType = eHDCreateType.U_Type
@@ -290,12 +290,12 @@ Public Class HDBoltCageUCircular
     ''' This function is called from Advance Steel every time the system needs to calculate the rule's geometry.
     ''' </summary>
     Public Sub CreateObjects() Implements Autodesk.AdvanceSteel.ConstructionTypes.IRule.CreateObjects
-        Dim bCallFinSetOPsision As Boolean = True 'If all bolts are done first time then don't redo. This has to be significantly tested before eliminating. It was causing error in audits
+        Dim bWeldPerGroup As Boolean = True 'If all bolts are done first time then don't redo. This has to be significantly tested before eliminating. It was causing error in audits
         ' InputObjects is read before the Try. If JointId does not open as an IJoint, the
         ' resulting error reaches the caller instead of being swallowed.
         Dim jointFiler As Autodesk.AdvanceSteel.ConstructionTypes.IJoint = TryCast(DatabaseManager.Open(JointId), IJoint)
         Dim oInputObjects As IEnumerable(Of Autodesk.AdvanceSteel.CADAccess.FilerObject) = jointFiler.InputObjects
-        Dim iBoltCount As Integer = 0
+        Dim iNutWasherIndex As Integer = 0
         Dim iPlatesCount As Integer = 0
         Dim iHDFixNum As Integer = 0
         ' Every created part is collected here and set on the joint at the end, even when an
@@ -340,7 +340,7 @@ Public Class HDBoltCageUCircular
                     Dim sMaterial As String = rowHDBoltConfig("BoltMaterial").ToString 'give preference to table input
                     ' H1 is used as the bolt diameter. The hole is H1 + HoleClear, for example 20
                     ' + 2 = 22, and half of H1 serves as the bolt radius for tie bars.
-                    Dim bpredBoltH As Double = Autodesk.AdvanceSteel.Profiles.ProfilesManager.GetProfileType(New Autodesk.AdvanceSteel.Profiles.ProfileName(m_sBoltProfile)).GetDSTVValues.H1
+                    Dim dBoltDia As Double = Autodesk.AdvanceSteel.Profiles.ProfilesManager.GetProfileType(New Autodesk.AdvanceSteel.Profiles.ProfileName(m_sBoltProfile)).GetDSTVValues.H1
                     Dim iRayFaceNumber As Integer = 0
 
                     Dim aSteelCol As StraightBeam = TryCast(oBeamFO, StraightBeam)
@@ -353,7 +353,7 @@ Public Class HDBoltCageUCircular
                     'future need to select a point on plate
                     Dim holeDetail As New HoleData
                     'CreateHoles
-                    holeDetail.Diameter = bpredBoltH + Convert.ToDouble(rowHDBoltConfig("HoleClear"))
+                    holeDetail.Diameter = dBoltDia + Convert.ToDouble(rowHDBoltConfig("HoleClear"))
                     ' This is a single-position arranger. Each plate gets its hole positions from
                     ' the DrillPoints set below.
                     holeDetail.HoleArranger = New Autodesk.AdvanceSteel.Arrangement.RectangularArranger(New Autodesk.AdvanceSteel.Geometry.Matrix2d, 0.0, 0.0, 1, 1)
@@ -413,7 +413,7 @@ Public Class HDBoltCageUCircular
                         Dim CreatedChildrenObjectIDs As New List(Of Autodesk.AdvanceSteel.CADAccess.FilerObject)
                         Dim CreatedBolts As New List(Of PolyBeam)
 
-                        Dim bcreateTieBars As Boolean = True
+                        Dim bNoTieBars As Boolean = True
                         ' When bolt creation fails, only the weld step at the end still runs.
                         If HDCreator.Create(CreatedBolts) Then 'Create bolts
                             Dim count As Integer = 0
@@ -430,7 +430,7 @@ Public Class HDBoltCageUCircular
                             For Each oBoltGroup As BoltGroup In HDCreator.p_CreatedBolts
                                 If Me.m_iPlateFixtureAbove > 0 Then
                                     Dim oUpperGroupObjects As New List(Of Autodesk.AdvanceSteel.CADAccess.FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, oBoltGroup.GetUpperPoints, HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iBoltCount, oUpperGroupObjects)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, oBoltGroup.GetUpperPoints, HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iNutWasherIndex, oUpperGroupObjects)
                                     If oUpperGroupObjects.Count > 0 Then
                                         CreatedChildrenObjectIDs.AddRange(oUpperGroupObjects)
                                         oBoltGroup.AddParts = oUpperGroupObjects
@@ -438,7 +438,7 @@ Public Class HDBoltCageUCircular
                                 End If
                                 If Me.m_iPlateFixtureBelow > 0 Then
                                     Dim oLowerGroupObject As New List(Of Autodesk.AdvanceSteel.CADAccess.FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, oBoltGroup.GetLowerPoints, HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iBoltCount, oLowerGroupObject)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, oBoltGroup.GetLowerPoints, HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iNutWasherIndex, oLowerGroupObject)
                                     If oLowerGroupObject.Count > 0 Then
                                         CreatedChildrenObjectIDs.AddRange(oLowerGroupObject)
                                         oBoltGroup.AddParts = oLowerGroupObject
@@ -453,15 +453,15 @@ Public Class HDBoltCageUCircular
                             ' H1 of the tie profile is read as its diameter. Half of it plus half
                             ' the bolt diameter sets the tie offset from each bolt centre, for
                             ' example 20/2 + 10/2 = 15.
-                            Dim dRadialBarRadius As Double = Autodesk.AdvanceSteel.Profiles.ProfilesManager.GetProfileType(New Autodesk.AdvanceSteel.Profiles.ProfileName(m_sTieBarProfile)).GetDSTVValues.H1
+                            Dim dTieBarDia As Double = Autodesk.AdvanceSteel.Profiles.ProfilesManager.GetProfileType(New Autodesk.AdvanceSteel.Profiles.ProfileName(m_sTieBarProfile)).GetDSTVValues.H1
 
                             If Me.m_iTieBarType > 0 Then
                                 For Each dSpacing As Double In tieBarCenters
                                     Offset -= dSpacing
-                                    Dim oLocMatrix As Point3d = Nothing 'Pass Nothing for Rectangular and Continuous
-                                    ' oLocMatrix goes in as Nothing. Type 4 hands whatever it
+                                    Dim ptLayerCentre As Point3d = Nothing 'Pass Nothing for Rectangular and Continuous
+                                    ' ptLayerCentre goes in as Nothing. Type 4 hands whatever it
                                     ' holds afterwards to CreateTieBars.
-                                    Dim vUniqueLayerPoints As List(Of Point3d) = HDCreator.GetPointsAtOffset(Offset, oLocMatrix)
+                                    Dim vUniqueLayerPoints As List(Of Point3d) = HDCreator.GetPointsAtOffset(Offset, ptLayerCentre)
                                     If vUniqueLayerPoints.Count > 0 Then
                                         Select Case m_iTieBarType
                                             Case 0 'No tie bars, types 1, 2 , 3 follow
@@ -470,24 +470,24 @@ Public Class HDBoltCageUCircular
                                                 ' offset passed. Type 1 passes half the bolt
                                                 ' diameter, 2 passes zero, 3 clears the second flag,
                                                 ' and 4 also passes the layer point.
-                                                Dim oTieBarObjects = Common.CreateTieBars(m_sTieBarProfile, vUniqueLayerPoints, bpredBoltH / 2 + dRadialBarRadius / 2, bpredBoltH / 2 + dRadialBarRadius / 2, True, True, bpredBoltH / 2, CreatedADSParts, iTieBarCount, False, Nothing)
+                                                Dim oTieBarObjects = Common.CreateTieBars(m_sTieBarProfile, vUniqueLayerPoints, dBoltDia / 2 + dTieBarDia / 2, dBoltDia / 2 + dTieBarDia / 2, True, True, dBoltDia / 2, CreatedADSParts, iTieBarCount, False, Nothing)
                                                 CreatedChildrenObjectIDs.AddRange(oTieBarObjects)
                                                 ' Any tie bar layer clears this flag. The final weld
                                                 ' then joins all children at the cage origin instead
                                                 ' of welding each bolt group on its own.
-                                                bcreateTieBars = False
+                                                bNoTieBars = False
                                             Case 2 'O left outer, Inner right
-                                                Dim oTieBarObjects = Common.CreateTieBars(m_sTieBarProfile, vUniqueLayerPoints, bpredBoltH / 2 + dRadialBarRadius / 2, bpredBoltH / 2 + dRadialBarRadius / 2, True, True, 0.0, CreatedADSParts, iTieBarCount, False, Nothing)
+                                                Dim oTieBarObjects = Common.CreateTieBars(m_sTieBarProfile, vUniqueLayerPoints, dBoltDia / 2 + dTieBarDia / 2, dBoltDia / 2 + dTieBarDia / 2, True, True, 0.0, CreatedADSParts, iTieBarCount, False, Nothing)
                                                 CreatedChildrenObjectIDs.AddRange(oTieBarObjects)
-                                                bcreateTieBars = False
+                                                bNoTieBars = False
                                             Case 3 'O
-                                                Dim oTieBarObjects = Common.CreateTieBars(m_sTieBarProfile, vUniqueLayerPoints, bpredBoltH / 2 + dRadialBarRadius / 2, bpredBoltH / 2 + dRadialBarRadius / 2, True, False, 0.0, CreatedADSParts, iTieBarCount, False, Nothing)
+                                                Dim oTieBarObjects = Common.CreateTieBars(m_sTieBarProfile, vUniqueLayerPoints, dBoltDia / 2 + dTieBarDia / 2, dBoltDia / 2 + dTieBarDia / 2, True, False, 0.0, CreatedADSParts, iTieBarCount, False, Nothing)
                                                 CreatedChildrenObjectIDs.AddRange(oTieBarObjects)
-                                                bcreateTieBars = False
+                                                bNoTieBars = False
                                             Case 4
-                                                Dim oTieBarObjects = Common.CreateTieBars(m_sTieBarProfile, vUniqueLayerPoints, bpredBoltH / 2 + dRadialBarRadius / 2, bpredBoltH / 2 + dRadialBarRadius / 2, True, False, 0.0, CreatedADSParts, iTieBarCount, True, oLocMatrix)
+                                                Dim oTieBarObjects = Common.CreateTieBars(m_sTieBarProfile, vUniqueLayerPoints, dBoltDia / 2 + dTieBarDia / 2, dBoltDia / 2 + dTieBarDia / 2, True, False, 0.0, CreatedADSParts, iTieBarCount, True, ptLayerCentre)
                                                 CreatedChildrenObjectIDs.AddRange(oTieBarObjects)
-                                                bcreateTieBars = False
+                                                bNoTieBars = False
                                         End Select
 
                                     End If
@@ -510,8 +510,8 @@ Public Class HDBoltCageUCircular
                                 ' the tie bar layers.
                                 For Each dSpacing As Double In lowerFixSpacing
                                     OffsetAtBLowerPlate -= dSpacing
-                                    Dim oLocMatrix As Point3d = Nothing
-                                    Dim vUniqueLayerPoints As List(Of Point3d) = HDCreator.GetPointsAtOffset(OffsetAtBLowerPlate, oLocMatrix)
+                                    Dim ptLayerCentre As Point3d = Nothing
+                                    Dim vUniqueLayerPoints As List(Of Point3d) = HDCreator.GetPointsAtOffset(OffsetAtBLowerPlate, ptLayerCentre)
                                     ' Fixture points are shifted by these plate thicknesses: up by
                                     ' dPlateToSameZ for the fixtures above and down by
                                     ' dPlateToSameZ2 for those below. Only type 1 sets the second
@@ -529,7 +529,7 @@ Public Class HDBoltCageUCircular
                                                 holeDetail.DrillPoints = vUniqueLayerPointsSorted
                                                 ' The full plate spans the cage plus the table size,
                                                 ' for example a 400 cage plus 100 gives 500.
-                                                Create.CreateRefPlateAtPoint(CreatedADSParts, dCageWidthX + dPlateSizeX, dCageWidthY + dPlateSizeY, Convert.ToDouble(rowPlateLow("Thickness")), oLocMatrix, Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_XVector), Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_YVector), 0, 0, holeDetail, CreatedChildrenObjectIDs, iHDFixNum, eCageShape.CageCircular)
+                                                Create.CreateRefPlateAtPoint(CreatedADSParts, dCageWidthX + dPlateSizeX, dCageWidthY + dPlateSizeY, Convert.ToDouble(rowPlateLow("Thickness")), ptLayerCentre, Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_XVector), Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_YVector), 0, 0, holeDetail, CreatedChildrenObjectIDs, iHDFixNum, eCageShape.CageCircular)
                                                 dPlateToSameZ = Convert.ToDouble(rowPlateLow("Thickness"))
                                             Case 1 'With x
                                                 'Divide circle in chunks and create bars of length = to small group
@@ -571,7 +571,7 @@ Public Class HDBoltCageUCircular
                                                 holeDetail.DrillPoints = vUniqueLayerPointsSorted
                                                 ' This works like type 0 but also passes twice the
                                                 ' table sizes.
-                                                Create.CreateRefPlateAtPoint(CreatedADSParts, dCageWidthX + dPlateSizeX, dCageWidthY + dPlateSizeY, Convert.ToDouble(rowPlateLow("Thickness")), oLocMatrix, Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_XVector), Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_YVector), dPlateSizeX * 2, dPlateSizeY * 2, holeDetail, CreatedChildrenObjectIDs, iHDFixNum, eCageShape.CageCircular)
+                                                Create.CreateRefPlateAtPoint(CreatedADSParts, dCageWidthX + dPlateSizeX, dCageWidthY + dPlateSizeY, Convert.ToDouble(rowPlateLow("Thickness")), ptLayerCentre, Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_XVector), Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_YVector), dPlateSizeX * 2, dPlateSizeY * 2, holeDetail, CreatedChildrenObjectIDs, iHDFixNum, eCageShape.CageCircular)
                                                 dPlateToSameZ = Convert.ToDouble(rowPlateLow("Thickness"))
                                             ' Type 3 makes no plate, yet the fixtures below still
                                             ' run with zero shift.
@@ -581,10 +581,10 @@ Public Class HDBoltCageUCircular
                                         'Fixtures
 
                                         If Me.m_iLowPlateFixtureAbove > 0 Then
-                                            Create.CreateNutsWasher(Me.m_sBoltProfile, Me.m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(vUniqueLayerPoints, Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_ZVector), dPlateToSameZ), HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iBoltCount, CreatedChildrenObjectIDs)
+                                            Create.CreateNutsWasher(Me.m_sBoltProfile, Me.m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(vUniqueLayerPoints, Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_ZVector), dPlateToSameZ), HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iNutWasherIndex, CreatedChildrenObjectIDs)
                                         End If
                                         If Me.m_iLowPlateFixtureBelow > 0 Then
-                                            Create.CreateNutsWasher(Me.m_sBoltProfile, Me.m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(vUniqueLayerPoints, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_ZVector), False), dPlateToSameZ2), HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iBoltCount, CreatedChildrenObjectIDs)
+                                            Create.CreateNutsWasher(Me.m_sBoltProfile, Me.m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(vUniqueLayerPoints, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(HDCreator.InsertMatrix, norvalin_eMatrixVectors.norvalin_ZVector), False), dPlateToSameZ2), HDCreator.InsertMatrix, datFixtures, datNuts, datWashers, CreatedADSParts, iNutWasherIndex, CreatedChildrenObjectIDs)
                                         End If
                                     End If
                                 Next
@@ -598,8 +598,8 @@ Public Class HDBoltCageUCircular
                             CreatedChildrenObjectIDs.Add(oPlateFo)
                             Create.CreateWeldAt(CreatedADSParts, 9, 6, CreatedChildrenObjectIDs.ToArray, HDCreator.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iPlatesCount)
                         Else
-                            If bcreateTieBars = True Then
-                                If bcreateTieBars = bCallFinSetOPsision Then 'Avoiding welding twice at same place
+                            If bNoTieBars = True Then
+                                If bNoTieBars = bWeldPerGroup Then 'Avoiding welding twice at same place
                                     For Each oBoltGroup As BoltGroup In HDCreator.p_CreatedBolts
                                         ' Without tie bars, each bolt group is welded at its own
                                         ' weld point.
