@@ -168,14 +168,14 @@ Public Class HDBoltCageIPlate
 	''' </summary>
 	''' <param name="Filer"></param>
 	Public Sub Load(Filer As Autodesk.AdvanceSteel.ConstructionTypes.IFiler) Implements IRule.Load
-		Dim bVersionChanged As Boolean = False
+		Dim bOldVersion As Boolean = False
 		Common.JOINTNAME = "HDBoltCageIPlate"
 
 
 		Dim retVersion As Integer = 0
 		' The version is read before any item, matching the order Save writes it in.
 		retVersion = Filer.ReadVersion()
-		bVersionChanged = (retVersion < 1)
+		bOldVersion = (retVersion < 1)
 		m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
     m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))
     
@@ -221,7 +221,7 @@ Public Class HDBoltCageIPlate
     ' The reset runs only for data saved before version 1. It
     ' overrides the values just read from the filer: shape 1, arranger 0, low plate 0, and tie bar
     ' type 4 becomes 3.
-    If bVersionChanged = True Then
+    If bOldVersion = True Then
 			m_iBoltShapeType = eHDCreateType.I_Type
 			m_iBoltArranger = 0   'default -> Regular Arrangement
 			m_iLowPlateType = 0   'default -> None
@@ -298,18 +298,18 @@ Public Class HDBoltCageIPlate
 	''' Create the graphic representation of the joint
 	''' </summary>
 	Public Sub CreateObjects() Implements IRule.CreateObjects
-		Dim bApplyWeldToWholeHDCage As Boolean = Nothing
-		bApplyWeldToWholeHDCage = True
+		Dim allowWeldPerBoltGroup As Boolean = Nothing
+		allowWeldPerBoltGroup = True
 		Dim currentJoint As IJoint = TryCast(DatabaseManager.Open(JointId), IJoint)
 		' JointId must open to an IJoint here. This line is outside the Try, so a failure to open
 		' throws from CreateObjects.
 		Dim columnBasePlateInputs As IEnumerable(Of FilerObject) = currentJoint.InputObjects
 
 
-		Dim iCounterPartPictureNr As Integer = 0
+		Dim iNutWasherNr As Integer = 0
 		Dim iWeldNr As Integer = 0
 		Dim iPlateCnt As Integer = 0
-		Dim iBoltCntr As Integer = 0
+		Dim iCasingCntr As Integer = 0
 		Dim allObjectsCoverXInfoList As New List(Of CreatedObjectInformation)
 		Try
 			If columnBasePlateInputs.Count = 2 Then
@@ -364,14 +364,14 @@ Public Class HDBoltCageIPlate
           ' Nothing is built unless the column axis, cast from its start point toward its end,
           ' hits the base plate. The lowest Z point of that hit becomes the cage origin.
           If rayInt.IntersectWith(coluJAstBeam.GetPointAtStart, Geometry.GetVectorBetweenPoints(coluJAstBeam.GetPointAtStart, coluJAstBeam.GetPointAtEnd), nIntersect) Then
-            Dim GetPointCeneter As Point3d = rayInt.GetLowestZPoint
-            Dim HDCreatorObj As New HDCreator(CType(m_iBoltShapeType, Enums.eHDCreateType), CType(m_iProjectOrigin, Enums.eHDProjectionType), GetPointCeneter)
-            Dim astBeamEndAndDistance As Beam.eEnd = Beam.eEnd.kBoth
-            Geometry.GetCloesetEndPoint(coluJAstBeam, GetPointCeneter, astBeamEndAndDistance)
+            Dim cageOriginPoint As Point3d = rayInt.GetLowestZPoint
+            Dim HDCreatorObj As New HDCreator(CType(m_iBoltShapeType, Enums.eHDCreateType), CType(m_iProjectOrigin, Enums.eHDProjectionType), cageOriginPoint)
+            Dim closestEnd As Beam.eEnd = Beam.eEnd.kBoth
+            Geometry.GetCloesetEndPoint(coluJAstBeam, cageOriginPoint, closestEnd)
             Dim ePointFlangeWeb As Autodesk.AdvanceSteel.Geometry.Matrix3d = Nothing
             ' Only kStart or kEnd sets the matrix. Any other result leaves ePointFlangeWeb as
             ' Nothing when it reaches SetInsertVectors.
-            Select Case astBeamEndAndDistance
+            Select Case closestEnd
               Case Beam.eEnd.kStart
                 ePointFlangeWeb = coluJAstBeam.PhysCSStart
               Case Beam.eEnd.kEnd
@@ -413,7 +413,7 @@ Public Class HDBoltCageIPlate
 
       Dim objectCoverX2DRef As New List(Of FilerObject)
       Dim objectCoverXBeamRef As New List(Of PolyBeam)
-			Dim showArrow As Boolean = True
+			Dim weldPerBoltGroup As Boolean = True
 			' Create fills objectCoverXBeamRef. Nuts, tie bars, plates, washers, casing and welds
 			' are all built only when it returns True.
 			If HDCreatorObj.Create(objectCoverXBeamRef) = True Then ' if HD bolts were created make these object outputs
@@ -433,7 +433,7 @@ Public Class HDBoltCageIPlate
             Dim nwObj As New List(Of FilerObject)
             ' The side flag 0 places the fixture above using the group's upper points; 1 places it
             ' below using the lower points.
-            Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, boltG.GetUpperPoints, HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, nwObj)
+            Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, boltG.GetUpperPoints, HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iNutWasherNr, nwObj)
             If nwObj.Count > 0 Then
               objectCoverX2DRef.AddRange(nwObj)
               boltG.AddParts = nwObj
@@ -442,7 +442,7 @@ Public Class HDBoltCageIPlate
 					'Create nuts/washer below base plate
 					If m_iPlateFixtureBelow > 0 Then
             Dim nwObj2 As New List(Of FilerObject)
-            Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, boltG.GetLowerPoints, HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, nwObj2)
+            Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, boltG.GetLowerPoints, HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iNutWasherNr, nwObj2)
             If nwObj2.Count > 0 Then
               objectCoverX2DRef.AddRange(nwObj2)
               boltG.AddParts = nwObj2
@@ -467,7 +467,7 @@ Public Class HDBoltCageIPlate
         End If
 
         Dim tiebarObjByLayer As New List(Of FilerObject)
-        Dim casingObjByLayer As New List(Of FilerObject)
+        Dim innerTieBarObjByLayer As New List(Of FilerObject)
         For Each YtieBarIterator As Double In tieBarSpacings
           ' Each spacing is measured from the previous layer, going down. For example, spacings
           ' 100 and 200 give offsets -100 and then -300.
@@ -477,26 +477,26 @@ Public Class HDBoltCageIPlate
           Dim TieBarPointCollection As List(Of Point3d) = HDCreatorObj.GetPointsAtOffset(OffsetYUnderRef, FirstPointTB)
           ' This is False when there is a single column or a single row of bolts, and True
           ' otherwise.
-          Dim ignoreInnerPointsTB As Boolean = If(m_iCentersNX = 1 Or m_iCentersNY = 1, False, True)
+          Dim closeLoopTB As Boolean = If(m_iCentersNX = 1 Or m_iCentersNY = 1, False, True)
           If TieBarPointCollection.Count > 0 Then
             'Sort Point as Perimeter by washerPrimitive location
             Dim TieBarPointCollectionSorted As List(Of Point3d) = Geometry.GetPointsSortedForPerimeter(TieBarPointCollection, m_iCentersNX, m_iCentersNY, m_iIgnoreInner)
 
             Select Case m_iTieBarType
               Case 1  'TieBarType => Beam&casing
-                tiebarObjByLayer = Common.CreateTieBars(m_sTieBarProfile, TieBarPointCollectionSorted, CasingAddValue, -CasingAddValue, ignoreInnerPointsTB, True, D1 / 2, allObjectsCoverXInfoList, vcountTB)
+                tiebarObjByLayer = Common.CreateTieBars(m_sTieBarProfile, TieBarPointCollectionSorted, CasingAddValue, -CasingAddValue, closeLoopTB, True, D1 / 2, allObjectsCoverXInfoList, vcountTB)
                 objectCoverX2DRef.AddRange(tiebarObjByLayer)
-                ' Any tie bar type from 1 to 3 clears showArrow. That switches the weld from one
+                ' Any tie bar type from 1 to 3 clears weldPerBoltGroup. That switches the weld from one
                 ' per bolt group to a single weld over the whole collection.
-                showArrow = False
+                weldPerBoltGroup = False
               Case 2  'TieBarType => casing
-                tiebarObjByLayer = Common.CreateTieBars(m_sTieBarProfile, TieBarPointCollectionSorted, CasingAddValue, -CasingAddValue, ignoreInnerPointsTB, True, 0.0, allObjectsCoverXInfoList, vcountTB)
+                tiebarObjByLayer = Common.CreateTieBars(m_sTieBarProfile, TieBarPointCollectionSorted, CasingAddValue, -CasingAddValue, closeLoopTB, True, 0.0, allObjectsCoverXInfoList, vcountTB)
                 objectCoverX2DRef.AddRange(tiebarObjByLayer)
-                showArrow = False
+                weldPerBoltGroup = False
               Case 3  'TieBarType => beam
-                tiebarObjByLayer = Common.CreateTieBars(m_sTieBarProfile, TieBarPointCollectionSorted, CasingAddValue, -CasingAddValue, ignoreInnerPointsTB, False, 0.0, allObjectsCoverXInfoList, vcountTB)
+                tiebarObjByLayer = Common.CreateTieBars(m_sTieBarProfile, TieBarPointCollectionSorted, CasingAddValue, -CasingAddValue, closeLoopTB, False, 0.0, allObjectsCoverXInfoList, vcountTB)
                 objectCoverX2DRef.AddRange(tiebarObjByLayer)
-                showArrow = False
+                weldPerBoltGroup = False
               Case 0  'TieBarType => none
             End Select
             ' Interior bars are only added when inner bolts are included. Types 1, 2 and 3 all
@@ -506,14 +506,14 @@ Public Class HDBoltCageIPlate
               For Each Bgroup As List(Of Point3d) In listBGroupSchirt
                 Select Case m_iTieBarType
                   Case 1, 3
-                    casingObjByLayer.AddRange(Common.CreateTieBars(m_sTieBarProfile, Bgroup, D1 / 2 + (tieBarH1 / 2), -(D1 / 2 + (tieBarH1 / 2)), False, True, 0.0, allObjectsCoverXInfoList, vcountTB))
+                    innerTieBarObjByLayer.AddRange(Common.CreateTieBars(m_sTieBarProfile, Bgroup, D1 / 2 + (tieBarH1 / 2), -(D1 / 2 + (tieBarH1 / 2)), False, True, 0.0, allObjectsCoverXInfoList, vcountTB))
                   Case 2
-                    casingObjByLayer.AddRange(Common.CreateTieBars(m_sTieBarProfile, Bgroup, D1 / 2 + (tieBarH1 / 2), -(D1 / 2 + (tieBarH1 / 2)), False, True, 0.0, allObjectsCoverXInfoList, vcountTB))
+                    innerTieBarObjByLayer.AddRange(Common.CreateTieBars(m_sTieBarProfile, Bgroup, D1 / 2 + (tieBarH1 / 2), -(D1 / 2 + (tieBarH1 / 2)), False, True, 0.0, allObjectsCoverXInfoList, vcountTB))
                 End Select
 
               Next
-              objectCoverX2DRef.AddRange(casingObjByLayer) 'TieBar Centrally
-              casingObjByLayer.Clear()
+              objectCoverX2DRef.AddRange(innerTieBarObjByLayer) 'TieBar Centrally
+              innerTieBarObjByLayer.Clear()
             End If
             objectCoverX2DRef.AddRange(tiebarObjByLayer.Except(objectCoverX2DRef).ToList()) 'TieBar edge, unless added above
           End If
@@ -598,11 +598,11 @@ Public Class HDBoltCageIPlate
             If m_iLowPlateFixtureAbove > 0 Then
               ' Fixtures above are moved up along the insert Z axis by the plate thickness so they
               ' sit on top of it.
-              Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(LowPlatePointCollection, Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), _AlowPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, objectCoverX2DRef)
+              Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(LowPlatePointCollection, Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), _AlowPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iNutWasherNr, objectCoverX2DRef)
             End If
             If m_iLowPlateFixtureBelow > 0 Then
               ' Fixtures below are moved along the reversed insert Z axis.
-              Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(LowPlatePointCollection, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), _BlowPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, objectCoverX2DRef)
+              Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(LowPlatePointCollection, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), _BlowPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iNutWasherNr, objectCoverX2DRef)
             End If
           End If
 
@@ -634,11 +634,11 @@ Public Class HDBoltCageIPlate
 
               'Above
               If m_iWasherPlateFixtureAbove > 0 Then
-                Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(WasherPointCollection, Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), topPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, objectCoverX2DRef)
+                Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(WasherPointCollection, Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), topPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iNutWasherNr, objectCoverX2DRef)
               End If
               'Below
               If m_iWasherPlateFixtureBelow > 0 Then
-                Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(WasherPointCollection, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), bottomPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iCounterPartPictureNr, objectCoverX2DRef)
+                Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(WasherPointCollection, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), bottomPlateThickness), HDCreatorObj.InsertMatrix, PlateFixturesData, NutData, WasherData, allObjectsCoverXInfoList, iNutWasherNr, objectCoverX2DRef)
               End If
             End If
           Next
@@ -653,7 +653,7 @@ Public Class HDBoltCageIPlate
             ' message and builds no casing.
             If WasherPointCollectionUP.Count = WasherPointCollectionDW.Count Then
               For i As Integer = 0 To WasherPointCollectionDW.Count - 1
-                Create.CreateBeam2Points(m_sCasingProfile, Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector), WasherPointCollectionDW.Item(i), WasherPointCollectionUP.Item(i), allObjectsCoverXInfoList, "AnchorBeam", iBoltCntr, objectCoverX2DRef)
+                Create.CreateBeam2Points(m_sCasingProfile, Geometry.GetMatrixComponent(HDCreatorObj.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector), WasherPointCollectionDW.Item(i), WasherPointCollectionUP.Item(i), allObjectsCoverXInfoList, "AnchorBeam", iCasingCntr, objectCoverX2DRef)
               Next
             Else
               AcadToolFunctions.PrintMessage(DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190061), True)
@@ -668,10 +668,10 @@ Public Class HDBoltCageIPlate
 				objectCoverX2DRef.Add(BasePlate) 'add Plate in 2D bent object otherwise does not weld the whole object
 				Create.CreateWeldAt(allObjectsCoverXInfoList, 9, 6.0, objectCoverX2DRef.ToArray, HDCreatorObj.HDCageOrigin, Autodesk.AdvanceSteel.Geometry.Vector3d.kXAxis, Autodesk.AdvanceSteel.Geometry.Vector3d.kYAxis, iWeldNr)
 			Else
-				If showArrow = True Then
-					' bApplyWeldToWholeHDCage is always True, so this test passes whenever
-					' showArrow is True. That gives one weld per bolt group at its weld point.
-					If showArrow = bApplyWeldToWholeHDCage Then
+				If weldPerBoltGroup = True Then
+					' allowWeldPerBoltGroup is always True, so this test passes whenever
+					' weldPerBoltGroup is True. That gives one weld per bolt group at its weld point.
+					If weldPerBoltGroup = allowWeldPerBoltGroup Then
 						For Each boltG As BoltGroup In HDCreatorObj.p_CreatedBolts
 							Create.CreateWeldAt(allObjectsCoverXInfoList, 22, 3.0, boltG.GetBoltGroupObjects.ToArray, boltG.WeldPoint, Autodesk.AdvanceSteel.Geometry.Vector3d.kXAxis, Autodesk.AdvanceSteel.Geometry.Vector3d.kYAxis, iWeldNr)
 						Next

@@ -67,16 +67,16 @@ Public Class HDBoltCageIPlateCircular
     ''' loaded last because row matching needs the column name and plate thickness set above.
     ''' </summary>
     Public Sub Query(ByVal UI As Autodesk.AdvanceSteel.ConstructionTypes.IUI) Implements Autodesk.AdvanceSteel.ConstructionTypes.IRule.Query
-        Dim result As eUIErrorCodes
-        Dim resultBeam As eUIErrorCodes
+        Dim resultColumn As eUIErrorCodes
+        Dim resultPlate As eUIErrorCodes
         ' The first pick is cast to StraightBeam and the second to Plate, and only element 0 of
-        ' each selection is used. Results 1 and 2 abort with an exception.
-        Dim resultFilerObjects() = UI.SelectObjects(163, result)
-        If result = 1 OrElse result = 2 Then
+        ' each selection is used. A cancelled pick aborts with an exception.
+        Dim resultFilerObjects() = UI.SelectObjects(163, resultColumn)
+        If resultColumn = eUIErrorCodes.eCancel OrElse resultColumn = eUIErrorCodes.eRTCancel Then
             Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
-        Dim resultFilerObjects2() = UI.SelectObjects(30287, resultBeam)
-        If resultBeam = 1 OrElse resultBeam = 2 Then
+        Dim resultFilerObjects2() = UI.SelectObjects(30287, resultPlate)
+        If resultPlate = eUIErrorCodes.eCancel OrElse resultPlate = eUIErrorCodes.eRTCancel Then
             Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
         ' Order matters: CreateObjects reads element 0 as the column and element 1 as the plate.
@@ -155,13 +155,13 @@ Public Class HDBoltCageIPlateCircular
     ''' DirectCast reads leave the field Nothing.
     ''' </summary>
     Public Sub Load(ByVal Filer As Autodesk.AdvanceSteel.ConstructionTypes.IFiler) Implements Autodesk.AdvanceSteel.ConstructionTypes.IRule.Load
-        Dim iForceInitiateBecauseNotStoredinJobFile = False
+        Dim bForceInitiateBecauseNotStoredinJobFile = False
         Common.JOINTNAME = "HDBoltCageIPlateCircular"
         'always load the version first - to know what you load
         Dim version = Filer.ReadVersion()
         ' Data saved before version 1 does not store a few selections, so they are forced after
         ' reading and the dialog shows the right parameters.
-        iForceInitiateBecauseNotStoredinJobFile = (version < 1)
+        bForceInitiateBecauseNotStoredinJobFile = (version < 1)
         'now read your data - but remember to only load data you define in the .xu file
         'anything inherited from a base rule is load by that same base rule
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
@@ -205,7 +205,7 @@ Public Class HDBoltCageIPlateCircular
         m_iLowPlateFixtureBelow = Convert.ToInt32(Filer.ReadItem("LowPlateFixBelow"))
         m_sLowPlateFixCenters = DirectCast(Filer.ReadItem("LowPlateCenters"), String)
         'misc
-        If iForceInitiateBecauseNotStoredinJobFile Then
+        If bForceInitiateBecauseNotStoredinJobFile Then
 
             ' These setting are to identify the correct parameters to display on UI
             m_iBoltShapeType = eHDCreateType.I_Type
@@ -265,12 +265,12 @@ Public Class HDBoltCageIPlateCircular
     End Sub
 
     Public Sub CreateObjects() Implements Autodesk.AdvanceSteel.ConstructionTypes.IRule.CreateObjects
-        Dim bIcludeAllWithBaseParts As Boolean = True
+        Dim bAllowWeldPerBoltGroup As Boolean = True
         Dim oJoint As Autodesk.AdvanceSteel.ConstructionTypes.IJoint
         oJoint = TryCast(DatabaseManager.Open(JointId), Autodesk.AdvanceSteel.ConstructionTypes.IJoint)
         Dim lReferencedObjs As IEnumerable(Of Autodesk.AdvanceSteel.CADAccess.FilerObject)
         lReferencedObjs = oJoint.InputObjects
-        Dim iPlateIndex As Integer = 0
+        Dim iNutIndex As Integer = 0
         Dim iWeldIndex As Integer = 0
         Dim iWasherIndex As Integer = 0
         Dim iBarIndex As Integer = 0
@@ -385,7 +385,7 @@ Public Class HDBoltCageIPlateCircular
                         ' Starts True and is cleared by any tie-bar case that actually runs. That
                         ' switches the welding from one weld per bolt group to a single weld over
                         ' every collected part.
-                        Dim bIsWeldingRequired As Boolean = True
+                        Dim bWeldPerBoltGroup As Boolean = True
                         If oHD.Create(oPolyListREf) Then
                             Dim iFinalizeObjects As Integer = 0
                             For Each PolBeam In oPolyListREf
@@ -400,7 +400,7 @@ Public Class HDBoltCageIPlateCircular
                                     Dim oListFollowers As New List(Of FilerObject)
                                     ' The 0/1 argument pairs with upper/lower points: 0 above the
                                     ' plate, 1 below.
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, oBg.GetUpperPoints, oHD.InsertMatrix, tblFixture, tblNut, tblWasher, ObjectsToAdd, iPlateIndex, oListFollowers)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, oBg.GetUpperPoints, oHD.InsertMatrix, tblFixture, tblNut, tblWasher, ObjectsToAdd, iNutIndex, oListFollowers)
                                     If oListFollowers.Count > 0 Then
                                         oPartsList.AddRange(oListFollowers)
                                         oBg.AddParts = oListFollowers
@@ -408,7 +408,7 @@ Public Class HDBoltCageIPlateCircular
                                 End If
                                 If m_iPlateFixtureBelow > 0 Then
                                     Dim oListFollowers As New List(Of FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, oBg.GetLowerPoints, oHD.InsertMatrix, tblFixture, tblNut, tblWasher, ObjectsToAdd, iPlateIndex, oListFollowers)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, oBg.GetLowerPoints, oHD.InsertMatrix, tblFixture, tblNut, tblWasher, ObjectsToAdd, iNutIndex, oListFollowers)
                                     If oListFollowers.Count > 0 Then
                                         oPartsList.AddRange(oListFollowers)
                                         oBg.AddParts = oListFollowers
@@ -428,17 +428,17 @@ Public Class HDBoltCageIPlateCircular
                             ' 4 = Both
                             Dim dTotalTieBarOffset As Double = 0.0
                             Dim iTieBarIndex As Integer = 0
-                            Dim dTieBarBorderOfset As Double = Autodesk.AdvanceSteel.Profiles.ProfilesManager.GetProfileType(New Autodesk.AdvanceSteel.Profiles.ProfileName(m_sTieBarProfile)).GetDSTVValues.H1
+                            Dim dTieBarDiameter As Double = Autodesk.AdvanceSteel.Profiles.ProfilesManager.GetProfileType(New Autodesk.AdvanceSteel.Profiles.ProfileName(m_sTieBarProfile)).GetDSTVValues.H1
                             Dim dHalftieBarHDistance As Double
 
                             If m_iBarCase > 0 Then
                                 'If the bars have casings
-                                dHalftieBarHDistance = Autodesk.AdvanceSteel.Profiles.ProfilesManager.GetProfileType(New Autodesk.AdvanceSteel.Profiles.ProfileName(m_sCasingProfile)).GetDSTVValues.H1 / 2 + dTieBarBorderOfset / 2
+                                dHalftieBarHDistance = Autodesk.AdvanceSteel.Profiles.ProfilesManager.GetProfileType(New Autodesk.AdvanceSteel.Profiles.ProfileName(m_sCasingProfile)).GetDSTVValues.H1 / 2 + dTieBarDiameter / 2
                             Else
                                 ' Centre distance of the tie bar from the bolt axis is half of
                                 ' each profile height, e.g. 20 / 2 + 10 / 2 = 15. With casings,
                                 ' the casing height replaces the stud width.
-                                dHalftieBarHDistance = dStudWidth / 2 + dTieBarBorderOfset / 2
+                                dHalftieBarHDistance = dStudWidth / 2 + dTieBarDiameter / 2
                             End If
 
                             ' Each entry is a distance from the previous level, accumulated as a
@@ -446,10 +446,10 @@ Public Class HDBoltCageIPlateCircular
                             ' 100 and 200 give levels at -100 and -300.
                             For Each dTieOfset As Double In dTieBarSpacings
                                 dTotalTieBarOffset = dTotalTieBarOffset - dTieOfset
-                                Dim DummyVector As Point3d = Nothing
-                                ' GetPointsAtOffset fills DummyVector, which only tie-bar type 4
+                                Dim oCenterPoint As Point3d = Nothing
+                                ' GetPointsAtOffset fills oCenterPoint, which only tie-bar type 4
                                 ' passes on to CreateTieBars.
-                                Dim oPntsAtcOfset As List(Of Point3d) = oHD.GetPointsAtOffset(dTotalTieBarOffset, DummyVector)
+                                Dim oPntsAtcOfset As List(Of Point3d) = oHD.GetPointsAtOffset(dTotalTieBarOffset, oCenterPoint)
                                 ' Levels where no bolt points are found are skipped without any
                                 ' message.
                                 If oPntsAtcOfset.Count > 0 Then
@@ -463,22 +463,22 @@ Public Class HDBoltCageIPlateCircular
                                             ' Type 1 differs from type 2 only by passing half the
                                             ' stud width instead of 0.
                                             oPartsList.AddRange(StudsList1)
-                                            bIsWeldingRequired = False
+                                            bWeldPerBoltGroup = False
                                         Case Is = 2
                                             ' Tie bar type 2 = Internal ring
                                             Dim StudsList2 = Common.CreateTieBars(m_sTieBarProfile, oPntsAtcOfset, dHalftieBarHDistance, dHalftieBarHDistance, True, True, 0, ObjectsToAdd, iTieBarIndex, False, Nothing)
                                             oPartsList.AddRange(StudsList2)
-                                            bIsWeldingRequired = False
+                                            bWeldPerBoltGroup = False
                                         Case Is = 3
                                             ' Tie bar type 3 = External ring
                                             Dim StudsList3 = Common.CreateTieBars(m_sTieBarProfile, oPntsAtcOfset, dHalftieBarHDistance, dHalftieBarHDistance, True, False, 0, ObjectsToAdd, iTieBarIndex, False, Nothing)
                                             oPartsList.AddRange(StudsList3)
-                                            bIsWeldingRequired = False
+                                            bWeldPerBoltGroup = False
                                         Case Is = 4
                                             ' Tie bar type 4 = Both
-                                            Dim StudsList4 = Common.CreateTieBars(m_sTieBarProfile, oPntsAtcOfset, dHalftieBarHDistance, dHalftieBarHDistance, True, False, 0, ObjectsToAdd, iTieBarIndex, True, DummyVector)
+                                            Dim StudsList4 = Common.CreateTieBars(m_sTieBarProfile, oPntsAtcOfset, dHalftieBarHDistance, dHalftieBarHDistance, True, False, 0, ObjectsToAdd, iTieBarIndex, True, oCenterPoint)
                                             oPartsList.AddRange(StudsList4)
-                                            bIsWeldingRequired = False
+                                            bWeldPerBoltGroup = False
 
                                     End Select
                                 End If
@@ -493,8 +493,8 @@ Public Class HDBoltCageIPlateCircular
                                 'loop for each washer plate referenced in the list
                                 For Each WasherPlateDistance As Double In dWasherPlateSpacing
                                     dTotalTieBarOffset = dTotalTieBarOffset - WasherPlateDistance
-                                    Dim DummyVector As Point3d = Nothing
-                                    Dim oPntsAtcOfset As List(Of Point3d) = oHD.GetPointsAtOffset(dTotalTieBarOffset, DummyVector)
+                                    Dim oCenterPoint As Point3d = Nothing
+                                    Dim oPntsAtcOfset As List(Of Point3d) = oHD.GetPointsAtOffset(dTotalTieBarOffset, oCenterPoint)
                                     Dim dWasherUpperHeight As Double = 0.0
                                     Dim dWasherLowerHeight As Double = 0.0
                                     If oPntsAtcOfset.Count > 0 Then
@@ -531,20 +531,20 @@ Public Class HDBoltCageIPlateCircular
                                         Next
                                         'add nuts
                                         If m_iWasherPlateFixtureAbove > 0 Then
-                                            Dim vWeldingPoint1 As Vector3d = Geometry.GetMatrixComponent(oHD.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector)
+                                            Dim vNutDirAbove As Vector3d = Geometry.GetMatrixComponent(oHD.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector)
                                             ' Nuts go straight into oPartsList rather than a
                                             ' follower list. They are therefore included in the
                                             ' weld over oPartsList but not attached to any bolt
                                             ' group.
-                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(oPntsAtcOfset, vWeldingPoint1, dWasherUpperHeight),
-                                                                    oHD.InsertMatrix, tblFixture, tblNut, tblWasher, ObjectsToAdd, iPlateIndex, oPartsList)
+                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(oPntsAtcOfset, vNutDirAbove, dWasherUpperHeight),
+                                                                    oHD.InsertMatrix, tblFixture, tblNut, tblWasher, ObjectsToAdd, iNutIndex, oPartsList)
 
                                         End If
                                         If m_iWasherPlateFixtureBelow > 0 Then
                                             'means that normal vector will be inversed
-                                            Dim vWeldingPoint2 As Vector3d = Geometry.GetVectorInverse(Geometry.GetMatrixComponent(oHD.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False)
-                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(oPntsAtcOfset, vWeldingPoint2, dWasherLowerHeight),
-                                                                    oHD.InsertMatrix, tblFixture, tblNut, tblWasher, ObjectsToAdd, iPlateIndex, oPartsList)
+                                            Dim vNutDirBelow As Vector3d = Geometry.GetVectorInverse(Geometry.GetMatrixComponent(oHD.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False)
+                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(oPntsAtcOfset, vNutDirBelow, dWasherLowerHeight),
+                                                                    oHD.InsertMatrix, tblFixture, tblNut, tblWasher, ObjectsToAdd, iNutIndex, oPartsList)
 
                                         End If
 
@@ -555,12 +555,12 @@ Public Class HDBoltCageIPlateCircular
                                 '########################
                                 ' this section creates the bar casing as regular beams
                                 If m_iBarCase > 0 Then
-                                    Dim DummyVector As Point3d = Nothing
+                                    Dim oCenterPoint As Point3d = Nothing
                                     'we get all the bolt points at the back of the plate now
-                                    Dim oPntsAtcOfsetBps As List(Of Point3d) = oHD.GetPointsAtOffset(-m_dGrout, DummyVector)
+                                    Dim oPntsAtcOfsetBps As List(Of Point3d) = oHD.GetPointsAtOffset(-m_dGrout, oCenterPoint)
                                     ' Upper end of the casing: the lowest washer level plus one
                                     ' washer thickness, i.e. the top face of that washer plate.
-                                    Dim oPntsAtcOfsetwasher As List(Of Point3d) = oHD.GetPointsAtOffset(dTotalTieBarOffset + m_dWasherThickness, DummyVector)
+                                    Dim oPntsAtcOfsetwasher As List(Of Point3d) = oHD.GetPointsAtOffset(dTotalTieBarOffset + m_dWasherThickness, oCenterPoint)
 
                                     'lets create the bar casing as regular beams
                                     If oPntsAtcOfsetBps.Count = oPntsAtcOfsetwasher.Count Then
@@ -584,8 +584,8 @@ Public Class HDBoltCageIPlateCircular
                             oPartsList.Add(PlateBaseObj)
                             ' Create the peripheral weld for the studs under the base
                             Create.CreateWeldAt(ObjectsToAdd, 9, 6, oPartsList.ToArray, oHD.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iWeldIndex)
-                        ElseIf bIsWeldingRequired Then
-                            If bIsWeldingRequired = bIcludeAllWithBaseParts Then
+                        ElseIf bWeldPerBoltGroup Then
+                            If bWeldPerBoltGroup = bAllowWeldPerBoltGroup Then
                                 For Each oBg As BoltGroup In oHD.p_CreatedBolts
                                     ' No tie bars: each bolt group is welded on its own at its
                                     ' weld point.
@@ -637,7 +637,7 @@ Public Class HDBoltCageIPlateCircular
     ''' hard-coded values below. A message reports which source was used.
     ''' </summary>
     Private Sub loadDefaultValues()
-        Dim bLoadDefaults As Boolean = False
+        Dim bIsValueFoundInTable As Boolean = False
         Try
             If (AstorRules.Instance.TableExist("RULE_HDBoltCage_8")) Then
 
@@ -647,7 +647,7 @@ Public Class HDBoltCageIPlateCircular
                 For i As Integer = 0 To tbl.Rows.Count - 1
                     Dim dRow As System.Data.DataRow = tbl.Rows(i)
                     Dim sBeamLike = dRow("ColumnName").ToString
-                    Dim dBasPlateThickLike = dRow("BaseThick").ToString
+                    Dim sBasPlateThickLike = dRow("BaseThick").ToString
                     ' Because of Exit For, sComm holds the matched row's comment when the loop
                     ' ends early.
                     sComm = dRow("Comment").ToString
@@ -656,22 +656,22 @@ Public Class HDBoltCageIPlateCircular
                     If sBeamLike = "" Then
                         sBeamLike = m_sColumnName
                     End If
-                    If dBasPlateThickLike = "%" Then
-                        dBasPlateThickLike = m_dBasePlateThickness.ToString
+                    If sBasPlateThickLike = "%" Then
+                        sBasPlateThickLike = m_dBasePlateThickness.ToString
                     End If
                     ' Matching is by text. The table thickness must read exactly as
                     ' Double.ToString prints it in the current culture, so "20" matches 20.0 but
                     ' "20.0" does not. The column pattern, with % removed, only has to occur
                     ' inside the selected profile name.
-                    If m_sColumnName.Contains(sBeamLike) AndAlso dBasPlateThickLike = m_dBasePlateThickness.ToString Then
+                    If m_sColumnName.Contains(sBeamLike) AndAlso sBasPlateThickLike = m_dBasePlateThickness.ToString Then
                         dRowVal = dRow
-                        bLoadDefaults = True
+                        bIsValueFoundInTable = True
                         ' The first matching row wins, so the row order in the table sets the
                         ' priority.
                         Exit For
                     End If
                 Next
-                If bLoadDefaults Then
+                If bIsValueFoundInTable Then
                     Dim aRow = dRowVal
                     LoadValuesFromRow(aRow)
                     AcadToolFunctions.PrintMessage(AstCrtlDb.Instance.readGUI_PRP(190069) & " - " & sComm, True)
@@ -682,7 +682,7 @@ Public Class HDBoltCageIPlateCircular
                     If selectedRows.Length > 0 Then
                         Dim aRow = selectedRows(0)
                         LoadValuesFromRow(aRow)
-                        bLoadDefaults = True
+                        bIsValueFoundInTable = True
 
                         AcadToolFunctions.PrintMessage(AstCrtlDb.Instance.readGUI_PRP(190070), True)
                     End If
@@ -693,13 +693,13 @@ Public Class HDBoltCageIPlateCircular
         Catch ex As Exception
             ' Any exception from reading or parsing a row lands here. The hard-coded values below
             ' then overwrite all fields, including ones LoadValuesFromRow may already have set.
-            bLoadDefaults = False
+            bIsValueFoundInTable = False
             AcadToolFunctions.PrintMessage("Error/Exception Load Defaults", True)
         End Try
 
         ' Rotation, XOffset and YOffset are set by neither this block nor LoadValuesFromRow, so
         ' they keep their current values (0 on a new rule object).
-        If Not bLoadDefaults Then
+        If Not bIsValueFoundInTable Then
             ' default values for bolt cage based col to base plate
             m_iInsertPlane = 0 'xy
 

@@ -283,7 +283,7 @@ Public Class HDBoltCageIPlateTri
     ''' </summary>
     Public Sub CreateObjects() Implements IRule.CreateObjects
 
-        Dim bDebugMode As Boolean = True
+        Dim bAllowStitchWeld As Boolean = True
 
         Dim myJointEntity As IJoint = TryCast(
                 DatabaseManager.Open(JointId),
@@ -291,7 +291,7 @@ Public Class HDBoltCageIPlateTri
 
         Dim inputObjects = myJointEntity.InputObjects
 
-        Dim iResult As Integer = 0
+        Dim iNutIndex As Integer = 0
         Dim iNewWeldIndex As Integer = 0
         Dim iNewPlateCount As Integer = 0
         Dim iNewBeamCount As Integer = 0
@@ -325,15 +325,15 @@ Public Class HDBoltCageIPlateTri
                     If m_iProjectOrigin <> eHDProjectionType.eNoBasePlateLowerNutFixing Then 'if not from Baseplate
                         FixtureHeight = Common.GetNutsWasherHeight(m_iPlateFixtureAbove, PDT, NDT, WDT)
                     End If
-                    Dim dTieBarCentersG As List(Of Double) = Strings.GetSpacings(m_sTieBarCenters)
-                    Dim dBasePlateFixCentersM As List(Of Double) = Strings.GetSpacings(m_sLowPlateFixCenters)
-                    Dim dTieBarCentersW As List(Of Double) = Strings.GetSpacings(m_sWasherPlateCenters)
+                    Dim dTieBarCenters As List(Of Double) = Strings.GetSpacings(m_sTieBarCenters)
+                    Dim dLowPlateFixCenters As List(Of Double) = Strings.GetSpacings(m_sLowPlateFixCenters)
+                    Dim dWasherPlateCenters As List(Of Double) = Strings.GetSpacings(m_sWasherPlateCenters)
 
                     ' The bolt profile is always replaced by the one from the BoltConfig row,
                     ' so any saved or table value is overwritten on each build and Save stores
                     ' the last one used.
                     m_sBoltProfile = BoltPropertiesRow.Item("BoltProfile").ToString
-                    Dim m_sBoltMaterial As String = BoltPropertiesRow.Item("BoltMaterial").ToString
+                    Dim sBoltMaterial As String = BoltPropertiesRow.Item("BoltMaterial").ToString
                     ' H1 of the DSTV values is used as the bar diameter.
                     Dim dBoltDiameter As Double = ProfilesManager.GetProfileType(New ProfileName(m_sBoltProfile)).GetDSTVValues().H1
 
@@ -397,7 +397,7 @@ Public Class HDBoltCageIPlateTri
                         ' With the defaults, 300 + 30 gives 330.
                         MyBolts.EmbedmentFromUBP = m_dEmbedment + m_dGrout
                         MyBolts.BarProfile = m_sBoltProfile
-                        MyBolts.Material = m_sBoltMaterial
+                        MyBolts.Material = sBoltMaterial
                         ' Any nonzero value means True. Values outside the Int16 range throw
                         ' in Convert.ToInt16.
                         MyBolts.IgnoreInnerBolts = Convert.ToBoolean(Convert.ToInt16(m_iIgnoreInner))
@@ -432,7 +432,7 @@ Public Class HDBoltCageIPlateTri
                                     ' The third argument is 0 for the stack above the points
                                     ' and 1 for the stack below, as in every call in this
                                     ' method.
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, cBoltGroup.GetUpperPoints, MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, oNWAbove)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, cBoltGroup.GetUpperPoints, MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iNutIndex, oNWAbove)
                                     If oNWAbove.Count > 0 Then
                                         FinalOutput.AddRange(oNWAbove)
                                         cBoltGroup.AddParts = oNWAbove
@@ -442,7 +442,7 @@ Public Class HDBoltCageIPlateTri
                                 'Fix Below (Tension)
                                 If m_iPlateFixtureBelow > 0 Then
                                     Dim oNWBelow As New List(Of FilerObject)
-                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, cBoltGroup.GetLowerPoints, MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, oNWBelow)
+                                    Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, cBoltGroup.GetLowerPoints, MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iNutIndex, oNWBelow)
                                     If oNWBelow.Count > 0 Then
                                         FinalOutput.AddRange(oNWBelow)
                                         cBoltGroup.AddParts = oNWBelow
@@ -452,9 +452,9 @@ Public Class HDBoltCageIPlateTri
 
                             '#### Start Tie Bars 
                             Dim offsetZ As Double = 0
-                            Dim iNewBoltCount As Integer = 0
+                            Dim iNewTieBarCount As Integer = 0
                             Dim dTieBarDiameter As Double = ProfilesManager.GetProfileType(New ProfileName(m_sTieBarProfile)).GetDSTVValues().H1
-                            Dim dCasingPosition As Double = 0.0
+                            Dim dTieBarOffset As Double = 0.0
 
 
                             If m_iBarCase > 0 Then
@@ -462,17 +462,17 @@ Public Class HDBoltCageIPlateTri
                                 ' the casing H1 plus half the tie bar H1. For example, 33.7 /
                                 ' 2 + 10 / 2 = 21.85 with a casing, and 20 / 2 + 10 / 2 = 15
                                 ' on a bare 20 bolt.
-                                dCasingPosition = ProfilesManager.GetProfileType(New ProfileName(m_sCasingProfile)).GetDSTVValues().H1 / 2 + dTieBarDiameter / 2
+                                dTieBarOffset = ProfilesManager.GetProfileType(New ProfileName(m_sCasingProfile)).GetDSTVValues().H1 / 2 + dTieBarDiameter / 2
                             Else
-                                dCasingPosition = dBoltDiameter / 2 + dTieBarDiameter / 2
+                                dTieBarOffset = dBoltDiameter / 2 + dTieBarDiameter / 2
                             End If
 
-                            For Each dDist As Double In dTieBarCentersG
+                            For Each dDist As Double In dTieBarCenters
                                 ' Spacings accumulate downward. The list [100, 150] gives tie
                                 ' bar levels at -100 and -250.
                                 offsetZ -= dDist
-                                Dim dDirectionV As Point3d = Nothing
-                                Dim oZPoints As List(Of Point3d) = MyBolts.GetPointsAtOffset(offsetZ, dDirectionV)
+                                Dim oCenterPoint As Point3d = Nothing
+                                Dim oZPoints As List(Of Point3d) = MyBolts.GetPointsAtOffset(offsetZ, oCenterPoint)
                                 ' This is False when either direction has a single bolt.
                                 Dim bIsGreaterThenOne As Boolean = If(m_iCentersNX = 1 Or m_iCentersNY = 1, False, True)
                                 If oZPoints.Count > 0 Then
@@ -483,17 +483,17 @@ Public Class HDBoltCageIPlateTri
                                         Case 0 'None
                                             'Do Nothing
                                         Case 1 'Tie Bars are the same as the Bottom Plate
-                                            Dim oTieBars As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, oOrderedPoint, dCasingPosition, -dCasingPosition, bIsGreaterThenOne, True, dBoltDiameter / 2, CreatedObjects, iNewBoltCount, False, Nothing)
+                                            Dim oTieBars As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, oOrderedPoint, dTieBarOffset, -dTieBarOffset, bIsGreaterThenOne, True, dBoltDiameter / 2, CreatedObjects, iNewTieBarCount, False, Nothing)
                                             FinalOutput.AddRange(oTieBars)
 
                                             bIsWeldAtStitch = False
                                         Case 2 'Tie Bars are the same as the Above Washers 
-                                            Dim oTieBars As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, oOrderedPoint, dCasingPosition, -dCasingPosition, bIsGreaterThenOne, True, 0, CreatedObjects, iNewBoltCount, False, Nothing)
+                                            Dim oTieBars As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, oOrderedPoint, dTieBarOffset, -dTieBarOffset, bIsGreaterThenOne, True, 0, CreatedObjects, iNewTieBarCount, False, Nothing)
                                             FinalOutput.AddRange(oTieBars)
 
                                             bIsWeldAtStitch = False
                                         Case 3 'Tie Bars are Round Bar
-                                            Dim oTieBars As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, oOrderedPoint, dCasingPosition, -dCasingPosition, bIsGreaterThenOne, False, 0, CreatedObjects, iNewBoltCount, False, Nothing)
+                                            Dim oTieBars As List(Of FilerObject) = Common.CreateTieBars(m_sTieBarProfile, oOrderedPoint, dTieBarOffset, -dTieBarOffset, bIsGreaterThenOne, False, 0, CreatedObjects, iNewTieBarCount, False, Nothing)
                                             FinalOutput.AddRange(oTieBars)
 
                                             bIsWeldAtStitch = False
@@ -517,10 +517,10 @@ Public Class HDBoltCageIPlateTri
                                 Dim dCageSizeX As Double = MyBolts.GetCageSize(Enums.eCageDirection.CadgeDirection_X)
                                 Dim dCageSizeY As Double = MyBolts.GetCageSize(Enums.eCageDirection.CadgeDirection_Y)
 
-                                For Each dDist As Double In dBasePlateFixCentersM
+                                For Each dDist As Double In dLowPlateFixCenters
                                     offPL -= dDist
-                                    Dim dDirectionV As Point3d = Nothing
-                                    Dim oPBPoints As List(Of Point3d) = MyBolts.GetPointsAtOffset(offPL, dDirectionV)
+                                    Dim oCenterPoint As Point3d = Nothing
+                                    Dim oPBPoints As List(Of Point3d) = MyBolts.GetPointsAtOffset(offPL, oCenterPoint)
                                     Dim dLPThickness As Double = 0
                                     Dim dLPOffset As Double = 0 'used when extruded out of plate
                                     Dim bIsAddApex As Boolean = False
@@ -529,7 +529,7 @@ Public Class HDBoltCageIPlateTri
                                         Select Case iLowPlateType
                                             Case LowPlateType.SingleRect
                                                 oHole.DrillPoints = oOrderedPBPoints
-                                                Create.CreateRefPlateAtPoint(CreatedObjects, dCageSizeX + dRefPlateWidth, dCageSizeY + dRefPlateHeight, Convert.ToDouble(LowPlatePropertiesRow.Item("Thickness")), dDirectionV,
+                                                Create.CreateRefPlateAtPoint(CreatedObjects, dCageSizeX + dRefPlateWidth, dCageSizeY + dRefPlateHeight, Convert.ToDouble(LowPlatePropertiesRow.Item("Thickness")), oCenterPoint,
                                                                       Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector),
                                                                       Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector),
                                                                       0, 0, oHole, FinalOutput, iNewPlateCount, Enums.eCageShape.CageRectangular)
@@ -560,7 +560,7 @@ Public Class HDBoltCageIPlateTri
                                                                             FinalOutput, iNewPlateCount)
                                             Case LowPlateType.SingleRectForEach
                                                 oHole.DrillPoints = oOrderedPBPoints
-                                                Create.CreateRefPlateAtPoint(CreatedObjects, dCageSizeX + dRefPlateWidth, dCageSizeY + dRefPlateHeight, Convert.ToDouble(LowPlatePropertiesRow.Item("Thickness")), dDirectionV,
+                                                Create.CreateRefPlateAtPoint(CreatedObjects, dCageSizeX + dRefPlateWidth, dCageSizeY + dRefPlateHeight, Convert.ToDouble(LowPlatePropertiesRow.Item("Thickness")), oCenterPoint,
                                                                       Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector),
                                                                       Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector),
                                                                       dRefPlateWidth * 2, dRefPlateHeight * 2, oHole, FinalOutput, iNewPlateCount, Enums.eCageShape.CageRectangular)
@@ -575,13 +575,13 @@ Public Class HDBoltCageIPlateTri
 
                                             If bIsAddApex = True Then
                                                 Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVectorTriUp(oPBPoints, Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), dLPThickness),
-                                                        MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, FinalOutput)
+                                                        MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iNutIndex, FinalOutput)
                                             Else
                                                 ' The upper nuts are pushed up along Z by the low
                                                 ' plate thickness so the stack starts on the plate's
                                                 ' top face.
                                                 Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(oPBPoints, Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), dLPThickness),
-                                                        MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, FinalOutput)
+                                                        MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iNutIndex, FinalOutput)
                                             End If
                                         End If
 
@@ -592,11 +592,11 @@ Public Class HDBoltCageIPlateTri
                                                 ' plate and diamond types it stays 0, so the lower
                                                 ' nuts start at the bolt points themselves.
                                                 Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVectorTriDn(oPBPoints, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), dLPOffset),
-                                                        MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, FinalOutput)
+                                                        MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iNutIndex, FinalOutput)
 
                                             Else
                                                 Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(oPBPoints, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), dLPOffset),
-                                                        MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, FinalOutput)
+                                                        MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iNutIndex, FinalOutput)
                                             End If
 
                                         End If
@@ -612,12 +612,12 @@ Public Class HDBoltCageIPlateTri
                             'Create Washer Plates
                             Dim offAC As Double = 0
                             If m_iWasherPlates > 0 Then
-                                For Each dDist As Double In dTieBarCentersW
+                                For Each dDist As Double In dWasherPlateCenters
                                     offAC -= dDist
-                                    Dim dDirectionV As Point3d = Nothing
-                                    Dim oACPoints As List(Of Point3d) = MyBolts.GetPointsAtOffset(offAC, dDirectionV)
-                                    Dim dTieBarSepUnder As Double = 0
-                                    Dim dTieBarSepAbove As Double = 0
+                                    Dim oCenterPoint As Point3d = Nothing
+                                    Dim oACPoints As List(Of Point3d) = MyBolts.GetPointsAtOffset(offAC, oCenterPoint)
+                                    Dim dWasherOffsetAbove As Double = 0
+                                    Dim dWasherOffsetBelow As Double = 0
                                     If oACPoints.Count > 0 Then
                                         For iIdx As Integer = 0 To oACPoints.Count - 1
                                             ' Each square washer plate is drilled at only its
@@ -625,38 +625,38 @@ Public Class HDBoltCageIPlateTri
                                             ' reassigned before every plate.
                                             oHole.DrillPoints = oACPoints.GetRange(iIdx, 1) 'Corner points
                                             Create.CreateRefPlateAtPoint(CreatedObjects, m_dWasherWidth, m_dWasherWidth, m_dWasherThickness, oACPoints(iIdx), Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector), Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), 0, 0, oHole, FinalOutput, iNewPlateCount, Enums.eCageShape.CageRectangular)
-                                            dTieBarSepUnder = m_dWasherThickness
+                                            dWasherOffsetAbove = m_dWasherThickness
                                         Next
                                         'Nut Heights Above (Washer Plate Tension)
                                         If m_iWasherPlateFixtureAbove > 0 Then
-                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(oACPoints, Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), dTieBarSepUnder),
-                                                            MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, FinalOutput)
+                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(oACPoints, Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), dWasherOffsetAbove),
+                                                            MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iNutIndex, FinalOutput)
                                         End If
                                         'Nut Heights Below (Washer Plate Tension)
                                         If m_iWasherPlateFixtureBelow > 0 Then
-                                            ' dTieBarSepAbove is never changed from 0, so the
+                                            ' dWasherOffsetBelow is never changed from 0, so the
                                             ' lower washer plate nuts start at the bolt points,
                                             ' while the upper ones start one washer thickness
                                             ' up.
-                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(oACPoints, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), dTieBarSepAbove),
-                                                            MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iResult, FinalOutput)
+                                            Create.CreateNutsWasher(m_sBoltProfile, m_iWasherPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(oACPoints, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), dWasherOffsetBelow),
+                                                            MyBolts.InsertMatrix, PDT, NDT, WDT, CreatedObjects, iNutIndex, FinalOutput)
                                         End If
                                     End If
                                 Next
 
                                 '#### Create Bar Case along line of the top of the plate - Different to tie bars
                                 If m_iBarCase > 0 Then
-                                    Dim DirectionVector As Point3d = Nothing
+                                    Dim oCasingCenterPoint As Point3d = Nothing
                                     ' Casings run from the grout level down to the last washer
                                     ' plate level plus its thickness. With a grout of 30,
                                     ' spacings summing to 500 and a thickness of 5, they run
                                     ' from -30 to -495.
-                                    Dim BarCasingBotPoints As List(Of Point3d) = MyBolts.GetPointsAtOffset(-m_dGrout, DirectionVector)
-                                    Dim BarCasingTopPoints As List(Of Point3d) = MyBolts.GetPointsAtOffset(offAC + m_dWasherThickness, DirectionVector)
+                                    Dim BarCasingUpperPoints As List(Of Point3d) = MyBolts.GetPointsAtOffset(-m_dGrout, oCasingCenterPoint)
+                                    Dim BarCasingLowerPoints As List(Of Point3d) = MyBolts.GetPointsAtOffset(offAC + m_dWasherThickness, oCasingCenterPoint)
                                     'Create a linear beam between points - Must check
-                                    If BarCasingBotPoints.Count = BarCasingTopPoints.Count Then
-                                        For iPoints As Integer = 0 To BarCasingTopPoints.Count - 1
-                                            Create.CreateBeam2Points(m_sCasingProfile, Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector), BarCasingTopPoints(iPoints), BarCasingBotPoints(iPoints), CreatedObjects, "AnchorBeam", iNewBeamCount, FinalOutput)
+                                    If BarCasingUpperPoints.Count = BarCasingLowerPoints.Count Then
+                                        For iPoints As Integer = 0 To BarCasingLowerPoints.Count - 1
+                                            Create.CreateBeam2Points(m_sCasingProfile, Geometry.GetMatrixComponent(MyBolts.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector), BarCasingLowerPoints(iPoints), BarCasingUpperPoints(iPoints), CreatedObjects, "AnchorBeam", iNewBeamCount, FinalOutput)
                                         Next
                                     Else
                                         AcadToolFunctions.PrintMessage(DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190061), True)
@@ -669,9 +669,9 @@ Public Class HDBoltCageIPlateTri
                             FinalOutput.Add(oPB)
                             Create.CreateWeldAt(CreatedObjects, Enums.eWeldType.weldTypeFilletBevel, 6, FinalOutput.ToArray, MyBolts.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, iNewWeldIndex)
                         ElseIf bIsWeldAtStitch = True Then
-                            ' bDebugMode is always True here, so this test passes whenever
+                            ' bAllowStitchWeld is always True here, so this test passes whenever
                             ' stitch welding is selected.
-                            If bIsWeldAtStitch = bDebugMode Then
+                            If bIsWeldAtStitch = bAllowStitchWeld Then
                                 For Each cBoltGroup As BoltGroup In MyBolts.p_CreatedBolts
                                     Create.CreateWeldAt(CreatedObjects, Enums.eWeldType.weldTypeSlotSquare, 3, cBoltGroup.GetBoltGroupObjects.ToArray, cBoltGroup.WeldPoint, Vector3d.kXAxis, Vector3d.kYAxis, iNewWeldIndex)
                                 Next
