@@ -72,12 +72,12 @@ Public Class HDBoltCageJFlat
         If eError = eUIErrorCodes.eCancel OrElse eError = eUIErrorCodes.eRTCancel Then Throw New InvalidOperationException(DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
 
         eError = 0
-        Dim oColObjects2() As FilerObject = UI.SelectObjects(eFilterType.kPlateBase, eError)
+        Dim oPlateObjects() As FilerObject = UI.SelectObjects(eFilterType.kPlateBase, eError)
         If eError = eUIErrorCodes.eCancel OrElse eError = eUIErrorCodes.eRTCancel Then Throw New InvalidOperationException(DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readGUI_PRP(190060))
 
         ' Only the first object of each selection is used, in the order column then base plate.
         ' CreateObjects relies on this order when it reads the inputs back.
-        Dim oColFilerObjs = {oColObject(0), oColObjects2(0)}
+        Dim oColFilerObjs = {oColObject(0), oPlateObjects(0)}
         If oColFilerObjs.Count = 2 Then
             ' The column name and plate thickness are the keys loadDefaultValues matches on. They
             ' must be set before the call at the end of Query.
@@ -257,9 +257,9 @@ Public Class HDBoltCageJFlat
         'Tie Bar Settings
         Dim TieBarPageId As Integer = Builder.BuildRulePage(190333, -1, 190014)
         ' The tie bar profile combo lists only the shapes Common allows for this grade list.
-        Dim allowedGrades As New List(Of String) From {"D"}
+        Dim allowedShapes As New List(Of String) From {"D"}
         Builder.AddSelectorCustom(TieBarPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190363), "TieBarType", "RULE_HDBoltCage_TieBarTypes")
-        Builder.AddSelector(TieBarPageId, IRuleUIBuilder.eSelectorType.selectorProfile, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190364), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", allowedGrades))
+        Builder.AddSelector(TieBarPageId, IRuleUIBuilder.eSelectorType.selectorProfile, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190364), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", allowedShapes))
         ' Tie bar centres are free text, parsed by Strings.GetSpacings into successive downward
         ' steps.
         Builder.AddTextBox(TieBarPageId, DotNetRoots.DatabaseAccess.AstCrtlDb.Instance.readUPS_PRP(190365), "TieBarCenters", GetType(String))
@@ -281,9 +281,9 @@ Public Class HDBoltCageJFlat
         Dim CurrentJoint As IJoint = TryCast(DatabaseManager.Open(JointId), IJoint)
         ' InputObjects must hold the column first and the base plate second, as set in Query.
         Dim InputObjects As IEnumerable(Of FilerObject) = CurrentJoint.InputObjects
-        Dim plateCounter As Integer = 0
-        Dim boltCounter As Integer = 0
-        Dim objectCount As Integer = 0
+        Dim nutCounter As Integer = 0
+        Dim weldCounter As Integer = 0
+        Dim refPlateCounter As Integer = 0
         Dim createdObjectsInfo As New List(Of CreatedObjectInformation)
 
         Try
@@ -316,10 +316,10 @@ Public Class HDBoltCageJFlat
                     m_sBoltProfile = BoltRow.Item("BoltProfile").ToString
                     Dim mMaterial As String = BoltRow.Item("BoltMaterial").ToString
                     ' H1 of the bolt profile drives the hole size and the tie bar offsets.
-                    Dim dHexWidth As Double = ProfilesManager.GetProfileType(New ProfileName(m_sBoltProfile)).GetDSTVValues.H1
+                    Dim dBoltDiameter As Double = ProfilesManager.GetProfileType(New ProfileName(m_sBoltProfile)).GetDSTVValues.H1
                     Dim mHDBranchBeam As StraightBeam = TryCast(Item1, StraightBeam)
                     Dim mHDBasePlate As Plate = TryCast(Item2, Plate)
-                    Dim mfaceEW As Integer = Nothing
+                    Dim hitPointCount As Integer = Nothing
 
                     ' These are refreshed from the current inputs so Save stores what the cage was
                     ' built against.
@@ -330,7 +330,7 @@ Public Class HDBoltCageJFlat
                     Dim HoleData As Common.HoleData
                     ' Hole diameter is H1 plus the row's clearance. For example, H1 20 plus
                     ' HoleClear 6 gives 26 mm holes.
-                    HoleData.Diameter = dHexWidth + Convert.ToDouble(BoltRow("HoleClear"))
+                    HoleData.Diameter = dBoltDiameter + Convert.ToDouble(BoltRow("HoleClear"))
                     ' A single 1 x 1 arranger is used. The actual hole positions come from
                     ' DrillPoints, set per reference plate.
                     HoleData.HoleArranger = New RectangularArranger(New Matrix2d, 0, 0, 1, 1)
@@ -339,7 +339,7 @@ Public Class HDBoltCageJFlat
                     ' The column axis, from its start toward its end, is intersected with the base
                     ' plate body. If it misses, nothing is built and only an empty list is
                     ' registered.
-                    If RefIntersect.IntersectWith(mHDBranchBeam.GetPointAtStart(), Geometry.GetVectorBetweenPoints(mHDBranchBeam.GetPointAtStart(), mHDBranchBeam.GetPointAtEnd()), mfaceEW) Then
+                    If RefIntersect.IntersectWith(mHDBranchBeam.GetPointAtStart(), Geometry.GetVectorBetweenPoints(mHDBranchBeam.GetPointAtStart(), mHDBranchBeam.GetPointAtEnd()), hitPointCount) Then
                         ' The lowest intersection point becomes the cage insert origin.
                         Dim insertOrigin As Point3d = RefIntersect.GetLowestZPoint()
 
@@ -347,12 +347,12 @@ Public Class HDBoltCageJFlat
                                                           m_iProjectOrigin,
                                                           insertOrigin)
 
-                        Dim EndPoint As Beam.eEnd = Beam.eEnd.kBoth
+                        Dim closestEnd As Beam.eEnd = Beam.eEnd.kBoth
                         ' Only kStart and kEnd pick a coordinate system. Any other result leaves
                         ' MatrixToSetInsert as Nothing.
-                        Geometry.GetCloesetEndPoint(mHDBranchBeam, insertOrigin, EndPoint)
+                        Geometry.GetCloesetEndPoint(mHDBranchBeam, insertOrigin, closestEnd)
                         Dim MatrixToSetInsert As Matrix3d = Nothing
-                        Select Case EndPoint
+                        Select Case closestEnd
                             Case Beam.eEnd.kStart
                                 MatrixToSetInsert = mHDBranchBeam.PhysCSStart
                             Case Beam.eEnd.kEnd
@@ -399,7 +399,7 @@ Public Class HDBoltCageJFlat
                         ' This stays true only when no tie bars and no reference plates are made.
                         ' In that case each bolt group gets its own weld instead of one combined
                         ' weld.
-                        Dim m_bCheckForWeld As Boolean = True
+                        Dim bWeldPerBoltGroup As Boolean = True
                         ' If the cage is not created, fixtures, tie bars and plates are skipped.
                         ' The weld step below still runs with what the list holds.
                         If CageInstance.Create(hdCageCreatedObjects) Then
@@ -419,7 +419,7 @@ Public Class HDBoltCageJFlat
                                 If m_iPlateFixtureAbove > 0 Then
                                     Dim EndBoltNutsAndWashers As New List(Of FilerObject)
                                     Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, _HDCageBoltGroup.GetUpperPoints(),
-                                                            CageInstance.InsertMatrix, AttachmentFixtureTable, NutsTable, WashersTable, createdObjectsInfo, plateCounter, EndBoltNutsAndWashers)
+                                                            CageInstance.InsertMatrix, AttachmentFixtureTable, NutsTable, WashersTable, createdObjectsInfo, nutCounter, EndBoltNutsAndWashers)
                                     If EndBoltNutsAndWashers.Count > 0 Then
                                         ToolsArray.AddRange(EndBoltNutsAndWashers)
                                         _HDCageBoltGroup.AddParts = EndBoltNutsAndWashers
@@ -428,7 +428,7 @@ Public Class HDBoltCageJFlat
                                 If m_iPlateFixtureBelow > 0 Then
                                     Dim EndBoltNutsAndWashers As New List(Of FilerObject)
                                     Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, _HDCageBoltGroup.GetLowerPoints(),
-                                                            CageInstance.InsertMatrix, AttachmentFixtureTable, NutsTable, WashersTable, createdObjectsInfo, plateCounter, EndBoltNutsAndWashers)
+                                                            CageInstance.InsertMatrix, AttachmentFixtureTable, NutsTable, WashersTable, createdObjectsInfo, nutCounter, EndBoltNutsAndWashers)
                                     If EndBoltNutsAndWashers.Count > 0 Then
                                         ToolsArray.AddRange(EndBoltNutsAndWashers)
                                         _HDCageBoltGroup.AddParts = EndBoltNutsAndWashers
@@ -448,8 +448,8 @@ Public Class HDBoltCageJFlat
                                     ' bars are placed at -100 and then -300.
                                     tieZPosition -= _TieSpacing
 
-                                    Dim UOPZTieBar As Point3d = Nothing
-                                    Dim TieBarPtsList As List(Of Point3d) = CageInstance.GetPointsAtOffset(tieZPosition, UOPZTieBar)
+                                    Dim tieBarCentre As Point3d = Nothing
+                                    Dim TieBarPtsList As List(Of Point3d) = CageInstance.GetPointsAtOffset(tieZPosition, tieBarCentre)
                                     ' The cage counts as multi only when both NX and NY exceed 1.
                                     Dim isCageMulti As Boolean = If(m_iCentersNX = 1 Or m_iCentersNY = 1, False, True)
 
@@ -461,24 +461,24 @@ Public Class HDBoltCageJFlat
                                                 ' diameter puts the bar beside the bolt. With H1 20
                                                 ' and a 10 bar, the offset is ±15.
                                                 TieBarsInCSPoints = Common.CreateTieBars(m_sTieBarProfile, SortedTieBarPtsList,
-                                                                                         dHexWidth / 2 + tieBarOD / 2, -(dHexWidth / 2 + tieBarOD / 2), isCageMulti,
-                                                                                         True, dHexWidth / 2, createdObjectsInfo, tieCounter)
+                                                                                         dBoltDiameter / 2 + tieBarOD / 2, -(dBoltDiameter / 2 + tieBarOD / 2), isCageMulti,
+                                                                                         True, dBoltDiameter / 2, createdObjectsInfo, tieCounter)
                                                 ToolsArray.AddRange(TieBarsInCSPoints)
                                                 ' Any tie bar type switches the welds to one
                                                 ' combined weld over all parts.
-                                                m_bCheckForWeld = False
+                                                bWeldPerBoltGroup = False
                                             Case 2
                                                 TieBarsInCSPoints = Common.CreateTieBars(m_sTieBarProfile, SortedTieBarPtsList,
-                                                                                         dHexWidth / 2 + tieBarOD / 2, -(dHexWidth / 2 + tieBarOD / 2), isCageMulti,
+                                                                                         dBoltDiameter / 2 + tieBarOD / 2, -(dBoltDiameter / 2 + tieBarOD / 2), isCageMulti,
                                                                                          True, 0, createdObjectsInfo, tieCounter)
                                                 ToolsArray.AddRange(TieBarsInCSPoints)
-                                                m_bCheckForWeld = False
+                                                bWeldPerBoltGroup = False
                                             Case 3
                                                 TieBarsInCSPoints = Common.CreateTieBars(m_sTieBarProfile, SortedTieBarPtsList,
-                                                                                         dHexWidth / 2 + tieBarOD / 2, -(dHexWidth / 2 + tieBarOD / 2), isCageMulti,
+                                                                                         dBoltDiameter / 2 + tieBarOD / 2, -(dBoltDiameter / 2 + tieBarOD / 2), isCageMulti,
                                                                                          False, 0, createdObjectsInfo, tieCounter)
                                                 ToolsArray.AddRange(TieBarsInCSPoints)
-                                                m_bCheckForWeld = False
+                                                bWeldPerBoltGroup = False
                                             Case 0
                                                 '------Do Not Create TieBar------------
                                         End Select
@@ -490,9 +490,9 @@ Public Class HDBoltCageJFlat
                                             For Each _MidTieBarPoints As List(Of Point3d) In SortedMiddleTieBarPtsList
                                                 Select Case m_iTieBarType
                                                     Case 1, 3
-                                                        TieBarsInMiddlePoints.AddRange(Common.CreateTieBars(m_sTieBarProfile, _MidTieBarPoints, dHexWidth / 2 + tieBarOD / 2, -(dHexWidth / 2 + tieBarOD / 2), False, True, 0, createdObjectsInfo, tieCounter))
+                                                        TieBarsInMiddlePoints.AddRange(Common.CreateTieBars(m_sTieBarProfile, _MidTieBarPoints, dBoltDiameter / 2 + tieBarOD / 2, -(dBoltDiameter / 2 + tieBarOD / 2), False, True, 0, createdObjectsInfo, tieCounter))
                                                     Case 2
-                                                        TieBarsInMiddlePoints.AddRange(Common.CreateTieBars(m_sTieBarProfile, _MidTieBarPoints, dHexWidth / 2 + tieBarOD / 2, -(dHexWidth / 2 + tieBarOD / 2), False, True, 0, createdObjectsInfo, tieCounter))
+                                                        TieBarsInMiddlePoints.AddRange(Common.CreateTieBars(m_sTieBarProfile, _MidTieBarPoints, dBoltDiameter / 2 + tieBarOD / 2, -(dBoltDiameter / 2 + tieBarOD / 2), False, True, 0, createdObjectsInfo, tieCounter))
                                                 End Select
                                             Next
 
@@ -514,7 +514,7 @@ Public Class HDBoltCageJFlat
                             ' PlateType -1 skips reference plates and their fixtures entirely.
                             If Not refPlateType = LowPlateType.LowerPlateNone Then
 
-                                m_bCheckForWeld = False
+                                bWeldPerBoltGroup = False
 
                                 ' Plate sizes are token expressions evaluated against the bolt
                                 ' profile. For types 0 and 2 they are added to the cage size, so a
@@ -527,12 +527,12 @@ Public Class HDBoltCageJFlat
                                 For Each _RefPlateSpacing As Double In RefPlateFixtureSpacings
                                     tieZPosition -= _RefPlateSpacing
 
-                                    Dim UOPZRefPlate As Point3d = Nothing
-                                    Dim RefPlatePointsList As List(Of Point3d) = CageInstance.GetPointsAtOffset(tieZPosition, UOPZRefPlate)
-                                    ' ZPlate and TopZPlate stay 0 unless a plate type sets them.
+                                    Dim refPlateCentre As Point3d = Nothing
+                                    Dim RefPlatePointsList As List(Of Point3d) = CageInstance.GetPointsAtOffset(tieZPosition, refPlateCentre)
+                                    ' ZAbovePlate and ZBelowPlate stay 0 unless a plate type sets them.
                                     ' With 0, fixtures sit at the bolt points themselves.
-                                    Dim ZPlate As Double = Nothing
-                                    Dim TopZPlate As Double = Nothing
+                                    Dim ZAbovePlate As Double = Nothing
+                                    Dim ZBelowPlate As Double = Nothing
                                     If RefPlatePointsList.Count > 0 Then
                                         Dim SortedRefPlatePtsList As List(Of Point3d) = Geometry.GetPointsSortedForPerimeter(RefPlatePointsList)
 
@@ -540,11 +540,11 @@ Public Class HDBoltCageJFlat
                                             Case 0
                                                 HoleData.DrillPoints = SortedRefPlatePtsList
                                                 Create.CreateRefPlateAtPoint(createdObjectsInfo, XCage + XRefPLate, YCage + YRefPLate, Convert.ToDouble(RefPlateRow("Thickness")),
-                                                                             UOPZRefPlate, Geometry.GetMatrixComponent(CageInstance.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector),
+                                                                             refPlateCentre, Geometry.GetMatrixComponent(CageInstance.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector),
                                                                              Geometry.GetMatrixComponent(CageInstance.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector),
-                                                                             0.0, 0.0, HoleData, ToolsArray, objectCount, Enums.eCageShape.CageRectangular)
+                                                                             0.0, 0.0, HoleData, ToolsArray, refPlateCounter, Enums.eCageShape.CageRectangular)
 
-                                                ZPlate = Convert.ToDouble(RefPlateRow("Thickness"))
+                                                ZAbovePlate = Convert.ToDouble(RefPlateRow("Thickness"))
 
                                             Case 1
                                                 ' One list per position within a group, NY lists in
@@ -562,7 +562,7 @@ Public Class HDBoltCageJFlat
                                                     Create.CreateRefPlateBetweenPoints(createdObjectsInfo, Convert.ToDouble(RefPlateRow("Thickness")),
                                                                                   Geometry.GetMatrixComponent(CageInstance.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector),
                                                                                   XRefPLate, YRefPLate,
-                                                                                  1, HoleData, ToolsArray, objectCount)
+                                                                                  1, HoleData, ToolsArray, refPlateCounter)
 
                                                     ' This builds the transpose: list i collects the
                                                     ' i-th point of every group. For NX 2 and NY 3, the
@@ -578,21 +578,21 @@ Public Class HDBoltCageJFlat
                                                     Create.CreateRefPlateBetweenPoints(createdObjectsInfo, Convert.ToDouble(RefPlateRow("Thickness")),
                                                                                        Geometry.GetMatrixComponent(CageInstance.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector),
                                                                                        XRefPLate, YRefPLate,
-                                                                                       0, HoleData, ToolsArray, objectCount)
+                                                                                       0, HoleData, ToolsArray, refPlateCounter)
                                                 Next
 
-                                                ZPlate = Convert.ToDouble(RefPlateRow("Thickness"))
+                                                ZAbovePlate = Convert.ToDouble(RefPlateRow("Thickness"))
                                                 ' Only this type offsets the lower fixtures, by one
                                                 ' plate thickness.
-                                                TopZPlate = Convert.ToDouble(RefPlateRow("Thickness"))
+                                                ZBelowPlate = Convert.ToDouble(RefPlateRow("Thickness"))
                                             Case 2
                                                 HoleData.DrillPoints = SortedRefPlatePtsList
                                                 Create.CreateRefPlateAtPoint(createdObjectsInfo, XCage + XRefPLate, YCage + YRefPLate, Convert.ToDouble(RefPlateRow("Thickness")),
-                                                                            UOPZRefPlate, Geometry.GetMatrixComponent(CageInstance.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector),
+                                                                            refPlateCentre, Geometry.GetMatrixComponent(CageInstance.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector),
                                                                             Geometry.GetMatrixComponent(CageInstance.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector),
-                                                                            XRefPLate * 2, YRefPLate * 2, HoleData, ToolsArray, objectCount, Enums.eCageShape.CageRectangular)
+                                                                            XRefPLate * 2, YRefPLate * 2, HoleData, ToolsArray, refPlateCounter, Enums.eCageShape.CageRectangular)
 
-                                                ZPlate = Convert.ToDouble(RefPlateRow("Thickness"))
+                                                ZAbovePlate = Convert.ToDouble(RefPlateRow("Thickness"))
 
                                             Case 3
                                                 'Donot create Reference Plate
@@ -602,23 +602,23 @@ Public Class HDBoltCageJFlat
                                         If m_iLowPlateFixtureAbove > 0 Then
 
                                             ' Upper fixtures are shifted along the insert Z axis
-                                            ' by ZPlate to sit on the plate.
+                                            ' by ZAbovePlate to sit on the plate.
                                             Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above,
                                                                     Geometry.GetPointsAdjustedByVector(RefPlatePointsList,
                                                                                                        Geometry.GetMatrixComponent(CageInstance.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector),
-                                                                                                       ZPlate),
+                                                                                                       ZAbovePlate),
                                                                                               CageInstance.InsertMatrix, AttachmentFixtureTable, NutsTable, WashersTable,
-                                                                                              createdObjectsInfo, plateCounter, ToolsArray)
+                                                                                              createdObjectsInfo, nutCounter, ToolsArray)
                                         End If
 
                                         'Put Lower Refplate Fixtures at Refplate location
                                         If m_iLowPlateFixtureBelow > 0 Then
                                             ' Lower fixtures are shifted against the insert Z axis
-                                            ' by TopZPlate.
+                                            ' by ZBelowPlate.
                                             Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below,
-                                                                    Geometry.GetPointsAdjustedByVector(RefPlatePointsList, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(CageInstance.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), TopZPlate),
+                                                                    Geometry.GetPointsAdjustedByVector(RefPlatePointsList, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(CageInstance.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), ZBelowPlate),
                                                                                               CageInstance.InsertMatrix, AttachmentFixtureTable, NutsTable, WashersTable,
-                                                                                              createdObjectsInfo, plateCounter, ToolsArray)
+                                                                                              createdObjectsInfo, nutCounter, ToolsArray)
 
                                         End If
                                     End If
@@ -633,15 +633,15 @@ Public Class HDBoltCageJFlat
                             ' placed at the cage origin.
                             ToolsArray.Add(mHDBasePlate)
                             Create.CreateWeldAt(createdObjectsInfo, 9, 6, ToolsArray.ToArray, CageInstance.HDCageOrigin,
-                                                      Vector3d.kXAxis, Vector3d.kYAxis, boltCounter)
+                                                      Vector3d.kXAxis, Vector3d.kYAxis, weldCounter)
                         Else
-                            If m_bCheckForWeld Then
-                                If m_bCheckForWeld = RuleSuccess Then
+                            If bWeldPerBoltGroup Then
+                                If bWeldPerBoltGroup = RuleSuccess Then
                                     ' One weld per bolt group, at that group's own weld point.
                                     For Each _hdBoltGroup As BoltGroup In CageInstance.p_CreatedBolts
                                         Create.CreateWeldAt(createdObjectsInfo, 22,
                                         3, _hdBoltGroup.GetBoltGroupObjects.ToArray, _hdBoltGroup.WeldPoint, Vector3d.kXAxis,
-                                        Vector3d.kYAxis, boltCounter)
+                                        Vector3d.kYAxis, weldCounter)
                                     Next
                                 End If
                             Else
@@ -649,7 +649,7 @@ Public Class HDBoltCageJFlat
                                 ' collected part at the cage origin.
                                 Create.CreateWeldAt(createdObjectsInfo, 22,
                                                     3, ToolsArray.ToArray, CageInstance.HDCageOrigin, Vector3d.kXAxis,
-                                                    Vector3d.kYAxis, boltCounter)
+                                                    Vector3d.kYAxis, weldCounter)
                             End If
 
                         End If

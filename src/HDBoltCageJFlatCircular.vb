@@ -174,12 +174,12 @@ Public Class HDBoltCageJFlatCircular
     End Sub
 
     ''' <summary>
-    ''' oldJointName is True for data saved before version 1.
+    ''' bOldVersion is True for data saved before version 1.
     ''' </summary>
     Public Sub Load(Filer As ConstructionTypes.IFiler) Implements ConstructionTypes.IRule.Load
         ' Issue 145406 -- This is a hack
         Common.JOINTNAME = "HDBoltCageJFlatCircular"
-        Dim oldJointName As Boolean = (Filer.ReadVersion() < 1)
+        Dim bOldVersion As Boolean = (Filer.ReadVersion() < 1)
 
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
         m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))
@@ -187,7 +187,7 @@ Public Class HDBoltCageJFlatCircular
         m_iBoltConfig = Convert.ToInt32(Filer.ReadItem("BoltConfig"))
         m_iProjectOrigin = Convert.ToInt32(Filer.ReadItem("ProjectionOrigin"))
         m_iBoltShapeType = Convert.ToInt32(Filer.ReadItem("BoltShapeType"))
-        ' This class builds only circular cages, so any stored shape is forced to circular.
+        ' This class builds only circular flat-J cages, so any stored shape is forced to J_FlatType.
         If m_iBoltShapeType <> Enums.eHDCreateType.J_FlatType Then
             m_iBoltShapeType = Enums.eHDCreateType.J_FlatType
         End If
@@ -233,7 +233,7 @@ Public Class HDBoltCageJFlatCircular
         m_sLowPlateFixCenters = DirectCast(Filer.ReadItem("LowPlateCenters"), String)
         ' Applies only to data saved before version 1. Both values are read first and
         ' then overwritten.
-        If oldJointName Then 'This line fixes a null reference if the washer plate or the tie bar case has a blank value
+        If bOldVersion Then 'This line fixes a null reference if the washer plate or the tie bar case has a blank value
             m_iBarCase = Enums.eBarCasings.BarCasingNone
             m_iWasherPlates = Enums.eWasherPlates.WasherPlateNone
         End If
@@ -269,10 +269,10 @@ Public Class HDBoltCageJFlatCircular
         Builder.AddSelectorCustom(rulePage3, AstCrtlDb.Instance.readUPS_PRP(190531), "PlateFixBelow", "RULE_HDBoltCage_PlateFixture")
 
         Dim rulePage4 = Builder.BuildRulePage(190503, -1, 190014)
-        Dim LHeadshape As New List(Of String)
-        LHeadshape.Add("D")
+        Dim lAllowedShapes As New List(Of String)
+        lAllowedShapes.Add("D")
         Builder.AddSelectorCustom(rulePage4, AstCrtlDb.Instance.readUPS_PRP(190532), "TieBarType", "RULE_HDBoltCage_TieBarTypesCirc")
-        Builder.AddSelector(rulePage4, IRuleUIBuilder.eSelectorType.selectorProfile, AstCrtlDb.Instance.readUPS_PRP(190533), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", LHeadshape))
+        Builder.AddSelector(rulePage4, IRuleUIBuilder.eSelectorType.selectorProfile, AstCrtlDb.Instance.readUPS_PRP(190533), "TieBarProfile", Common.GetJointsGUIAllowedShapeRestriction("HDBoltCage", "TieBarProfile", lAllowedShapes))
         Builder.AddTextBox(rulePage4, AstCrtlDb.Instance.readUPS_PRP(190534), "TieBarCenters", GetType(String))
 
         Dim rulePage5 = Builder.BuildRulePage(190504, -1, 190015)
@@ -288,9 +288,9 @@ Public Class HDBoltCageJFlatCircular
         Dim oJoint As IJoint = TryCast(Autodesk.AdvanceSteel.CADAccess.DatabaseManager.Open(JointId), ConstructionTypes.IJoint)
         Dim InputObjects As IEnumerable(Of CADAccess.FilerObject) = oJoint.InputObjects
 
-        Dim nPos As Integer = 0
         Dim nNutPos As Integer = 0
         Dim nWeldPos As Integer = 0
+        Dim nPlatePos As Integer = 0
         ' Collects every created object for SetCreatedObjects at the end.
         Dim nCreated As New List(Of CreatedObjectInformation)
 
@@ -335,7 +335,7 @@ Public Class HDBoltCageJFlatCircular
                     Dim oBeam As Modelling.StraightBeam = TryCast(oFrame, Modelling.StraightBeam)
                     Dim oPlateBase As Modelling.Plate = TryCast(oPlate, Modelling.Plate)
 
-                    Dim nFace As Integer = 0
+                    Dim nHitCount As Integer = 0
 
                     m_sColumnName = oBeam.ProfName.ToString()
                     m_dBasePlateThickness = oPlateBase.Thickness
@@ -351,7 +351,7 @@ Public Class HDBoltCageJFlatCircular
                     ' lowest Z hit point becomes the cage origin. With no hit, nothing is built.
                     Dim oIntersectionRay As New IntersectionRay(oPlateBase, eBodyContext.kNormal, 500, 500)
                     If oIntersectionRay.IntersectWith(oBeam.GetPointAtStart,
-                                                      Geometry.GetVectorBetweenPoints(oBeam.GetPointAtStart, oBeam.GetPointAtEnd), nFace) Then
+                                                      Geometry.GetVectorBetweenPoints(oBeam.GetPointAtStart, oBeam.GetPointAtEnd), nHitCount) Then
                         Dim lowerPoint As Point3d = oIntersectionRay.GetLowestZPoint
 
                         Dim oHDCreator = New HDCreator(CType(m_iBoltShapeType, Enums.eHDCreateType), CType(m_iProjectOrigin, Enums.eHDProjectionType), lowerPoint)
@@ -433,7 +433,7 @@ Public Class HDBoltCageJFlatCircular
                                 If m_iPlateFixtureAbove > 0 Then
                                     Dim oNutsCreated As New List(Of CADAccess.FilerObject)
                                     Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureAbove, eHDCageSide.Above, bg.GetUpperPoints, oHDCreator.InsertMatrix,
-                                                            oFixTable, oNutTable, oWasherTable, nCreated, nPos, oNutsCreated)
+                                                            oFixTable, oNutTable, oWasherTable, nCreated, nNutPos, oNutsCreated)
                                     If oNutsCreated.Count > 0 Then
                                         oCreationParts.AddRange(oNutsCreated)
                                         bg.AddParts = oNutsCreated
@@ -442,7 +442,7 @@ Public Class HDBoltCageJFlatCircular
                                 If m_iPlateFixtureBelow > 0 Then
                                     Dim oNutsCreated As New List(Of CADAccess.FilerObject)
                                     Create.CreateNutsWasher(m_sBoltProfile, m_iPlateFixtureBelow, eHDCageSide.Below, bg.GetLowerPoints, oHDCreator.InsertMatrix,
-                                                            oFixTable, oNutTable, oWasherTable, nCreated, nPos, oNutsCreated)
+                                                            oFixTable, oNutTable, oWasherTable, nCreated, nNutPos, oNutsCreated)
                                     If oNutsCreated.Count > 0 Then
                                         oCreationParts.AddRange(oNutsCreated)
                                         bg.AddParts = oNutsCreated
@@ -526,7 +526,7 @@ Public Class HDBoltCageJFlatCircular
                                                 ' Plate size is the cage size plus the row margin,
                                                 ' e.g. 400 + 100 gives 500 in each direction.
                                                 Create.CreateRefPlateAtPoint(nCreated, dCageSizeX + dSizeX, dCageSizeY + dSizeY, Convert.ToDouble(oLowPlateTable("Thickness")), oRefPnt, Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector),
-                                                                             Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), 0, 0, oHoleData, oCreationParts, nWeldPos, Enums.eCageShape.CageCircular)
+                                                                             Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), 0, 0, oHoleData, oCreationParts, nPlatePos, Enums.eCageShape.CageCircular)
                                                 ' Nuts above the lower plate start one plate
                                                 ' thickness up.
                                                 dHAbovePlate = Convert.ToDouble(oLowPlateTable("Thickness"))
@@ -546,7 +546,7 @@ Public Class HDBoltCageJFlatCircular
                                                 For n As Integer = 0 To points.Count - 1 Step m_iCentersNY
                                                     oHoleData.DrillPoints = points.GetRange(n, Math.Min(m_iCentersNY, points.Count - n))
                                                     Create.CreateRefPlateBetweenPoints(nCreated, Convert.ToDouble(oLowPlateTable("Thickness")), Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector),
-                                                                                       dSizeX, dSizeY, 1, oHoleData, oCreationParts, nWeldPos)
+                                                                                       dSizeX, dSizeY, 1, oHoleData, oCreationParts, nPlatePos)
                                                     For rowCount As Integer = 0 To oHoleData.DrillPoints.Count - 1
                                                         nCountRowList(rowCount).Add(oHoleData.DrillPoints(rowCount))
                                                     Next
@@ -556,7 +556,7 @@ Public Class HDBoltCageJFlatCircular
                                                     oHoleData.DrillPoints = nCountRowList(y)
                                                     If oHoleData.DrillPoints.Count > 1 Then
                                                         Create.CreateRefPlateBetweenPoints(nCreated, Convert.ToDouble(oLowPlateTable("Thickness")), Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector),
-                                                                                           dSizeX, dSizeY, 0, oHoleData, oCreationParts, nWeldPos)
+                                                                                           dSizeX, dSizeY, 0, oHoleData, oCreationParts, nPlatePos)
                                                     End If
                                                 Next
                                                 ' Tower plates offset nuts both above and below by
@@ -568,7 +568,7 @@ Public Class HDBoltCageJFlatCircular
                                                 ' Same as a single plate, but the margins are also
                                                 ' passed doubled as extra sizes.
                                                 Create.CreateRefPlateAtPoint(nCreated, dCageSizeX + dSizeX, dCageSizeY + dSizeY, Convert.ToDouble(oLowPlateTable("Thickness")), oRefPnt, Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector),
-                                                                             Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), dSizeX * 2, dSizeY * 2, oHoleData, oCreationParts, nWeldPos, Enums.eCageShape.CageCircular)
+                                                                             Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), dSizeX * 2, dSizeY * 2, oHoleData, oCreationParts, nPlatePos, Enums.eCageShape.CageCircular)
                                                 dHAbovePlate = Convert.ToDouble(oLowPlateTable("Thickness"))
                                             Case Enums.LowPlateType.NoPlate
                                         End Select
@@ -580,13 +580,13 @@ Public Class HDBoltCageJFlatCircular
                                         If m_iLowPlateFixtureAbove > 0 Then
                                             Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(points,
                                                                                                Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector),
-                                                                                               dHAbovePlate), oHDCreator.InsertMatrix, oFixTable, oNutTable, oWasherTable, nCreated, nPos, oCreationParts)
+                                                                                               dHAbovePlate), oHDCreator.InsertMatrix, oFixTable, oNutTable, oWasherTable, nCreated, nNutPos, oCreationParts)
                                         End If
                                         If m_iLowPlateFixtureBelow > 0 Then
 
                                             Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(points,
                                                                                                    Geometry.GetVectorInverse(Geometry.GetMatrixComponent(oHDCreator.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False),
-                                                                                                   dHBelowPlate), oHDCreator.InsertMatrix, oFixTable, oNutTable, oWasherTable, nCreated, nPos, oCreationParts)
+                                                                                                   dHBelowPlate), oHDCreator.InsertMatrix, oFixTable, oNutTable, oWasherTable, nCreated, nNutPos, oCreationParts)
 
                                         End If
 
@@ -604,7 +604,7 @@ Public Class HDBoltCageJFlatCircular
                             ' The base plate is added to the parts first, so this one flat-on-flat
                             ' weld at the cage origin joins the plate to everything created.
                             Create.CreateWeldAt(nCreated, Enums.eWeldType.weldTypeFilletBevel, 6.0,
-                                                                  oCreationParts.ToArray, oHDCreator.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, nNutPos)
+                                                                  oCreationParts.ToArray, oHDCreator.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, nWeldPos)
 
                         ElseIf bNoTies Then
 
@@ -614,14 +614,14 @@ Public Class HDBoltCageJFlatCircular
                             If bNoTies = bDebug Then
                                 For Each bg As BoltGroup In oHDCreator.p_CreatedBolts
                                     Create.CreateWeldAt(nCreated, Enums.eWeldType.weldTypeSlotSquare, 3.0,
-                                                                  bg.GetBoltGroupObjects.ToArray, bg.WeldPoint, Vector3d.kXAxis, Vector3d.kYAxis, nNutPos)
+                                                                  bg.GetBoltGroupObjects.ToArray, bg.WeldPoint, Vector3d.kXAxis, Vector3d.kYAxis, nWeldPos)
                                 Next
                             End If
                         Else
                             ' With tie bars present, one tack weld at the cage origin joins all
                             ' created parts together.
                             Create.CreateWeldAt(nCreated, Enums.eWeldType.weldTypeSlotSquare, 3.0,
-                                                                  oCreationParts.ToArray, oHDCreator.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, nNutPos)
+                                                                  oCreationParts.ToArray, oHDCreator.HDCageOrigin, Vector3d.kXAxis, Vector3d.kYAxis, nWeldPos)
                         End If
                     End If
                 End If

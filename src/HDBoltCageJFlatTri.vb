@@ -80,13 +80,13 @@ Public Class HDBoltCageJFlatTri
             Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
 
-        Dim pamplPlates() As FilerObject = UI.SelectObjects(30287, err)
+        Dim pplates() As FilerObject = UI.SelectObjects(30287, err)
         If (err = eUIErrorCodes.eCancel Or err = eUIErrorCodes.eRTCancel) Then
             Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(190060))
         End If
         ' Only the first object of each selection is used. The column goes first and the base
         ' plate second, and CreateObjects reads them back in that order.
-        Dim mySelectedObjs As IEnumerable(Of FilerObject) = New FilerObject() {pcols(0), pamplPlates(0)}
+        Dim mySelectedObjs As IEnumerable(Of FilerObject) = New FilerObject() {pcols(0), pplates(0)}
 
         If mySelectedObjs.Count = 2 Then
             ' get beam name
@@ -94,7 +94,7 @@ Public Class HDBoltCageJFlatTri
             m_sColumnName = myColumnBeam.ProfName.ToString()
 
             ' plate thickness
-            Dim myBaseplate As Modelling.PlateBase = TryCast(pamplPlates(0), Modelling.PlateBase)
+            Dim myBaseplate As Modelling.PlateBase = TryCast(pplates(0), Modelling.PlateBase)
             m_dBasePlateThickness = myBaseplate.Thickness
 
             ' set input objects based on users selection
@@ -174,8 +174,8 @@ Public Class HDBoltCageJFlatTri
 
         ' Every key below must exist in the saved data under the same name Save wrote. For data
         ' saved before version 1, the values read below are normalised for this triangular cage
-        ' by the isNewRule block.
-        Dim isNewRule As Boolean = Filer.ReadVersion() < 1
+        ' by the isOldVersion block.
+        Dim isOldVersion As Boolean = Filer.ReadVersion() < 1
         'read all data here' 
         m_sColumnName = Convert.ToString(Filer.ReadItem("ColumnName"))
         m_dBasePlateThickness = Convert.ToDouble(Filer.ReadItem("BaseThick"))
@@ -231,7 +231,7 @@ Public Class HDBoltCageJFlatTri
 
         ' Normalised only for data saved before version 1: no casing and no washer plates, a
         ' 2 x 2 centre count, tie bar type 4 mapped to 3, and bolt arranger -1 mapped to 0.
-        If isNewRule Then
+        If isOldVersion Then
             m_iBarCase = 0
             m_iWasherPlates = 0
             m_iCentersNX = 2
@@ -385,7 +385,7 @@ Public Class HDBoltCageJFlatTri
                     ' row. Any profile loaded or saved with the joint is replaced here before
                     ' use.
                     m_sBoltProfile = CageConfigRow.Item("BoltProfile").ToString
-                    Dim m_sBoltMaterial As String = CageConfigRow.Item("BoltMaterial").ToString
+                    Dim sBoltMaterial As String = CageConfigRow.Item("BoltMaterial").ToString
                     ' Bolt diameter is taken as the DSTV H1 value of the bolt profile. It
                     ' sizes the holes and the tie bar offsets.
                     Dim boltDiameter As Double = ProfilesManager.GetProfileType(New ProfileName(m_sBoltProfile)).GetDSTVValues.H1
@@ -394,8 +394,7 @@ Public Class HDBoltCageJFlatTri
                     Dim columnBeam As Modelling.StraightBeam = TryCast(myColumnBeam, Modelling.StraightBeam)
                     Dim basePlateBeam As Modelling.Plate = TryCast(myBasePlate, Modelling.Plate)
 
-                    ' used to protect the rule from bad operation inputs
-                    Dim returnDoCreate As Integer = 0
+                    Dim hitPointCount As Integer = 0
 
                     'set parameters
                     m_sColumnName = columnBeam.ProfName.ToString
@@ -417,7 +416,7 @@ Public Class HDBoltCageJFlatTri
                     ' Casts a ray from the column start along the column axis against the base
                     ' plate. If it misses, nothing is built, and an empty list is still
                     ' registered with the joint.
-                    If myIntersectionRay.IntersectWith(columnBeam.GetPointAtStart(), Geometry.GetVectorBetweenPoints(columnBeam.GetPointAtStart(), columnBeam.GetPointAtEnd()), returnDoCreate) Then
+                    If myIntersectionRay.IntersectWith(columnBeam.GetPointAtStart(), Geometry.GetVectorBetweenPoints(columnBeam.GetPointAtStart(), columnBeam.GetPointAtEnd()), hitPointCount) Then
                         ' The lowest intersection point is used as the cage insertion origin.
                         Dim insertorigin As Point3d = myIntersectionRay.GetLowestZPoint
 
@@ -451,11 +450,11 @@ Public Class HDBoltCageJFlatTri
                         myBoltCageAdv.LegExtension = m_dProjection2
 
                         ' radius
-                        Dim m_dRadiusType As Integer = Convert.ToInt32(CageConfigRow.Item("RadiusType"))
+                        Dim iRadiusType As Integer = Convert.ToInt32(CageConfigRow.Item("RadiusType"))
                         ' RadiusType 0 uses Radius as a number, and 1 evaluates it as a
                         ' formula against the bolt profile. Any other value leaves Radius
                         ' unset.
-                        Select Case m_dRadiusType
+                        Select Case iRadiusType
                             Case HDCreator.eRadiusType.Constant
                                 myBoltCageAdv.Radius = Convert.ToDouble(CageConfigRow.Item("Radius"))
                             Case HDCreator.eRadiusType.FromFormula
@@ -476,7 +475,7 @@ Public Class HDBoltCageJFlatTri
 
                         'set bolt and cage properties
                         myBoltCageAdv.BarProfile = m_sBoltProfile
-                        myBoltCageAdv.Material = m_sBoltMaterial
+                        myBoltCageAdv.Material = sBoltMaterial
                         ' Any nonzero IgnoreInner value turns inner bolts off.
                         myBoltCageAdv.IgnoreInnerBolts = Convert.ToBoolean(Convert.ToInt16(m_iIgnoreInner))
 
@@ -536,8 +535,8 @@ Public Class HDBoltCageJFlatTri
                                 ' Tie bar levels accumulate downward from the cage origin. For
                                 ' example, spacings 100 and 200 place bars at offsets -100 and
                                 ' -300.
-                                For Each jospacing As Double In tiebarCentersVector
-                                    ZcageDirection -= jospacing
+                                For Each tieBarSpacing As Double In tiebarCentersVector
+                                    ZcageDirection -= tieBarSpacing
                                     Dim insertpoint As Point3d = Nothing
                                     Dim tiebarLocations As List(Of Point3d) = myBoltCageAdv.GetPointsAtOffset(ZcageDirection, insertpoint)
 
@@ -586,16 +585,16 @@ Public Class HDBoltCageJFlatTri
                                 Dim lowplateSizeX As Double = Strings.EvaluateTokenValues(tempBasePlateRow.Item("SizeX").ToString, m_sBoltProfile)
                                 Dim lowplateSizeY As Double = Strings.EvaluateTokenValues(tempBasePlateRow.Item("SizeY").ToString, m_sBoltProfile)
                                 'retrieve boltcage Lengths from custom rule output
-                                Dim trimDistanceX As Double = myBoltCageAdv.GetCageSize(Enums.eCageDirection.CadgeDirection_X)
-                                Dim trimDistanceY As Double = myBoltCageAdv.GetCageSize(Enums.eCageDirection.CadgeDirection_Y)
+                                Dim cageSizeX As Double = myBoltCageAdv.GetCageSize(Enums.eCageDirection.CadgeDirection_X)
+                                Dim cageSizeY As Double = myBoltCageAdv.GetCageSize(Enums.eCageDirection.CadgeDirection_Y)
 
                                 For Each lowPlatespacing As Double In lowplateCentersVector
                                     ZcageDirection -= lowPlatespacing
                                     Dim insertpoint As Point3d = Nothing
                                     Dim locations As List(Of Point3d) = myBoltCageAdv.GetPointsAtOffset(ZcageDirection, insertpoint)
-                                    Dim beambuttDistance As Double = 0.0
-                                    Dim beamLength As Double = 0.0
-                                    Dim createBeamInVector As Boolean = False
+                                    Dim abovePlateOffset As Double = 0.0
+                                    Dim belowPlateOffset As Double = 0.0
+                                    Dim isTriangularPlate As Boolean = False
                                     If locations.Count > 0 Then
                                         Dim locationssorted As List(Of Point3d) = Geometry.GetPointsSortedForPerimeter(locations)
                                         Select Case LowerPlateType
@@ -605,25 +604,25 @@ Public Class HDBoltCageJFlatTri
                                                 ' The rectangular plate is the cage size plus the
                                                 ' configured margin, e.g. a 200 cage with SizeX 100
                                                 ' gives 300.
-                                                Create.CreateRefPlateAtPoint(myCreatedObjects, trimDistanceX + lowplateSizeX, trimDistanceY + lowplateSizeY, Convert.ToDouble(tempBasePlateRow.Item("Thickness")), insertpoint, Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector), Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), 0.0, 0.0, holedata, createdstructuralObjects, NumOfCreatedStructures, Enums.eCageShape.CageRectangular)
-                                                beambuttDistance = Convert.ToDouble(tempBasePlateRow.Item("Thickness"))
+                                                Create.CreateRefPlateAtPoint(myCreatedObjects, cageSizeX + lowplateSizeX, cageSizeY + lowplateSizeY, Convert.ToDouble(tempBasePlateRow.Item("Thickness")), insertpoint, Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector), Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), 0.0, 0.0, holedata, createdstructuralObjects, NumOfCreatedStructures, Enums.eCageShape.CageRectangular)
+                                                abovePlateOffset = Convert.ToDouble(tempBasePlateRow.Item("Thickness"))
 
                                             Case 1
-                                                createBeamInVector = True
+                                                isTriangularPlate = True
                                                 'create triangular plate
                                                 Dim maindirection As Vector3d = Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector)
 
-                                                beambuttDistance = Convert.ToDouble(tempBasePlateRow.Item("Thickness"))
-                                                beamLength = Convert.ToDouble(tempBasePlateRow.Item("Thickness"))
+                                                abovePlateOffset = Convert.ToDouble(tempBasePlateRow.Item("Thickness"))
+                                                belowPlateOffset = Convert.ToDouble(tempBasePlateRow.Item("Thickness"))
                                                 'create triangular plates, by create three plates
                                                 'create 1st edge plates
                                                 holedata.DrillPoints = New List(Of Point3d)({locations(0), locations(1)})
                                                 Create.CreateRefPlateBetweenPoints(myCreatedObjects, Convert.ToDouble(tempBasePlateRow.Item("Thickness")), maindirection, lowplateSizeX, lowplateSizeY, 0, holedata, createdstructuralObjects, NumOfCreatedStructures)
                                                 'create 2nd edge plates
-                                                holedata.DrillPoints = New List(Of Point3d)({Geometry.GetPointInDirection(locations(1), maindirection, beambuttDistance), Geometry.GetPointInDirection(locations(2), maindirection, beambuttDistance)})
+                                                holedata.DrillPoints = New List(Of Point3d)({Geometry.GetPointInDirection(locations(1), maindirection, abovePlateOffset), Geometry.GetPointInDirection(locations(2), maindirection, abovePlateOffset)})
                                                 Create.CreateRefPlateBetweenPoints(myCreatedObjects, Convert.ToDouble(tempBasePlateRow.Item("Thickness")), maindirection, lowplateSizeX, lowplateSizeY, 0, holedata, createdstructuralObjects, NumOfCreatedStructures)
                                                 'create 3rd edge plates
-                                                holedata.DrillPoints = New List(Of Point3d)({Geometry.GetPointInDirection(locations(2), maindirection, -beamLength), Geometry.GetPointInDirection(locations(0), maindirection, -beamLength)})
+                                                holedata.DrillPoints = New List(Of Point3d)({Geometry.GetPointInDirection(locations(2), maindirection, -belowPlateOffset), Geometry.GetPointInDirection(locations(0), maindirection, -belowPlateOffset)})
                                                 Create.CreateRefPlateBetweenPoints(myCreatedObjects, Convert.ToDouble(tempBasePlateRow.Item("Thickness")), maindirection, lowplateSizeX, lowplateSizeY, 0, holedata, createdstructuralObjects, NumOfCreatedStructures)
 
                                             Case 2
@@ -631,8 +630,8 @@ Public Class HDBoltCageJFlatTri
                                                 holedata.DrillPoints = locationssorted
                                                 ' Same sizing as case 0, plus twice the configured
                                                 ' size as the last two plate arguments.
-                                                Create.CreateRefPlateAtPoint(myCreatedObjects, trimDistanceX + lowplateSizeX, trimDistanceY + lowplateSizeY, Convert.ToDouble(tempBasePlateRow.Item("Thickness")), insertpoint, Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector), Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), lowplateSizeX * 2, lowplateSizeY * 2, holedata, createdstructuralObjects, NumOfCreatedStructures, Enums.eCageShape.CageRectangular)
-                                                beambuttDistance = Convert.ToDouble(tempBasePlateRow.Item("Thickness"))
+                                                Create.CreateRefPlateAtPoint(myCreatedObjects, cageSizeX + lowplateSizeX, cageSizeY + lowplateSizeY, Convert.ToDouble(tempBasePlateRow.Item("Thickness")), insertpoint, Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_XVector), Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_YVector), lowplateSizeX * 2, lowplateSizeY * 2, holedata, createdstructuralObjects, NumOfCreatedStructures, Enums.eCageShape.CageRectangular)
+                                                abovePlateOffset = Convert.ToDouble(tempBasePlateRow.Item("Thickness"))
 
                                             Case 3
 
@@ -641,21 +640,21 @@ Public Class HDBoltCageJFlatTri
 
                                         'create plate fixtures for above and below connection plate
                                         If m_iLowPlateFixtureAbove > 0 Then
-                                            If createBeamInVector Then
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVectorTriUp(locations, Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), beambuttDistance), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
+                                            If isTriangularPlate Then
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVectorTriUp(locations, Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), abovePlateOffset), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
                                             Else
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(locations, Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), beambuttDistance), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureAbove, eHDCageSide.Above, Geometry.GetPointsAdjustedByVector(locations, Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), abovePlateOffset), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
                                             End If
                                         End If
 
-                                        ' Lower fixtures are offset by beamLength, which is
+                                        ' Lower fixtures are offset by belowPlateOffset, which is
                                         ' nonzero only for triangular plates. For rectangular
                                         ' plates they sit at the location points.
                                         If m_iLowPlateFixtureBelow > 0 Then
-                                            If createBeamInVector Then
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVectorTriDn(locations, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), beamLength), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
+                                            If isTriangularPlate Then
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVectorTriDn(locations, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), belowPlateOffset), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
                                             Else
-                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(locations, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), beamLength), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
+                                                Create.CreateNutsWasher(m_sBoltProfile, m_iLowPlateFixtureBelow, eHDCageSide.Below, Geometry.GetPointsAdjustedByVector(locations, Geometry.GetVectorInverse(Geometry.GetMatrixComponent(myBoltCageAdv.InsertMatrix, Geometry.norvalin_eMatrixVectors.norvalin_ZVector), False), belowPlateOffset), myBoltCageAdv.InsertMatrix, PlateFixData, NutData, WasherData, myCreatedObjects, NumOfStackedObjects, createdstructuralObjects)
                                             End If
                                         End If
                                     End If
