@@ -1,5 +1,5 @@
-Imports IJ = Autodesk.AdvanceSteel.ConstructionTypes
-Imports INTERNAL = Autodesk.AdvanceSteel.Geometry
+Imports ASConstruction = Autodesk.AdvanceSteel.ConstructionTypes
+Imports ASGeometry = Autodesk.AdvanceSteel.Geometry
 Imports ASM = Autodesk.AutoCAD.Geometry
 Imports ASDB = Autodesk.AdvanceSteel.DotNetRoots.DatabaseAccess.AstorRules
 Imports ACDB = Autodesk.AutoCAD.DatabaseServices
@@ -58,7 +58,7 @@ Public Module Common
         Public Diameter As Double
         Public HoleArranger As Autodesk.AdvanceSteel.Arrangement.Arranger
         Public HoleType As Autodesk.AdvanceSteel.Contours.Hole.eHoleType
-        Public DrillPoints As List(Of INTERNAL.Point3d)
+        Public DrillPoints As List(Of ASGeometry.Point3d)
     End Structure
     ''' <summary>
     ''' Split with ToCharArray breaks on any single '#', '@' or '§', not on the whole marker, so the
@@ -83,13 +83,13 @@ Public Module Common
         NameParts = FullProfileName.Split(seperator.ToCharArray)
         Return NameParts.Last
     End Function
-    Public Function GetAcadPointFromASPoint(passedPoint As INTERNAL.Point3d) As ASM.Point3d
+    Public Function GetAcadPointFromASPoint(passedPoint As ASGeometry.Point3d) As ASM.Point3d
         Dim MyPoint As New ASM.Point3d(passedPoint.x, passedPoint.y, passedPoint.z)
         Return MyPoint
     End Function
 
-    Public Function GetASPointFromAcadPoint(passedPoint As ASM.Point3d) As INTERNAL.Point3d
-        Dim MyPoint As New INTERNAL.Point3d(passedPoint.X, passedPoint.Y, passedPoint.Z)
+    Public Function GetASPointFromAcadPoint(passedPoint As ASM.Point3d) As ASGeometry.Point3d
+        Dim MyPoint As New ASGeometry.Point3d(passedPoint.X, passedPoint.Y, passedPoint.Z)
         Return MyPoint
     End Function
 
@@ -201,11 +201,11 @@ Public Module Common
         If RetList.Count = 0 Then RetList.AddRange(DefaultList)
         Return RetList.ToArray
     End Function
-    Public Function CreateTieBars(TieBarProfile As String, TieBarPoints As List(Of INTERNAL.Point3d),
+    Public Function CreateTieBars(TieBarProfile As String, TieBarPoints As List(Of ASGeometry.Point3d),
                                BendRadius As Double, Offset As Double, DoubleUpFirstPoint As Boolean,
                                CreateAsStriaghts As Boolean, EdgeOffset As Double,
-                               ByRef arrCOI As List(Of IJ.CreatedObjectInformation), ByRef TieCOunt As Integer,
-                               Optional ForceCirclePoly As Boolean = False, Optional CentrePoint As INTERNAL.Point3d = Nothing) As List(Of CAD.FilerObject)
+                               ByRef arrCOI As List(Of ASConstruction.CreatedObjectInformation), ByRef TieCOunt As Integer,
+                               Optional ForceCirclePoly As Boolean = False, Optional CentrePoint As ASGeometry.Point3d = Nothing) As List(Of CAD.FilerObject)
         Dim returnlist As New List(Of CAD.FilerObject)
         Dim CurTie As TieBeamsByCorners = New TieBeamsByCorners(TieBarProfile)
 
@@ -248,18 +248,18 @@ Public Module Common
     ''' <summary>
     ''' Extends Install joint but have same function as in Trim Joint
     ''' </summary>
-    Public Function SelectQueryForBasePlate(ByRef UI As IJ.IUI) As IEnumerable(Of CAD.FilerObject)
+    Public Function SelectQueryForBasePlate(ByRef UI As ASConstruction.IUI) As IEnumerable(Of CAD.FilerObject)
 
         Dim result As IEnumerable(Of CAD.FilerObject) = {}
-        Dim error1 As IJ.eUIErrorCodes = Nothing
+        Dim error1 As ASConstruction.eUIErrorCodes = Nothing
         Dim arrSelectedColumns = UI.SelectObjects(163, error1)
         ' Cancelling either selection throws rather than returning a partial result.
-        If error1 = IJ.eUIErrorCodes.eCancel OrElse error1 = IJ.eUIErrorCodes.eRTCancel Then _
+        If error1 = ASConstruction.eUIErrorCodes.eCancel OrElse error1 = ASConstruction.eUIErrorCodes.eRTCancel Then _
            Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(SteelErections.L.Index("IDS_GUI_Direct_Selection")))
 
-        Dim error2 As IJ.eUIErrorCodes = Nothing
+        Dim error2 As ASConstruction.eUIErrorCodes = Nothing
         Dim arrSelectedBasePlates = UI.SelectObjects(30287, error2)
-        If error2 = IJ.eUIErrorCodes.eCancel OrElse error2 = IJ.eUIErrorCodes.eRTCancel Then _
+        If error2 = ASConstruction.eUIErrorCodes.eCancel OrElse error2 = ASConstruction.eUIErrorCodes.eRTCancel Then _
            Throw New InvalidOperationException(AstCrtlDb.Instance.readGUI_PRP(SteelErections.L.Index("IDS_GUI_Direct_Selection")))
 
         ' The column is at index 0 and the base plate at index 1. An empty selection that was not

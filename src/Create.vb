@@ -27,7 +27,7 @@ Module Create
         Dim arrFiler(1) As FilerObject
         arrFiler(0) = WeldObjectOne
         arrFiler(1) = WeldObjectTwo
-        FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(Weld, CreatedEntityCollection, "Weld", WeldNo, arrFiler)
+        FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(Weld, CreatedEntityCollection, "Weld", WeldNo, arrFiler)
     End Sub
     Public Sub CreateWeldAt(ByRef CreatedEntityCollection As List(Of ASTypeApp.CreatedObjectInformation), _
                                     ByVal WeldType As Int32, ByVal WeldSize As Double, _
@@ -39,7 +39,7 @@ Module Create
         Weld.Role = "Weld"
         Weld.SetWeldType(WeldPattern.eSeamPosition.kUpperSeam, WeldType)
         Weld.Thickness = WeldSize
-        FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(Weld, CreatedEntityCollection, "Weld", WeldNo, WeldObjects)
+        FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(Weld, CreatedEntityCollection, "Weld", WeldNo, WeldObjects)
     End Sub
     Public Function CreateRefPlateAtPoint(ByRef arrCOI As List(Of Autodesk.AdvanceSteel.ConstructionTypes.CreatedObjectInformation), _
                              ByVal Length As Double, ByVal Width As Double, ByVal Thickness As Double, _
@@ -61,7 +61,7 @@ Module Create
         If Not IsNothing(shpPlate) Then
             shpPlate.Portioning = 1
             CreatedToWeldParts.Add(shpPlate)
-            CreateRefPlateAtPoint = FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(shpPlate, arrCOI, "ReinforPlate", RoleIndex)
+            CreateRefPlateAtPoint = FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(shpPlate, arrCOI, "ReinforPlate", RoleIndex)
             ' Features and holes are added only when the plate was finalised, and the function
             ' returns that result.
             If CreateRefPlateAtPoint = True Then
@@ -74,7 +74,7 @@ Module Create
                             Dim chamfer As New PlateFeatVertFillet(CShort(0), CShort(iPoints), Length / 2)
                             chamfer.FilletType = FilerObject.eFilletTypes.kChamfer
                             If Not IsNothing(chamfer) Then
-                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(chamfer, arrCOI, "Feature", iPoints)
+                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(chamfer, arrCOI, "Feature", iPoints)
                                 shpPlate.AddFeature(chamfer)
                             End If
                         Next
@@ -100,7 +100,7 @@ Module Create
                             ' After the chamfer loop, a circular plate leaves iPoints at 4, so
                             ' this index is 5. A rectangular plate leaves iPoints at 0, so its
                             ' index is 1.
-                            FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(shpPlateContour, arrCOI, "Feature", iPoints + 1)
+                            FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(shpPlateContour, arrCOI, "Feature", iPoints + 1)
                             shpPlate.AddFeature(shpPlateContour)
 
                         Case Enums.eCageShape.CageRectangular
@@ -112,7 +112,7 @@ Module Create
                             ' 300 by 250 contour.
                             Dim shpPlateContour As New PlateFeatContour(matContourPos, (Length - XPolygonOffset), (Width - YPolygonOffset))
                             shpPlateContour.ReprMode = 1
-                            FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(shpPlateContour, arrCOI, "Feature", iPoints + 1)
+                            FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(shpPlateContour, arrCOI, "Feature", iPoints + 1)
                             shpPlate.AddFeature(shpPlateContour)
 
                     End Select
@@ -130,7 +130,7 @@ Module Create
                     holePlate.Hole = shpHole
 
                     holePlate.ReprMode = 1
-                    FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(holePlate, arrCOI, "Hole", iCount)
+                    FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(holePlate, arrCOI, "Hole", iCount)
                     shpPlate.AddFeature(holePlate)
                     iCount = iCount + 1
                 Next
@@ -171,7 +171,7 @@ Module Create
             shpPlate.Thickness = Thickness
             shpPlate.Portioning = ZPositioning
             CreatedToWeldParts.Add(shpPlate)
-            CreateRefPlateBetweenPoints = FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(shpPlate, arrCOI, "ReinforPlate", RoleIndex)
+            CreateRefPlateBetweenPoints = FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(shpPlate, arrCOI, "ReinforPlate", RoleIndex)
             If CreateRefPlateBetweenPoints = True Then
 
                 For Each P1 As Point3d In HoleDrillingData.DrillPoints
@@ -183,7 +183,7 @@ Module Create
                     Dim shpHole As New Hole(HoleDrillingData.Diameter)
                     holePlate.Hole = shpHole
 
-                    FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(holePlate, arrCOI, "Hole", iCount)
+                    FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(holePlate, arrCOI, "Hole", iCount)
                     shpPlate.AddFeature(holePlate)
                 Next
 
@@ -246,7 +246,7 @@ Module Create
                 Dim SPPart As SpecialPart = SpecialParts.CreateSpecialPart(ProfileName, DrillMatrix)
                 SpecWeldedParts.Add(SPPart)
 
-                FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(SPPart, arrCOI, "Nut", CreateIndex)
+                FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(SPPart, arrCOI, "Nut", CreateIndex)
             Next
             LoadedLength = LoadedLength + OffsetLength
             ' The index moves on once per item in the stack, not once per point, so every point
@@ -262,7 +262,7 @@ Module Create
         Dim sbBeam As New StraightBeam(BeamProfile, StartPoint, EndPoint, Direction)
         If Not IsNothing(sbBeam) Then
             sbBeam.Role = CreateRole
-            If FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(sbBeam, arrCOI, CreateRole, CreateIndex) = True Then
+            If FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(sbBeam, arrCOI, CreateRole, CreateIndex) = True Then
                 SpecWeldedParts.Add(sbBeam)
             End If
         End If

@@ -42,8 +42,8 @@ Public Module Enums
         CageTriangular = 2
     End Enum
     Public Enum eCageDirection
-        CadgeDirection_X = 0
-        CadgeDirection_Y = 1
+        CageDirection_X = 0
+        CageDirection_Y = 1
     End Enum
     Public Enum eCageBoltArranger
         ''' <summary>
@@ -72,8 +72,8 @@ Public Module Enums
     End Enum
     Public Enum TieBarStyle
         NoTieBar = 0
-        OutterStraight = 1
-        FullGird = 2
+        OuterStraight = 1
+        FullGrid = 2
         NoTieBar_Single = 3
         ''' <summary>
         ''' Circular cages only: one ring through the bolts.
@@ -100,8 +100,8 @@ Public Module Enums
     Public Enum eWasherPlates
         WasherPlateNone = 0
     End Enum
-    Public Enum eIggoreInner
-        eIggoreInnerNONE = 0
+    Public Enum eIgnoreInner
+        eIgnoreInnerNONE = 0
     End Enum
     Public Enum eNutFixtureType
         FixtureNone = 0

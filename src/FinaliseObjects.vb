@@ -15,7 +15,7 @@ Public Module FinaliseObjects
     ''' <param name="Role">Role transfer to the mark for ASBOM.</param>
     ''' <param name="RoleIndex">Index increment with same Role as identificator.</param>
     ''' <returns>True if the resulting object is successfully appended to list of resulting objects.</returns>
-    Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As ConnectionHolePlate, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
+    Public Function FinalizeObjectAsCreatedObjectInformation(ByRef FinalObject As ConnectionHolePlate, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
         Dim COI As CreatedObjectInformation
         ' Stays False when FinalObject is Nothing. In that case nothing is written, and neither
         ' arrCOI nor RoleIndex changes.
@@ -54,7 +54,7 @@ Public Module FinaliseObjects
     ''' <param name="Role">Role transfer to the mark for ASBOM.</param>
     ''' <param name="RoleIndex">Index increment with same Role as identificator.</param>
     ''' <returns>True if the resulting object is successfully appended to list of resulting objects.</returns>
-    Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As BeamShortening, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
+    Public Function FinalizeObjectAsCreatedObjectInformation(ByRef FinalObject As BeamShortening, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
         Dim COI As CreatedObjectInformation
         Dim bAppended As Boolean = False
 
@@ -85,7 +85,7 @@ Public Module FinaliseObjects
     ''' <param name="Role">Role transfer to the mark for ASBOM.</param>
     ''' <param name="RoleIndex">Index increment with same Role as identificator.</param>
     ''' <returns>True if the resulting object is successfully appended to list of resulting objects.</returns>
-    Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As AnchorPattern, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
+    Public Function FinalizeObjectAsCreatedObjectInformation(ByRef FinalObject As AnchorPattern, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
         Dim COI As CreatedObjectInformation
         Dim bAppended As Boolean = False
 
@@ -116,7 +116,7 @@ Public Module FinaliseObjects
     ''' <param name="Role">Role transfer to the mark for ASBOM.</param>
     ''' <param name="RoleIndex">Index increment with same Role as identificator.</param>
     ''' <returns>True if the resulting object is successfully appended to list of resulting objects.</returns>
-    Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As PlateFeatVertFillet, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
+    Public Function FinalizeObjectAsCreatedObjectInformation(ByRef FinalObject As PlateFeatVertFillet, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
         Dim COI As CreatedObjectInformation
         Dim bAppended As Boolean = False
 
@@ -146,7 +146,7 @@ Public Module FinaliseObjects
     ''' <param name="Role">Role transfer to the mark for ASBOM.</param>
     ''' <param name="RoleIndex">Index increment with same Role as identificator.</param>
     ''' <returns>True if the resulting object is successfully appended to list of resulting objects.</returns>
-    Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As PlateFeatContour, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
+    Public Function FinalizeObjectAsCreatedObjectInformation(ByRef FinalObject As PlateFeatContour, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
         Dim COI As CreatedObjectInformation
         Dim bAppended As Boolean = False
 
@@ -171,36 +171,36 @@ Public Module FinaliseObjects
     ''' <summary>
     ''' Anchor bolt bar: the rules raise their own counter after each bar, so RoleIndex is left as is.
     ''' </summary>
-    Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As PolyBeam, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
+    Public Function FinalizeObjectAsCreatedObjectInformation(ByRef FinalObject As PolyBeam, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
         Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex, False)
     End Function
 
     ''' <summary>
     ''' Nut or washer: every point of one stack item shares the index, and CreateNutsWasher raises it.
     ''' </summary>
-    Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As SpecialPart, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
+    Public Function FinalizeObjectAsCreatedObjectInformation(ByRef FinalObject As SpecialPart, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
         Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex, False)
     End Function
 
     ''' <summary>
     ''' Plate: called in loops with one counter, so RoleIndex moves on with each record.
     ''' </summary>
-    Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As Plate, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
+    Public Function FinalizeObjectAsCreatedObjectInformation(ByRef FinalObject As Plate, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
         Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex, True)
     End Function
 
-    Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As StraightBeam, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
+    Public Function FinalizeObjectAsCreatedObjectInformation(ByRef FinalObject As StraightBeam, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
         Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex, True)
     End Function
 
-    Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As BentBeam, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
+    Public Function FinalizeObjectAsCreatedObjectInformation(ByRef FinalObject As BentBeam, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer) As Boolean
         Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex, True)
     End Function
 
     ''' <summary>
     ''' Weld: joins the given parts before it is saved; called in loops with one counter.
     ''' </summary>
-    Public Function FinalizeObjectAsCreatedObjectInformaiton(ByRef FinalObject As WeldPoint, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer, ByVal WeldObjects As FilerObject()) As Boolean
+    Public Function FinalizeObjectAsCreatedObjectInformation(ByRef FinalObject As WeldPoint, ByRef arrCOI As List(Of CreatedObjectInformation), ByVal Role As String, ByRef RoleIndex As Integer, ByVal WeldObjects As FilerObject()) As Boolean
         If Not IsNothing(FinalObject) Then FinalObject.Connect(WeldObjects)
         Return AppendCreatedObject(FinalObject, arrCOI, Role, RoleIndex, True)
     End Function

@@ -158,7 +158,7 @@ Public Class HDBolt
             oBeam.Role = Role
             oBeam.RefAxis = Autodesk.AdvanceSteel.Modelling.Beam.eRefAxis.kContourCenter
             oBeam.StructuralMember = AtomicElement.eStructuralMember.kNoStructuralMember
-            FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(oBeam, arrCOI, Role, RoleNo)
+            FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(oBeam, arrCOI, Role, RoleNo)
         End If
 
         Return oBeam

@@ -483,7 +483,7 @@ Public Class HDBoltCageIJ
                             For Each currPolyBeam In lstPolyBeams
                                 lstGroupCageParts.Add(currPolyBeam)
                                 ' The position index rises by one for each anchor bolt poly beam.
-                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(currPolyBeam, lstNewCreatedParts, "Anchor_Bolt", iPositionCreatedObjectInfo)
+                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(currPolyBeam, lstNewCreatedParts, "Anchor_Bolt", iPositionCreatedObjectInfo)
                                 iPositionCreatedObjectInfo += 1
                             Next
 
@@ -561,11 +561,11 @@ Public Class HDBoltCageIJ
                                     If lstPointsEnvelope.Count > 0 Then
                                         Dim lstSortedPointsEnvelope As List(Of Point3d) = GetPointsSortedForPerimeter(lstPointsEnvelope, m_iCentersNX, m_iCentersNY, m_iIgnoreInner)
                                         Select Case m_iTieBarType
-                                            Case TieBarStyle.OutterStraight '1
+                                            Case TieBarStyle.OuterStraight '1
                                                 ' The in-plane offsets of plus and minus (bolt
                                                 ' radius + tie bar radius) put the tie bar tangent
                                                 ' to the bolt. A 20 bolt and a 10 tie bar give 15.
-                                                ' Only OutterStraight passes dBarDia / 2 as the
+                                                ' Only OuterStraight passes dBarDia / 2 as the
                                                 ' extra value; the other styles pass 0.
                                                 lstCreatedTBRods = CreateTieBars(m_sTieBarProfile,
                                                                              lstSortedPointsEnvelope,
@@ -580,7 +580,7 @@ Public Class HDBoltCageIJ
                                                                              Nothing)
                                                 lstGroupCageParts.AddRange(lstCreatedTBRods)
                                                 bNoTieBars = False
-                                            Case TieBarStyle.FullGird
+                                            Case TieBarStyle.FullGrid
                                                 lstCreatedTBRods = CreateTieBars(m_sTieBarProfile,
                                                                              lstSortedPointsEnvelope,
                                                                              dBarDia / 2 + dBarTieDia / 2,
@@ -620,7 +620,7 @@ Public Class HDBoltCageIJ
                                             For Each lstSortedPointsSegment As List(Of Point3d) In lstEachSegementMiddleAndSortedPositions
 
                                                 Select Case m_iTieBarType
-                                                    Case TieBarStyle.OutterStraight, TieBarStyle.NoTieBar_Single
+                                                    Case TieBarStyle.OuterStraight, TieBarStyle.NoTieBar_Single
                                                         lstInnerCreatedTBRods.AddRange(CreateTieBars(m_sTieBarProfile,
                                                                              lstSortedPointsSegment,
                                                                              dBarDia / 2 + dBarTieDia / 2,
@@ -632,7 +632,7 @@ Public Class HDBoltCageIJ
                                                                              iTieBarCounter,
                                                                              False,
                                                                              Nothing))
-                                                    Case TieBarStyle.FullGird
+                                                    Case TieBarStyle.FullGrid
                                                         lstInnerCreatedTBRods.AddRange(CreateTieBars(m_sTieBarProfile,
                                                                              lstSortedPointsSegment,
                                                                              dBarDia / 2 + dBarTieDia / 2,
@@ -673,8 +673,8 @@ Public Class HDBoltCageIJ
                                 fXSizeDisp = EvaluateTokenValues(myDataLowPlateRow.Item("SizeX").ToString(), m_sBoltProfile)
                                 fYSizeDisp = EvaluateTokenValues(myDataLowPlateRow.Item("SizeY").ToString(), m_sBoltProfile)
                                 'in bolt cage class, the plate creation methods are using outter box dimensions as input, a more logical are the inner box dimensions to fit the number of bolts defined
-                                Dim fBoltCageInnerBoxDimX As Double = myBolts.GetCageSize(eCageDirection.CadgeDirection_X)
-                                Dim fBoltCageInnerBoxDimY As Double = myBolts.GetCageSize(eCageDirection.CadgeDirection_Y)
+                                Dim fBoltCageInnerBoxDimX As Double = myBolts.GetCageSize(eCageDirection.CageDirection_X)
+                                Dim fBoltCageInnerBoxDimY As Double = myBolts.GetCageSize(eCageDirection.CageDirection_Y)
                                 For Each dZoffset As Double In lstSpLP
                                     dInitZTieBars -= dZoffset
                                     Dim lastZLPPoint As Point3d = Nothing

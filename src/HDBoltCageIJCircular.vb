@@ -690,7 +690,7 @@ Public Class HDBoltCageIJCircular
                             For Each boltBeam As PolyBeam In CreatedMembers
                                 HDpartssolids.Add(boltBeam)
                                 ' Master bolts are numbered from 0 in creation order.
-                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(boltBeam, CreatedObjectList, "Anchor_Bolt", GenNoMasterBolts)
+                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(boltBeam, CreatedObjectList, "Anchor_Bolt", GenNoMasterBolts)
                                 GenNoMasterBolts += 1
                             Next
 
@@ -835,8 +835,8 @@ Public Class HDBoltCageIJCircular
                                 ' values, both evaluated against the bolt profile.
                                 Dim dSizeX As Double = EvaluateTokenValues(baseData("SizeX").ToString, m_sBoltProfile)
                                 Dim dSizeY As Double = EvaluateTokenValues(baseData("SizeY").ToString, m_sBoltProfile)
-                                Dim cageWidth As Double = HDAnchorbolt.GetCageSize(Enums.eCageDirection.CadgeDirection_X)
-                                Dim cageheight As Double = HDAnchorbolt.GetCageSize(Enums.eCageDirection.CadgeDirection_Y)
+                                Dim cageWidth As Double = HDAnchorbolt.GetCageSize(Enums.eCageDirection.CageDirection_X)
+                                Dim cageheight As Double = HDAnchorbolt.GetCageSize(Enums.eCageDirection.CageDirection_Y)
 
                                 For Each Spacing In cLowPlateFixtureCenters
                                     OffsetFromMasterCircle -= Spacing

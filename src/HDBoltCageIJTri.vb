@@ -406,7 +406,7 @@ Public Class HDBoltCageIJTri
                             Dim boltCount As Integer = 0
                             For Each MyPolyBeam As PolyBeam In CreatedBolts
                                 CreatedObjects.Add(MyPolyBeam)
-                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(MyPolyBeam, listCreatedObjectInformation, "Anchor_Bolt", boltCount)
+                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(MyPolyBeam, listCreatedObjectInformation, "Anchor_Bolt", boltCount)
                                 boltCount += 1
                             Next
 
@@ -498,8 +498,8 @@ Public Class HDBoltCageIJTri
                                 Dim plateMarginY As Double = Strings.EvaluateTokenValues(MyRowLowPlate("SizeY").ToString, m_sBoltProfile)
                                 ' Plate sizes are the cage extent in X and Y plus the ring
                                 ' margins from the plate row.
-                                Dim CageSizeX As Double = myHDCreator.GetCageSize(Enums.eCageDirection.CadgeDirection_X)
-                                Dim CageSizeY As Double = myHDCreator.GetCageSize(Enums.eCageDirection.CadgeDirection_Y)
+                                Dim CageSizeX As Double = myHDCreator.GetCageSize(Enums.eCageDirection.CageDirection_X)
+                                Dim CageSizeY As Double = myHDCreator.GetCageSize(Enums.eCageDirection.CageDirection_Y)
 
                                 ' Same cumulative downward offsets as the tie bars, taken from
                                 ' the lower plate centers.

@@ -422,7 +422,7 @@ Public Class HDBoltCageIPlate
         For Each bm As PolyBeam In objectCoverXBeamRef
           objectCoverX2DRef.Add(bm)
           ' Anchor bolts are numbered from 0 in the order Create returned them.
-          FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(bm, allObjectsCoverXInfoList, "Anchor_Bolt", countObj)
+          FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(bm, allObjectsCoverXInfoList, "Anchor_Bolt", countObj)
           countObj += 1
         Next
 
@@ -530,8 +530,8 @@ Public Class HDBoltCageIPlate
 
           Dim plateSizeX As Double = Strings.EvaluateTokenValues(SecondaryDrilldata.Item("SizeX").ToString, m_sBoltProfile)
           Dim plateSizeY As Double = Strings.EvaluateTokenValues(SecondaryDrilldata.Item("SizeY").ToString, m_sBoltProfile)
-          Dim DistanceCageNewNornX As Double = HDCreatorObj.GetCageSize(Enums.eCageDirection.CadgeDirection_X)
-          Dim DistanceCageNewNornY As Double = HDCreatorObj.GetCageSize(Enums.eCageDirection.CadgeDirection_Y)
+          Dim DistanceCageNewNornX As Double = HDCreatorObj.GetCageSize(Enums.eCageDirection.CageDirection_X)
+          Dim DistanceCageNewNornY As Double = HDCreatorObj.GetCageSize(Enums.eCageDirection.CageDirection_Y)
 
           For Each YlowPlate As Double In lowPlateSpacings
             OffsetYUnderRef -= YlowPlate

@@ -392,7 +392,7 @@ Public Class HDBoltCageIPlateCircular
                                 oPartsList.Add(PolBeam)
                                 ' The running index is passed with each anchor so every anchor
                                 ' gets its own number.
-                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(PolBeam, ObjectsToAdd, "Anchor_Bolt", iFinalizeObjects)
+                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(PolBeam, ObjectsToAdd, "Anchor_Bolt", iFinalizeObjects)
                                 iFinalizeObjects = iFinalizeObjects + 1
                             Next
                             For Each oBg In oHD.p_CreatedBolts

@@ -419,7 +419,7 @@ Public Class HDBoltCageIPlateTri
                                 FinalOutput.Add(BDBolt)
                                 ' Each bolt gets a running index in CreatedObjects, following
                                 ' the order Create returned them.
-                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(BDBolt, CreatedObjects, "Anchor_Bolt", iPolyBeamIndex)
+                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(BDBolt, CreatedObjects, "Anchor_Bolt", iPolyBeamIndex)
                                 iPolyBeamIndex += 1
                             Next
 
@@ -514,8 +514,8 @@ Public Class HDBoltCageIPlateTri
                                 ' SizeX 100 gives a 300 plate.
                                 Dim dRefPlateWidth As Double = Strings.EvaluateTokenValues(LowPlatePropertiesRow.Item("SizeX").ToString, m_sBoltProfile)
                                 Dim dRefPlateHeight As Double = Strings.EvaluateTokenValues(LowPlatePropertiesRow.Item("SizeY").ToString, m_sBoltProfile)
-                                Dim dCageSizeX As Double = MyBolts.GetCageSize(Enums.eCageDirection.CadgeDirection_X)
-                                Dim dCageSizeY As Double = MyBolts.GetCageSize(Enums.eCageDirection.CadgeDirection_Y)
+                                Dim dCageSizeX As Double = MyBolts.GetCageSize(Enums.eCageDirection.CageDirection_X)
+                                Dim dCageSizeY As Double = MyBolts.GetCageSize(Enums.eCageDirection.CageDirection_Y)
 
                                 For Each dDist As Double In dLowPlateFixCenters
                                     offPL -= dDist

@@ -406,7 +406,7 @@ Public Class HDBoltCageJFlat
                             Dim hdCageObjCounter As Integer = 0
                             For Each hdCageObj As PolyBeam In hdCageCreatedObjects
                                 ToolsArray.Add(hdCageObj)
-                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(hdCageObj, createdObjectsInfo, "Anchor_Bolt", hdCageObjCounter)
+                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(hdCageObj, createdObjectsInfo, "Anchor_Bolt", hdCageObjCounter)
                                 hdCageObjCounter += 1
                             Next
 
@@ -521,8 +521,8 @@ Public Class HDBoltCageJFlat
                                 ' 200 cage with SizeX 100 gives a 300 plate.
                                 Dim XRefPLate As Double = Strings.EvaluateTokenValues(RefPlateRow("SizeX").ToString, m_sBoltProfile)
                                 Dim YRefPLate As Double = Strings.EvaluateTokenValues(RefPlateRow("SizeY").ToString, m_sBoltProfile)
-                                Dim XCage As Double = CageInstance.GetCageSize(Enums.eCageDirection.CadgeDirection_X)
-                                Dim YCage As Double = CageInstance.GetCageSize(Enums.eCageDirection.CadgeDirection_Y)
+                                Dim XCage As Double = CageInstance.GetCageSize(Enums.eCageDirection.CageDirection_X)
+                                Dim YCage As Double = CageInstance.GetCageSize(Enums.eCageDirection.CageDirection_Y)
 
                                 For Each _RefPlateSpacing As Double In RefPlateFixtureSpacings
                                     tieZPosition -= _RefPlateSpacing

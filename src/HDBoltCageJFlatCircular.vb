@@ -420,7 +420,7 @@ Public Class HDBoltCageJFlatCircular
                             For Each pb In oBeamCreated
                                 oCreationParts.Add(pb)
                                 ' Anchor bolts are numbered from 0 in creation order.
-                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(pb, nCreated, "Anchor_Bolt", nPosIndex)
+                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(pb, nCreated, "Anchor_Bolt", nPosIndex)
                                 nPosIndex += 1
                             Next
 
@@ -471,7 +471,7 @@ Public Class HDBoltCageJFlatCircular
                                     If oPoints.Count > 0 Then
                                         Select Case m_iTieBarType
                                             Case Enums.TieBarStyle.NoTieBar
-                                            Case Enums.TieBarStyle.OutterStraight
+                                            Case Enums.TieBarStyle.OuterStraight
                                                 ' Each tie bar end sits one bolt radius plus one tie
                                                 ' radius from the bolt centre. For example, a 20
                                                 ' bolt and 10 tie give 10 + 5 = 15. LH also passes
@@ -479,7 +479,7 @@ Public Class HDBoltCageJFlatCircular
                                                 Dim ocreated = Common.CreateTieBars(m_sTieBarProfile, oPoints, dDiamBolt / 2 + dDiamTieBar / 2, dDiamBolt / 2 + dDiamTieBar / 2, True, True, dDiamBolt / 2, nCreated, nTieBar, False)
                                                 oCreationParts.AddRange(ocreated)
                                                 bNoTies = False
-                                            Case Enums.TieBarStyle.FullGird
+                                            Case Enums.TieBarStyle.FullGrid
                                                 Dim ocreated = Common.CreateTieBars(m_sTieBarProfile, oPoints, dDiamBolt / 2 + dDiamTieBar / 2, dDiamBolt / 2 + dDiamTieBar / 2, True, True, 0, nCreated, nTieBar, False)
                                                 oCreationParts.AddRange(ocreated)
                                                 bNoTies = False
@@ -506,8 +506,8 @@ Public Class HDBoltCageJFlatCircular
                                 ' Sizes are token expressions evaluated against the bolt profile.
                                 Dim dSizeX As Double = Strings.EvaluateTokenValues(oLowPlateTable("SizeX").ToString, m_sBoltProfile)
                                 Dim dSizeY As Double = Strings.EvaluateTokenValues(oLowPlateTable("SizeY").ToString, m_sBoltProfile)
-                                Dim dCageSizeX As Double = oHDCreator.GetCageSize(Enums.eCageDirection.CadgeDirection_X)
-                                Dim dCageSizeY As Double = oHDCreator.GetCageSize(Enums.eCageDirection.CadgeDirection_Y)
+                                Dim dCageSizeX As Double = oHDCreator.GetCageSize(Enums.eCageDirection.CageDirection_X)
+                                Dim dCageSizeY As Double = oHDCreator.GetCageSize(Enums.eCageDirection.CageDirection_Y)
 
                                 For Each myOffset As Double In oPlateFixSpacings
                                     dBoltCenterOffset -= myOffset
@@ -747,7 +747,7 @@ Public Class HDBoltCageJFlatCircular
             m_dCentersDY = 300.00
             m_iCentersNX = 6
             m_iCentersNY = 6
-            m_iIgnoreInner = Enums.eIggoreInner.eIggoreInnerNONE
+            m_iIgnoreInner = Enums.eIgnoreInner.eIgnoreInnerNONE
 
             m_iTieBarType = Enums.TieBarStyle.NoTieBar
             m_sTieBarProfile = "NZS_Round#@§@#RMS10"

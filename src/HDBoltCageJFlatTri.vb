@@ -496,7 +496,7 @@ Public Class HDBoltCageJFlatTri
                             ' bolts.
                             For Each CageBolt In createdCageParts
                                 createdstructuralObjects.Add(CageBolt)
-                                Call FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(CageBolt, myCreatedObjects, "Anchor_Bolt", NumOfCageBolts)
+                                Call FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(CageBolt, myCreatedObjects, "Anchor_Bolt", NumOfCageBolts)
                                 NumOfCageBolts += 1
                             Next
 
@@ -585,8 +585,8 @@ Public Class HDBoltCageJFlatTri
                                 Dim lowplateSizeX As Double = Strings.EvaluateTokenValues(tempBasePlateRow.Item("SizeX").ToString, m_sBoltProfile)
                                 Dim lowplateSizeY As Double = Strings.EvaluateTokenValues(tempBasePlateRow.Item("SizeY").ToString, m_sBoltProfile)
                                 'retrieve boltcage Lengths from custom rule output
-                                Dim cageSizeX As Double = myBoltCageAdv.GetCageSize(Enums.eCageDirection.CadgeDirection_X)
-                                Dim cageSizeY As Double = myBoltCageAdv.GetCageSize(Enums.eCageDirection.CadgeDirection_Y)
+                                Dim cageSizeX As Double = myBoltCageAdv.GetCageSize(Enums.eCageDirection.CageDirection_X)
+                                Dim cageSizeY As Double = myBoltCageAdv.GetCageSize(Enums.eCageDirection.CageDirection_Y)
 
                                 For Each lowPlatespacing As Double In lowplateCentersVector
                                     ZcageDirection -= lowPlatespacing

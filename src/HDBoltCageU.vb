@@ -383,7 +383,7 @@ Public Class HDBoltCageU
                                 ' Bolts are numbered by their own counter; nuts and washers share
                                 ' iObjectIndex across all groups and both sides, and tie bars
                                 ' share index2 across all levels.
-                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(singleBolt, createdObjects, "Anchor_Bolt", index)
+                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(singleBolt, createdObjects, "Anchor_Bolt", index)
                                 index = index + 1
                             Next
 

@@ -421,7 +421,7 @@ Public Class HDBoltCageUCircular
                                 CreatedChildrenObjectIDs.Add(oPolyBeam)
                                 ' count numbers the anchor bolts 0, 1, 2 and so on within
                                 ' CreatedADSParts.
-                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformaiton(oPolyBeam, CreatedADSParts, "Anchor_Bolt", count)
+                                FinaliseObjects.FinalizeObjectAsCreatedObjectInformation(oPolyBeam, CreatedADSParts, "Anchor_Bolt", count)
                                 count += 1
                             Next
 
@@ -503,8 +503,8 @@ Public Class HDBoltCageUCircular
                                 ' Sizes are table expressions evaluated against the bolt profile.
                                 Dim dPlateSizeX As Double = Strings.EvaluateTokenValues(rowPlateLow("SizeX").ToString, m_sBoltProfile)
                                 Dim dPlateSizeY As Double = Strings.EvaluateTokenValues(rowPlateLow("SizeY").ToString, m_sBoltProfile)
-                                Dim dCageWidthX As Double = HDCreator.GetCageSize(eCageDirection.CadgeDirection_X)
-                                Dim dCageWidthY = HDCreator.GetCageSize(eCageDirection.CadgeDirection_Y)
+                                Dim dCageWidthX As Double = HDCreator.GetCageSize(eCageDirection.CageDirection_X)
+                                Dim dCageWidthY = HDCreator.GetCageSize(eCageDirection.CageDirection_Y)
 
                                 ' Lower plate layers accumulate their own offsets, independent of
                                 ' the tie bar layers.

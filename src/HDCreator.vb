@@ -664,25 +664,25 @@ Public Class HDCreator
         Select Case m_eCageShape
             Case eCageShape.CageRectangular
                 Select Case Direction
-                    Case eCageDirection.CadgeDirection_X
+                    Case eCageDirection.CageDirection_X
                         GetCageSize = (m_iXCount - 1) * m_dXSpace
-                    Case eCageDirection.CadgeDirection_Y
+                    Case eCageDirection.CageDirection_Y
                         GetCageSize = (m_iYCount - 1) * m_dYSpace
                 End Select
             Case eCageShape.CageCircular
                 Select Case Direction
-                    Case eCageDirection.CadgeDirection_X
+                    Case eCageDirection.CageDirection_X
                         ' On a circular cage XSpace is the radius from the centre to each bolt, so
                         ' both directions are 2 * XSpace. Example: 250 gives 500.
                         GetCageSize = 2 * m_dXSpace
-                    Case eCageDirection.CadgeDirection_Y
+                    Case eCageDirection.CageDirection_Y
                         GetCageSize = 2 * m_dXSpace
                 End Select
             Case eCageShape.CageTriangular
                 Select Case Direction
-                    Case eCageDirection.CadgeDirection_X
+                    Case eCageDirection.CageDirection_X
                         GetCageSize = m_dXSpace
-                    Case eCageDirection.CadgeDirection_Y
+                    Case eCageDirection.CageDirection_Y
                         GetCageSize = m_dYSpace
                 End Select
         End Select

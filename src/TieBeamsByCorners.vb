@@ -340,7 +340,7 @@ Public Class TieBeamsByCorners
                 CreatedPolyBeam.Role = Role
                 CreatedPolyBeam.RefAxis = Beam.eRefAxis.kContourCenter
                 CreatedPolyBeam.StructuralMember = eBoolean.kFalse
-                Create = FinalizeObjectAsCreatedObjectInformaiton(CreatedPolyBeam, arrCOI, Role, RoleNo)
+                Create = FinalizeObjectAsCreatedObjectInformation(CreatedPolyBeam, arrCOI, Role, RoleNo)
             End If
         End If
     End Function
@@ -364,7 +364,7 @@ Public Class TieBeamsByCorners
                 Dim MyBeam1 As New StraightBeam(Me.m_sProfileName, Me.m_arrMyPoints(iCounter), Me.m_arrMyPoints(iCounter + 1), Vector3d.kZAxis)
                 'Corner straight beams
                 MyBeam1.RefAxis = Beam.eRefAxis.kContourCenter
-                If FinalizeObjectAsCreatedObjectInformaiton(MyBeam1, arrCOI, Role, RoleNo) Then
+                If FinalizeObjectAsCreatedObjectInformation(MyBeam1, arrCOI, Role, RoleNo) Then
                     CreatedElements.Add(MyBeam1)
                     If iCounter > 0 Then
                         ' A non-zero corner shortening leaves only the straight legs, with no
@@ -377,7 +377,7 @@ Public Class TieBeamsByCorners
                             'bend radius Beams
                             Dim myBend As New BentBeam(Me.m_sProfileName, Me.m_arrMyVerts(iCounter - 1).Normal, Me.m_arrMyPoints(iCounter), pLeadCenterWeldPoint, Me.m_arrMyPoints(iCounter - 1))
                             myBend.RefAxis = Beam.eRefAxis.kContourCenter
-                            If FinalizeObjectAsCreatedObjectInformaiton(myBend, arrCOI, Role, RoleNo) Then
+                            If FinalizeObjectAsCreatedObjectInformation(myBend, arrCOI, Role, RoleNo) Then
                                 arrBentLegs.Add(MyBeam1)
                                 ' MyBeam1 was added just above, so Count − 1 is the current
                                 ' leg and Count − 2 the previous one. The bend is welded to
@@ -397,7 +397,7 @@ Public Class TieBeamsByCorners
                 Dim MyBeam1 As New StraightBeam(Me.m_sProfileName, Me.m_arrMyPoints(iCounter), Me.m_arrMyPoints(iCounter + 1), Vector3d.kZAxis)
                 MyBeam1.Role = Role
                 MyBeam1.RefAxis = Beam.eRefAxis.kContourCenter
-                If FinalizeObjectAsCreatedObjectInformaiton(MyBeam1, arrCOI, Role, RoleNo) Then
+                If FinalizeObjectAsCreatedObjectInformation(MyBeam1, arrCOI, Role, RoleNo) Then
                     ' Two points make a single beam with no corners, so no end cuts are added.
                     If (Me.m_arrMyPoints.Count - 2) > 0 Then
                         ' The first leg is cut only at its end, the last only at its start,
@@ -408,23 +408,23 @@ Public Class TieBeamsByCorners
                                 Dim LShort As New BeamShortening()
                                 MyBeam1.AddFeature(LShort)
                                 LShort.Set(Me.m_arrMyPoints(iCounter + 1), GetBisectingPerpendicularVector(Me.m_arrMyPoints(iCounter + 1), Me.m_arrMyPoints(iCounter), Me.m_arrMyPoints(iCounter + 2)), Beam.eEnd.kEnd)
-                                FinalizeObjectAsCreatedObjectInformaiton(LShort, arrCOI, "Feature", m_FeatureCount)
+                                FinalizeObjectAsCreatedObjectInformation(LShort, arrCOI, "Feature", m_FeatureCount)
                             Case Me.m_arrMyPoints.Count - 2
                                 'last corner
                                 Dim LShort As New BeamShortening()
                                 MyBeam1.AddFeature(LShort)
                                 LShort.Set(Me.m_arrMyPoints(iCounter), GetBisectingPerpendicularVector(Me.m_arrMyPoints(iCounter), Me.m_arrMyPoints(iCounter + 1), Me.m_arrMyPoints(iCounter - 1)), Beam.eEnd.kStart)
-                                FinalizeObjectAsCreatedObjectInformaiton(LShort, arrCOI, "Feature", m_FeatureCount)
+                                FinalizeObjectAsCreatedObjectInformation(LShort, arrCOI, "Feature", m_FeatureCount)
                             Case Else
                                 'all the in between points
                                 Dim LShort As New BeamShortening()
                                 MyBeam1.AddFeature(LShort)
                                 LShort.Set(Me.m_arrMyPoints(iCounter), GetBisectingPerpendicularVector(Me.m_arrMyPoints(iCounter), Me.m_arrMyPoints(iCounter + 1), Me.m_arrMyPoints(iCounter - 1)), Beam.eEnd.kStart)
-                                FinalizeObjectAsCreatedObjectInformaiton(LShort, arrCOI, "Feature", m_FeatureCount)
+                                FinalizeObjectAsCreatedObjectInformation(LShort, arrCOI, "Feature", m_FeatureCount)
                                 Dim LShort2 As New BeamShortening()
                                 MyBeam1.AddFeature(LShort2)
                                 LShort2.Set(Me.m_arrMyPoints(iCounter + 1), GetBisectingPerpendicularVector(Me.m_arrMyPoints(iCounter + 1), Me.m_arrMyPoints(iCounter), Me.m_arrMyPoints(iCounter + 2)), Beam.eEnd.kEnd)
-                                FinalizeObjectAsCreatedObjectInformaiton(LShort2, arrCOI, "Feature", m_FeatureCount)
+                                FinalizeObjectAsCreatedObjectInformation(LShort2, arrCOI, "Feature", m_FeatureCount)
                         End Select
                     End If
                     MyBeam1.ReprMode = 1
@@ -463,7 +463,7 @@ Public Class TieBeamsByCorners
                 'Corner straight beams
                 MyBeam1.RefAxis = Beam.eRefAxis.kContourCenter
                 MyBeam1.StructuralMember = eBoolean.kFalse
-                If FinalizeObjectAsCreatedObjectInformaiton(MyBeam1, arrCOI, Role, RoleNo) Then
+                If FinalizeObjectAsCreatedObjectInformation(MyBeam1, arrCOI, Role, RoleNo) Then
                     CreatedElements.Add(MyBeam1)
                 End If
             Next
