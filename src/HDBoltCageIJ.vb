@@ -458,7 +458,7 @@ Public Class HDBoltCageIJ
                         myBolts.SetSpacing(m_dCentersDX, m_dCentersDY, m_iCentersNX, m_iCentersNY)
                         myBolts.SetItemNote = m_sThreadNote
                         ' The thickness passed on includes the top fixture height only when the
-                        ' origin is OriginBottomPlateAboveFix. A 25 plate with a 40 nut and washer
+                        ' origin is Proj_TON. A 25 plate with a 40 nut and washer
                         ' stack gives 65. For the other origins it stays 25.
                         myBolts.ProjectionFromUBP = GetProjectionFromUBP(CType(m_iProjectOrigin, eHDProjectionType), m_dProjection1, objPlate.Thickness + If(m_iProjectOrigin = eHDProjectionType.Proj_TON, NutsWasherSizeUp, 0), m_dGrout)
                         ' Embedment is measured from the underside of the base plate and includes

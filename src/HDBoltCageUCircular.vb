@@ -326,7 +326,7 @@ Public Class HDBoltCageUCircular
                     'Find fixture height proejects below concrete, not needed for some cases
                     Dim dProjectNutAndFixtures As Double = 0.0 'Projection below concrete
                     ' This is the height of the nuts and washers of the upper fixture. It is added
-                    ' to the projection only when the origin is baseplateLower.
+                    ' to the projection only when the origin is Proj_TON.
                     If Me.m_iProjectOrigin <> eHDProjectionType.eNoBasePlateLowerNutFixing Then
                         dProjectNutAndFixtures = Common.GetNutsWasherHeight(Me.m_iPlateFixtureAbove, datFixtures, datNuts, datWashers)
                     End If
@@ -394,7 +394,7 @@ Public Class HDBoltCageUCircular
 
                         HDCreator.SetSpacing(Me.m_dCentersDX, Me.m_dCentersDY, Me.m_iCentersNX, Me.m_iCentersNY)
                         HDCreator.SetItemNote = Me.m_sThreadNote
-                        ' For baseplateLower, the nut and washer stack height is added to the
+                        ' For Proj_TON, the nut and washer stack height is added to the
                         ' plate thickness passed on. For example, a 25 plate with a 40 stack
                         ' passes 65.
                         HDCreator.ProjectionFromUBP = Common.GetProjectionFromUBP(m_iProjectOrigin, m_dProjection1, aBasePlate.Thickness + If(m_iProjectOrigin = eHDProjectionType.Proj_TON, dProjectNutAndFixtures, 0), m_dGrout)
@@ -592,7 +592,7 @@ Public Class HDBoltCageUCircular
                             End If
                         End If
 
-                        ' ExtSteelTask welds everything, including the base plate itself, at the
+                        ' eNoBasePlateLowerNutFixing welds everything, including the base plate itself, at the
                         ' cage origin.
                         If Me.m_iProjectOrigin = eHDProjectionType.eNoBasePlateLowerNutFixing Then 'add base plate to the weld
                             CreatedChildrenObjectIDs.Add(oPlateFo)
